@@ -414,7 +414,7 @@ Public Class OpenXMLSDK_03
                             ' For example, 360 gives 1.5 and 276 gives 1.15.
                             Case "line"
                                 ' Zeilenabstand wird /240 umegrecnet
-                                val = Math.Round(attr.Value / 240, 2)
+                                val = System.Math.Round(attr.Value / 240, 2)
                             Case Else
                                 val = attr.Value
                         End Select
