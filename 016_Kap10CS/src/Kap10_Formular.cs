@@ -33,6 +33,15 @@ namespace Kap10_CS
       InitializeComponent();
     }
 
+    /// <summary>
+    /// Der Haupteinstiegspunkt für die Anwendung.
+    /// </summary>
+    [STAThread]
+    static void Main()
+    {
+      Application.Run(new Kap10_Formular());
+    }
+
     private void btnWordStart_1_Click(object sender, EventArgs e)
     {
       bool blnBeschaffbar;

@@ -234,7 +234,7 @@ namespace Microsoft.Office.Interop.Word
             [Optional] ref object XMLTransform)
         {
             app.Alive();
-            string path = FileName?.ToString();
+            string path = FileName?.ToString().Replace('\\', Path.DirectorySeparatorChar);   // Windows paths under Mono too
             if (string.IsNullOrEmpty(path) || !File.Exists(path))
                 throw Wd.Error("Die Datei wurde nicht gefunden. (" + path + ")", unchecked((int)0x800A1436));
             string full = Path.GetFullPath(path);
@@ -748,7 +748,7 @@ namespace Microsoft.Office.Interop.Word
             object v = null; bool first = true;
             for (int i = s; i < e; i++)
             {
-                if (story.T[i] == '\a') continue;
+                if (story.T[i] == '\a' || (story.T[i] == '\r' && e - s > 1)) continue;   // marks count only alone
                 var x = story.F[i].C.TryGetValue(key, out var y) ? y : fallback;
                 if (first) { v = x; first = false; }
                 else if (!Equals(v, x)) return null;
