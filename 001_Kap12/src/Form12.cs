@@ -224,7 +224,7 @@ namespace Kap12
                  // Objekt freigeben siehe Referenz
                  oSheet = null;
                  oBook = null;
-                 Marshal.ReleaseComObject(oExcel);
+                 if (Marshal.IsComObject(oExcel)) Marshal.ReleaseComObject(oExcel);
                  oExcel = null;
 
                  //-------------------------------------------
@@ -256,7 +256,7 @@ namespace Kap12
 
                  oWord.Visible = true;
                  oWord.Activate();
-                 Marshal.ReleaseComObject(oWord);
+                 if (Marshal.IsComObject(oWord)) Marshal.ReleaseComObject(oWord);
                  oWord = null;
              }
              catch (Exception ex)
@@ -357,7 +357,7 @@ namespace Kap12
                     objGraphApp = null;
                     objChart = null;
 
-                    Marshal.ReleaseComObject(wrdApp);
+                    if (Marshal.IsComObject(wrdApp)) Marshal.ReleaseComObject(wrdApp);
                     wrdApp = null;
                 }
                 else
@@ -412,10 +412,10 @@ namespace Kap12
         {
             DatenSerie.MarkerStyle = xlDatenPunktStil;
             DatenSerie.MarkerSize = xlDatenPunktGrösse;
-            // ToArgb carries the colour's alpha in the high byte along with the RGB components.
-            DatenSerie.Border.Color = colorDatenPunktFarbe.ToArgb();
-            DatenSerie.MarkerBackgroundColor = colorDatenPunktFarbe.ToArgb();
-            DatenSerie.MarkerForegroundColor = colorDatenPunktFarbe.ToArgb();
+            // Office takes a colour as an OLE colour: red in the low byte, then green, then blue.
+            DatenSerie.Border.Color = ColorTranslator.ToOle(colorDatenPunktFarbe);
+            DatenSerie.MarkerBackgroundColor = ColorTranslator.ToOle(colorDatenPunktFarbe);
+            DatenSerie.MarkerForegroundColor = ColorTranslator.ToOle(colorDatenPunktFarbe);
         }//DatenserieFormatieren()
         private string TrimZelle(string s)
         {

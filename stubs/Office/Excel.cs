@@ -4,6 +4,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using ClosedXML.Excel;
 
@@ -54,6 +55,15 @@ namespace Microsoft.Office.Interop.Excel
             List.Add(book);
             return book;
         }
+
+        // A workbook opened from an .xlsx's content in an Excel of its own (Word's OLE objects).
+        internal static Workbook Load(byte[] xlsx)
+        {
+            var app = new Application();
+            var book = new Workbook(app, new XLWorkbook(new MemoryStream(xlsx)));
+            app.Workbooks.List.Add(book);
+            return book;
+        }
     }
 
     public partial class Workbook
@@ -77,6 +87,19 @@ namespace Microsoft.Office.Interop.Excel
                 X.SaveAs(Application.LocalPath(FullName));
             }
             app.Workbooks.List.Remove(this);
+        }
+
+        // The workbook as text: each sheet's name, then its used rows with the cells as Excel shows them.
+        internal string Listing()
+        {
+            var text = new System.Text.StringBuilder();
+            foreach (var ws in X.Worksheets)
+            {
+                text.Append("Tabelle " + ws.Name + "\r");
+                foreach (var row in ws.RangeUsed()?.Rows() ?? Enumerable.Empty<IXLRangeRow>())
+                    text.Append(string.Join("\t", row.Cells().Select(c => c.GetFormattedString())) + "\r");
+            }
+            return text.ToString();
         }
     }
 

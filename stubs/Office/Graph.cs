@@ -29,10 +29,9 @@ namespace Microsoft.Office.Interop.Graph
         internal readonly Chart Chart;
         public DataSheet DataSheet { get; }
         public XlRowCol PlotBy { get; set; } = XlRowCol.xlRows;
-        internal bool Running = true;
 
-        // Quit ends editing; the chart stays in its document.
-        public void Quit() { Running = false; }
+        // Quit ends editing; the chart stays in its document, and Word shows it anew.
+        public void Quit() { Word.Application.Changes++; }
     }
 
     public partial class Chart
