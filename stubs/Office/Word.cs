@@ -86,6 +86,9 @@ namespace Microsoft.Office.Interop.Word
             if (name.StartsWith("heading ", StringComparison.OrdinalIgnoreCase)) return "Überschrift " + name.Substring(8);
             return german.TryGetValue(name, out var g) ? g : name;
         }
+        /// <summary>A Windows path as this machine finds it: "C:\\Test\\x.docx" is "C:/Test/x.docx" under the working folder, as
+        /// MONO_IOMAP makes it (Mono's File.Exists does not follow MONO_IOMAP).</summary>
+        internal static string Local(string path) { return path == null || System.IO.Path.DirectorySeparatorChar == '\\' ? path : path.Replace('\\', '/'); }
         internal static string FileName(string path) { int i = path.LastIndexOfAny(new[] { '\\', '/' }); return i < 0 ? path : path.Substring(i + 1); }
     }
 
@@ -213,7 +216,7 @@ namespace Microsoft.Office.Interop.Word
             var d = new Document(app) { Name = app.NextName() };
             if (Wd.Given(Template))
             {
-                string path = Template.ToString();
+                string path = Wd.Local(Template.ToString());
                 if (!File.Exists(path)) throw Wd.Error("Die Vorlage wurde nicht gefunden: " + path, unchecked((int)0x800A1436));
                 DocxIO.Read(d, File.ReadAllBytes(path));
                 d.TemplatePath = path;
@@ -234,7 +237,7 @@ namespace Microsoft.Office.Interop.Word
             [Optional] ref object XMLTransform)
         {
             app.Alive();
-            string path = FileName?.ToString().Replace('\\', Path.DirectorySeparatorChar);   // Windows paths under Mono too
+            string path = Wd.Local(FileName?.ToString());
             if (string.IsNullOrEmpty(path) || !File.Exists(path))
                 throw Wd.Error("Die Datei wurde nicht gefunden. (" + path + ")", unchecked((int)0x800A1436));
             string full = Path.GetFullPath(path);
@@ -327,7 +330,7 @@ namespace Microsoft.Office.Interop.Word
             [Optional] ref object InsertLineBreaks, [Optional] ref object AllowSubstitutions, [Optional] ref object LineEnding,
             [Optional] ref object AddBiDiMarks)
         {
-            string path = Wd.Given(FileName) ? FileName.ToString() : (FullName ?? Name + ".docx");
+            string path = Wd.Local(Wd.Given(FileName) ? FileName.ToString() : (FullName ?? Name + ".docx"));
             if (!System.IO.Path.HasExtension(path)) path += ".docx";
             DocxIO.Write(this, path);
             FullName = System.IO.Path.GetFullPath(path);
