@@ -188,6 +188,20 @@ Partial Public NotInheritable Class ThisDocument
 
     End Sub
 
+    ' ## Actions ausführen: der Smart Tag, auf dem die Aktion gewählt wurde
+    Private Sub ChemCodeFormatieren_Click(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Word.ActionEventArgs) Handles ChemCodeFormatieren.Click
+        Call ChemCodeBearbeiten(e.Range.SmartTags(1))
+    End Sub
+
+    ' ## alle Smart Tags mit chem. Code im Dokument; rückwärts, weil bearbeitete Tags gelöscht werden
+    Private Sub AlleChemCodeFormatieren_Click(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Word.ActionEventArgs) Handles AlleChemCodeFormatieren.Click
+        For i As Integer = Me.SmartTags.Count To 1 Step -1
+            If Me.SmartTags(i).Name = m_stNameSpace Then
+                Call ChemCodeBearbeiten(Me.SmartTags(i))
+            End If
+        Next
+    End Sub
+
     ''' <summary>
     ''' Lowers every digit inside one smart tag's range and then removes that tag.
     ''' </summary>
