@@ -55,9 +55,14 @@ namespace Microsoft.Office.Interop.Word
             get
             {
                 if (all == null)
-                    all = typeof(WordExtension).Assembly.GetTypes()
+                {
+                    Type[] types;
+                    try { types = typeof(WordExtension).Assembly.GetTypes(); }
+                    catch (ReflectionTypeLoadException e) { types = e.Types.Where(t => t != null).ToArray(); }
+                    all = types
                         .Where(t => t.IsSubclassOf(typeof(WordExtension)) && !t.IsAbstract)
                         .Select(t => (WordExtension)Activator.CreateInstance(t, true)).ToList();
+                }
                 return all;
             }
         }
@@ -126,7 +131,7 @@ namespace Microsoft.Office.Interop.Word
 
         public string Caption
         {
-            get { return caption; }
+            get { Alive(); return caption; }
             set { caption = value; Changes++; }
         }
 
