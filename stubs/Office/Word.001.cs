@@ -201,6 +201,7 @@ namespace Microsoft.Office.Interop.Word
             foreach (InlineShape s in doc.InlineShapes)
             {
                 var ole = s.OLEFormat;
+                if (ole == null) continue;   // a picture
                 lines.Add($"[Objekt {++n} in Absatz {Para(s.range)}: {ole.ClassType}" +
                     (ole.SourceFullName == null ? "" : (ole.Linked ? ", verknüpft mit " : ", aus ") + ole.SourceFullName) + "]");
                 string data = ole.server is Graph.Chart chart ? chart.Listing() : ole.server is Excel.Workbook book ? book.Listing() : "";
@@ -210,6 +211,7 @@ namespace Microsoft.Office.Interop.Word
             foreach (var s in doc.ShapeList)
             {
                 var t = s.TextEffect;
+                if (t == null) continue;   // a picture
                 lines.Add($"[WordArt {++n} in Absatz {Para(s.Anchor)}: \"{t.Text}\" {t.PresetTextEffect}, {t.PresetShape}, " +
                     $"{t.FontName} {t.FontSize}{(t.FontBold != MsoTriState.msoFalse ? " fett" : "")}{(t.FontItalic != MsoTriState.msoFalse ? " kursiv" : "")}, " +
                     $"links {s.Left}, oben {s.Top}]");
