@@ -551,6 +551,7 @@ Public Class frmOpenXMLSDK_04
             If partSettings Is Nothing Then
 
                 partSettings = partMainDokument.AddNewPart(Of DocumentSettingsPart)()
+                partSettings.Settings = New Settings
 
             End If
 
@@ -640,7 +641,9 @@ Public Class frmOpenXMLSDK_04
 
         prop.SetValue(obj, propval, Nothing)
 
-        einstellungen.Append(obj)
+        ' Typed as an element, so that Append(ParamArray) adds it: bound late, an element (itself a list of its
+        ' children) went to Append(IEnumerable) and added nothing.
+        einstellungen.Append(CType(obj, OpenXmlElement))
 
         Return obj
 
