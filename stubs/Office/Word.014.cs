@@ -37,7 +37,11 @@ namespace Microsoft.Office.Interop.Word
     public enum WdHeaderFooterIndex { wdHeaderFooterPrimary = 1, wdHeaderFooterFirstPage = 2, wdHeaderFooterEvenPages = 3 }
     public enum WdPaperSize { wdPaperLetter = 2, wdPaperLegal = 4, wdPaperA3 = 6, wdPaperA4 = 7, wdPaperA5 = 9, wdPaperCustom = 41 }
     public enum WdOrientation { wdOrientPortrait = 0, wdOrientLandscape = 1 }
-    public enum WdFieldType { wdFieldEmpty = -1, wdFieldNumPages = 26, wdFieldPage = 33 }
+    public enum WdFieldType
+    {
+        wdFieldEmpty = -1, wdFieldIndex = 8, wdFieldNumPages = 26, wdFieldPage = 33, wdFieldMergeField = 59,
+        wdFieldFormTextInput = 70, wdFieldFormCheckBox = 71, wdFieldFormDropDown = 83
+    }
     public enum WdWrapType { wdWrapSquare = 0, wdWrapTight = 1, wdWrapThrough = 2, wdWrapNone = 3, wdWrapFront = 3, wdWrapTopBottom = 4, wdWrapBehind = 5, wdWrapInline = 7 }
     public enum WdRelativeHorizontalPosition { wdRelativeHorizontalPositionMargin = 0, wdRelativeHorizontalPositionPage = 1, wdRelativeHorizontalPositionColumn = 2, wdRelativeHorizontalPositionCharacter = 3 }
     public enum WdRelativeVerticalPosition { wdRelativeVerticalPositionMargin = 0, wdRelativeVerticalPositionPage = 1, wdRelativeVerticalPositionParagraph = 2, wdRelativeVerticalPositionLine = 3 }
@@ -745,6 +749,7 @@ namespace Microsoft.Office.Interop.Word
     sealed class LayoutLister : WordExtension
     {
         static string Cm(float pt) { return WdLayout.N(pt * 2.54f / 72f); }
+        static string E(Enum e) { return System.Text.RegularExpressions.Regex.Replace(e.ToString(), "^wd(WrapType|Wrap|RelativeHorizontalPosition|RelativeVerticalPosition|AlignParagraph|LineSpace|ListNumberStyle|ListLevelAlign|Trailing|Paper|Orient|TaskPane)", ""); }
 
         public override void Describe(Document doc, List<string> lines)
         {
@@ -755,7 +760,7 @@ namespace Microsoft.Office.Interop.Word
                 if (s.picture != null) lines.Add($"[Bild {++n} in Absatz {Para(s.range)}: {s.picture.Describe()}]");
             n = 0;
             foreach (var s in doc.ShapeList.Where(x => x.picture != null))
-                lines.Add($"[Grafik {++n} in Absatz {Para(s.Anchor)}: {s.picture.Describe()}, Umbruch {s.WrapFormat.Type}, links {Cm(s.Left)} cm von {s.RelativeHorizontalPosition}, oben {Cm(s.Top)} cm von {s.RelativeVerticalPosition}]");
+                lines.Add($"[Grafik {++n} in Absatz {Para(s.Anchor)}: {s.picture.Describe()},\r\n    Umbruch {E(s.WrapFormat.Type)}, links {Cm(s.Left)} cm von {E(s.RelativeHorizontalPosition)}, oben {Cm(s.Top)} cm von {E(s.RelativeVerticalPosition)}]");
 
             var custom = doc.StyleList.Where(s => !s.BuiltIn).ToList();
             int locked = doc.StyleList.Count(s => s.Locked);
@@ -765,17 +770,17 @@ namespace Microsoft.Office.Interop.Word
             {
                 var f = s.Font; var pf = s.ParagraphFormat;
                 lines.Add($"[Formatvorlage \"{s.NameLocal}\" ({(s.Locked ? "gesperrt, " : "")}basiert auf {s.get_BaseStyle()?.ToString() ?? "-"}, nächste {s.get_NextParagraphStyle()}): " +
-                    $"{f.Name} {WdLayout.N(f.Size)} pt{(f.Bold != 0 ? " fett" : "")}{(f.Italic != 0 ? " kursiv" : "")}, {pf.Alignment}, vor {WdLayout.N(pf.SpaceBefore)} pt, nach {WdLayout.N(pf.SpaceAfter)} pt, " +
-                    $"Zeilenabstand {pf.LineSpacingRule} {WdLayout.N(pf.LineSpacing)} pt{(pf.KeepWithNext != 0 ? ", nicht vom nächsten trennen" : "")}]");
+                    $"{f.Name} {WdLayout.N(f.Size)} pt{(f.Bold != 0 ? " fett" : "")}{(f.Italic != 0 ? " kursiv" : "")},\r\n    {E(pf.Alignment)}, vor {WdLayout.N(pf.SpaceBefore)} pt, nach {WdLayout.N(pf.SpaceAfter)} pt, " +
+                    $"Zeilenabstand {E(pf.LineSpacingRule)} {WdLayout.N(pf.LineSpacing)} pt{(pf.KeepWithNext != 0 ? ", nicht vom nächsten trennen" : "")}]");
             }
             if (doc.Application.active == doc)
-                foreach (var p in doc.Application.PanesShown) lines.Add($"[Aufgabenbereich: {p.Kind}]");
+                foreach (var p in doc.Application.PanesShown) lines.Add($"[Aufgabenbereich: {E(p.Kind)}]");
 
             foreach (var t in doc.ListTemplateList)
             {
                 var l = t.ListLevels[1];
-                lines.Add($"[Listvorlage \"{t.Name}\"{(t.OutlineNumbered ? " (Gliederung)" : "")}, Ebene 1: \"{l.NumberFormat}\" {l.Font.Name}{(l.Font.Bold == -1 ? " fett" : "")}, {l.NumberStyle}, {l.Alignment}, " +
-                    $"Nummer {Cm(l.NumberPosition)} cm, Tab {Cm(l.TabPosition)} cm, Text {Cm(l.TextPosition)} cm, {l.TrailingCharacter}, Beginn {l.StartAt}, neu nach Ebene {l.ResetOnHigher}, Formatvorlage \"{l.LinkedStyle}\"]");
+                lines.Add($"[Listvorlage \"{t.Name}\"{(t.OutlineNumbered ? " (Gliederung)" : "")}, Ebene 1: \"{l.NumberFormat}\" {l.Font.Name}{(l.Font.Bold == -1 ? " fett" : "")}, {E(l.NumberStyle)}, {E(l.Alignment)},\r\n    " +
+                    $"Nummer {Cm(l.NumberPosition)} cm, Tab {Cm(l.TabPosition)} cm, Text {Cm(l.TextPosition)} cm, {E(l.TrailingCharacter)}, Beginn {l.StartAt}, neu nach Ebene {l.ResetOnHigher}, Formatvorlage \"{l.LinkedStyle}\"]");
             }
 
             var secs = doc.SectionList();
@@ -787,7 +792,7 @@ namespace Microsoft.Office.Interop.Word
             foreach (var s in secs)
             {
                 var ps = s.PageSetup;
-                lines.Add($"[Abschnitt {s.Index}, Seite {s.FirstPage}: {ps.PaperSize} {ps.Orientation} {Cm(ps.PageWidth)} x {Cm(ps.PageHeight)} cm, Ränder oben {Cm(ps.TopMargin)}, unten {Cm(ps.BottomMargin)}, " +
+                lines.Add($"[Abschnitt {s.Index}, Seite {s.FirstPage}: {E(ps.PaperSize)} {E(ps.Orientation)} {Cm(ps.PageWidth)} x {Cm(ps.PageHeight)} cm,\r\n    Ränder oben {Cm(ps.TopMargin)}, unten {Cm(ps.BottomMargin)}, " +
                     $"links {Cm(ps.LeftMargin)}, rechts {Cm(ps.RightMargin)}, Bundsteg {Cm(ps.Gutter)} cm{(s.PageNumbers.RestartNumberingAtSection ? ", Seitenzahlen ab " + s.PageNumbers.StartingNumber : "")}]");
                 foreach (int key in new[] { 1, 2, 3, 11, 12, 13 })
                 {
