@@ -162,7 +162,7 @@ namespace Microsoft.Office.Interop.Word
         {
             switch (n)
             {
-                case 'p': return "\r";
+                case 'p': return "\r(?!\a)";   // not the end-of-cell marks
                 case 't': return "\t";
                 case '#': return "[0-9]";
                 case '$': return @"\p{L}";
@@ -179,7 +179,7 @@ namespace Microsoft.Office.Interop.Word
             for (int i = 0; i < s.Length; i++)
             {
                 if (s[i] == '^' && i + 1 < s.Length) sb.Append(Caret(s[++i]));
-                else sb.Append(Regex.Escape(s[i].ToString()));
+                else sb.Append(s[i] == '\r' ? "\r(?!\a)" : Regex.Escape(s[i].ToString()));
             }
             return sb.ToString();
         }

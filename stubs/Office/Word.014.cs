@@ -626,7 +626,8 @@ namespace Microsoft.Office.Interop.Word
         public Field Add(Range Range, [Optional] ref object Type, [Optional] ref object Text, [Optional] ref object PreserveFormatting)
         {
             var type = Wd.Arg(Type, WdFieldType.wdFieldEmpty);
-            string code = (type == WdFieldType.wdFieldPage ? "PAGE" : type == WdFieldType.wdFieldNumPages ? "NUMPAGES" : "") + (Wd.Given(Text) ? " " + Text : "");
+            string code = (type == WdFieldType.wdFieldPage ? "PAGE" : type == WdFieldType.wdFieldNumPages ? "NUMPAGES" : Field.CodeName(type)) + (Wd.Given(Text) ? " " + Text : "");
+            if (type == WdFieldType.wdFieldEmpty) type = Field.TypeOf(code);
             var f = new Field(Range.Document, type, code.Trim());
             string result = f.Evaluate(Range.story, Range.start);
             Range.story.RemoveContent(Range.start, Range.end);
@@ -651,7 +652,7 @@ namespace Microsoft.Office.Interop.Word
         {
             var sections = doc.SectionList();
             if (Type == WdFieldType.wdFieldNumPages) return (sections.Last().FirstPage + sections.Last().Range.Text.Count(c => c == '\f')).ToString();
-            if (Type != WdFieldType.wdFieldPage) return "";
+            if (Type != WdFieldType.wdFieldPage) return OtherResult();
             var s = shownIn ?? (story == doc.Main ? sections.First(x => x == doc.LastSection || x.Range.End > pos)
                                : sections.FirstOrDefault(x => new[] { 1, 2, 3, 11, 12, 13 }.Any(k => x.Shows(k) == story)) ?? sections[0]);
             int page = s.FirstPage;

@@ -444,6 +444,7 @@ namespace Microsoft.Office.Interop.Word
             var basis = fmt ?? (pos > 0 && T[pos - 1] != '\r' && T[pos - 1] != '\a' ? F[pos - 1] : pos < F.Count ? F[pos] : new Fmt());
             int mark = T.ToString().IndexOf('\r', pos);
             var para = mark >= 0 ? F[mark].P : basis.P;
+            Doc?.Undoable(this);
             T.Insert(pos, text);
             var add = new List<Fmt>();
             foreach (char ch in text)
@@ -470,6 +471,7 @@ namespace Microsoft.Office.Interop.Word
         {
             a = Math.Max(0, a); b = Math.Min(b, T.Length);
             if (b <= a) return;
+            Doc?.Undoable(this);
             T.Remove(a, b - a); F.RemoveRange(a, b - a);
             int n = b - a;
             foreach (var r in Live())
@@ -993,8 +995,8 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly Table t;
         internal Rows(Table t) { this.t = t; }
-        public int Count => t.RowCells.Count;
-        public Row this[int Index] => Index >= 1 && Index <= Count ? new Row(t, Index) : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public int Count => count >= 0 ? count : t.RowCells.Count;   // a range's rows: count from first
+        public Row this[int Index] => Index >= 1 && Index <= Count ? new Row(t, first + Index - 1) : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
         public Row First => this[1];
         public Row Last => this[Count];
         public IEnumerator GetEnumerator() { for (int i = 1; i <= Count; i++) yield return this[i]; }
@@ -1067,13 +1069,14 @@ namespace Microsoft.Office.Interop.Word
             {
                 var b = Index is string s ? doc.BookmarkList.FirstOrDefault(x => string.Equals(x.Name, s, StringComparison.OrdinalIgnoreCase))
                                           : Visible.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
-                return b ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                return b ?? (Index is string p ? Predefined(p) : null) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
             }
         }
         public bool Exists(string Name) { return doc.BookmarkList.Any(x => string.Equals(x.Name, Name, StringComparison.OrdinalIgnoreCase)); }
         public Bookmark Add(string Name, [Optional] ref object Range)
         {
             var r = Range as Range ?? doc.ActiveWindow.Selection.Range;
+            if (!ValidName(Name)) throw Wd.Error("Der Textmarkenname ist ungültig.", unchecked((int)0x800A16C4));
             doc.BookmarkList.RemoveAll(x => string.Equals(x.Name, Name, StringComparison.OrdinalIgnoreCase));
             var b = new Bookmark(doc, Name, new Range(r.story, r.start, r.end));
             doc.BookmarkList.Add(b);
