@@ -64,6 +64,13 @@ Public Class OpenXMLSDK03Tests
     End Sub
 
     <Fact>
+    Public Sub Schliessen_closes_the_form()
+        form.Show()
+        [Call]("btnOK_Click", Nothing, EventArgs.Empty)
+        Assert.False(form.Visible)
+    End Sub
+
+    <Fact>
     Public Sub Theme_fonts_are_major_for_headings_minor_for_text_and_empty_otherwise()
         Using doc = WordprocessingDocument.Open(Sample, False)
             Assert.Equal("Cambria", [Call]("GetThemeFont", "major", doc.MainDocumentPart))
