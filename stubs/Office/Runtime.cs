@@ -39,8 +39,7 @@ namespace Microsoft.VisualStudio.Tools.Applications.Runtime
     [AttributeUsage(AttributeTargets.Class)]
     public sealed class StartupObjectAttribute : Attribute
     {
-        public StartupObjectAttribute(int index) { Index = index; }
-        public int Index { get; }
+        public StartupObjectAttribute(int index) { }
     }
 
     /// <summary>Marks a field whose value the runtime keeps in the document.</summary>

@@ -54,11 +54,7 @@ namespace Microsoft.Office.Tools.Word
         public void BeginInit() { }
         public void EndInit() { }
 
-        public object AttachedTemplate
-        {
-            get => InnerObject.AttachedTemplate;
-            set => InnerObject.AttachedTemplate = value;
-        }
+        public object AttachedTemplate => InnerObject.AttachedTemplate;
 
         public WordInterop.SmartTags SmartTags => InnerObject.SmartTags;
 
@@ -78,8 +74,7 @@ namespace Microsoft.Office.Tools.Word
 
     public class SaveEventArgs : CancelEventArgs
     {
-        public SaveEventArgs(bool showSaveAsDialog, bool cancel) : base(cancel) { ShowSaveAsDialog = showSaveAsDialog; }
-        public bool ShowSaveAsDialog { get; set; }
+        public SaveEventArgs(bool showSaveAsDialog, bool cancel) : base(cancel) { }
     }
 
     /// <summary>A smart tag type: what it recognizes (Expressions, Terms) and the actions it offers.</summary>
@@ -94,10 +89,9 @@ namespace Microsoft.Office.Tools.Word
         public string SmartTagType { get; }
         public string Caption { get; }
         public List<Regex> Expressions { get; } = new List<Regex>();
-        public List<string> Terms { get; } = new List<string>();
         public Action[] Actions { get; set; } = new Action[0];
 
-        /// <summary>Marks every match of the expressions and terms in the document's text as a Word smart tag.</summary>
+        /// <summary>Marks every match of the expressions in the document's text as a Word smart tag.</summary>
         internal void Recognize(WordInterop.Document doc)
         {
             string text = doc.Content.Text;
@@ -105,9 +99,6 @@ namespace Microsoft.Office.Tools.Word
             foreach (Regex expression in Expressions)
                 foreach (Match m in expression.Matches(text))
                     if (m.Length > 0) found.Add(m);
-            foreach (string term in Terms)
-                foreach (Match m in Regex.Matches(text, @"\b" + Regex.Escape(term) + @"\b"))
-                    found.Add(m);
             foreach (Match m in found)
             {
                 object start = m.Index, end = m.Index + m.Length, properties = null;
@@ -130,8 +121,6 @@ namespace Microsoft.Office.Tools.Word
             smartTag.Recognize(document.InnerObject);
         }
 
-        public int Count => items.Count;
-        public SmartTag this[int index] => items[index];
         public IEnumerator GetEnumerator() => items.GetEnumerator();
     }
 
@@ -154,6 +143,5 @@ namespace Microsoft.Office.Tools.Word
 
         /// <summary>The recognized text the action was chosen on.</summary>
         public WordInterop.Range Range { get; }
-        public string Text => Range.Text;
     }
 }

@@ -23,19 +23,15 @@ namespace Microsoft.Office.Interop.Word
 
         public SmartTags SmartTags => new SmartTags(this, null);
 
-        /// <summary>The template the document is based on (Normal.dotm unless made from another); set by template or path.</summary>
-        public object AttachedTemplate
-        {
-            get => attached ?? (TemplatePath != null ? attached = new Template(System.IO.Path.GetFullPath(TemplatePath)) : Application.NormalTemplate);
-            set { attached = value as Template ?? new Template(System.IO.Path.GetFullPath(value.ToString())); Saved = false; }
-        }
+        /// <summary>The template the document is based on (Normal.dotm unless made from another).</summary>
+        public object AttachedTemplate =>
+            attached ?? (TemplatePath != null ? attached = new Template(System.IO.Path.GetFullPath(TemplatePath)) : Application.NormalTemplate);
     }
 
     public partial class Template
     {
         internal Template(string fullName) { FullName = fullName; }
         public string FullName { get; }
-        public string Name => Wd.FileName(FullName);
         public string Path => System.IO.Path.GetDirectoryName(FullName);
         public bool Saved { get; set; } = true;
     }
