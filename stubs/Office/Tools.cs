@@ -16,12 +16,13 @@ using WordInterop = Microsoft.Office.Interop.Word;
 namespace Microsoft.Office.Tools
 {
     /// <summary>The document actions pane: a panel the host docks beside the document.</summary>
-    public class ActionsPane : UserControl, ISupportInitialize
+    public partial class ActionsPane : UserControl, ISupportInitialize
     {
         public ActionsPane(IHostItemProvider hostItemProvider, IRuntimeServiceProvider runtimeCallback,
             string primaryCookie, object container, string identifier)
         {
             Name = identifier;
+            Attach(hostItemProvider);
         }
 
         public void Clear() => Controls.Clear();
@@ -33,7 +34,7 @@ namespace Microsoft.Office.Tools
 namespace Microsoft.Office.Tools.Word
 {
     /// <summary>The document host item (VSTO 2005): the customization's view of the Word document.</summary>
-    public class Document : ISupportInitialize
+    public partial class Document : ISupportInitialize
     {
         public Document(IHostItemProvider hostItemProvider, IRuntimeServiceProvider runtimeCallback,
             string primaryCookie, object container, string identifier)

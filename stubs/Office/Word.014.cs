@@ -21,7 +21,7 @@ namespace Microsoft.Office.Interop.Word
 {
     public enum WdStyleType { wdStyleTypeParagraph = 1, wdStyleTypeCharacter = 2, wdStyleTypeTable = 3, wdStyleTypeList = 4 }
     public enum WdProtectionType { wdNoProtection = -1, wdAllowOnlyRevisions = 0, wdAllowOnlyComments = 1, wdAllowOnlyFormFields = 2, wdAllowOnlyReading = 3 }
-    public enum WdTaskPanes { wdTaskPaneFormatting = 0, wdTaskPaneRevealFormatting = 1, wdTaskPaneMailMerge = 2, wdTaskPaneDocumentProtection = 6, wdTaskPaneApplyStyles = 17 }
+    public enum WdTaskPanes { wdTaskPaneFormatting = 0, wdTaskPaneRevealFormatting = 1, wdTaskPaneMailMerge = 2, wdTaskPaneDocumentProtection = 6, wdTaskPaneDocumentActions = 7, wdTaskPaneApplyStyles = 17 }
     public enum WdListLevelAlignment { wdListLevelAlignLeft = 0, wdListLevelAlignCenter = 1, wdListLevelAlignRight = 2 }
     public enum WdListNumberStyle
     {

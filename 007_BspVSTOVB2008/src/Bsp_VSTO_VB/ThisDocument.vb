@@ -303,6 +303,42 @@ Partial Public NotInheritable Class ThisDocument
     '###############DOKUMENTEN EVENTS################
 
 #Region "Dokumenten Events"
+    Private Sub ThisDocument_Startup(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Startup
+        'Kundendaten aus XML laden
+        Try
+            kundenDaten = New KundenListe
+            kundenDaten.ReadXml(Me.AttachedTemplate.Path & "\KundenDaten.xml")
+
+            'Vorlage und neues Dokument zunächst auf gespeichert setzen
+            Me.ThisTemplate = Me.AttachedTemplate
+            Me.ThisTemplate.Saved = True
+            Me.Saved = True
+
+            'Symbolleiste mit den Schaltflächen für den Aufgabenbereich und das Umwandeln in ein normales Dokument
+            cb = Me.ThisApplication.CommandBars.Add("Bsp_VSTO_VB", Core.MsoBarPosition.msoBarTop, False, True)
+            cbBtnAufgabenbereich = cb.Controls.Add(Core.MsoControlType.msoControlButton, Temporary:=True)
+            cbBtnAufgabenbereich.Caption = "Aufgabenbereich"
+            cbBtnAufgabenbereich.Tag = "AufgabenbereichEinAus"
+            AddHandler cbBtnAufgabenbereich.Click, AddressOf AufgabenBereichEinAus
+            cbBtnInNormalesDokWandeln = cb.Controls.Add(Core.MsoControlType.msoControlButton, Temporary:=True)
+            cbBtnInNormalesDokWandeln.Caption = "In normales Dok umwandeln"
+            AddHandler cbBtnInNormalesDokWandeln.Click, AddressOf InNormalesDokWandeln
+            cb.Visible = True
+
+            'Aufgabenbereich einbinden und anzeigen
+            AufgabenBereichEinAus(cbBtnAufgabenbereich, False)
+
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        End Try
+
+        'Zwischenspeicher für die Textmarken belegen, falls das Dokument neu angelegt wird
+        InitializeDataCache()
+
+        Me.ThisApplication.NormalTemplate.Saved = True
+
+    End Sub
+
     Private Sub ThisDocument_Shutdown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shutdown
 
         Dim normT As Word.Template = Me.ThisApplication.NormalTemplate
@@ -571,6 +607,26 @@ Partial Public NotInheritable Class ThisDocument
             deselectedAusgeführt = False
         ElseIf selectedAusgeführt = False Then
             deselectedAusgeführt = True
+        End If
+
+    End Sub
+
+    Private Sub bkmSelect(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Word.SelectionEventArgs) Handles bkmAdresse.Selected, bkmAnrede.Selected, bkmBetreff.Selected, bkmEmpfänger.Selected, bkmLand.Selected, bkmOrt.Selected, bkmPLZ.Selected, bkmRegion.Selected
+
+        ' The selected bookmark is lengthened by one character at its end, so text typed at its
+        ' end stays inside; bkmDeselect shortens it again when it is left.
+        Me.selectedBkm = CType(sender, Microsoft.Office.Tools.Word.Bookmark).InnerObject
+        Me.selectedBkm.End = Me.selectedBkm.End + 1
+
+        ' If the deselect event ran first (or no bookmark was lengthened yet), the selected
+        ' bookmark is the one to shorten next time and both flags are reset; otherwise the select
+        ' is only recorded as having run first.
+        If deselectedAusgeführt = True Or Me.deselectedBkm Is Nothing Then
+            Me.deselectedBkm = Me.selectedBkm
+            selectedAusgeführt = False
+            deselectedAusgeführt = False
+        Else
+            selectedAusgeführt = True
         End If
 
     End Sub

@@ -5,6 +5,8 @@ Partial Friend NotInheritable Class Globals
 
     Private Shared _factory As Global.Microsoft.Office.Tools.Word.Factory
 
+    Private Shared _ThisDocument As ThisDocument
+
     Private Shared _ThisRibbonCollection As ThisRibbonCollection
 
     Private Sub New()

@@ -11,6 +11,26 @@ Partial Public NotInheritable Class ThisDocument
     'Enthält die Klasse der Kunden
     Dim kundenDaten As KundenListe
 
+    'Aufgabenbereich, seine Steuerelemente und der Word-Aufgabenbereich "Dokumentaktionen"
+    Private ap As Microsoft.Office.Tools.ActionsPane
+    Private apControls As apSteuerelemente
+    Friend tp As Word.TaskPane
+    Private ThisTemplate As Word.Template
+
+    'Inhalte der Steuerelemente, im Dokument zwischengespeichert
+    <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.CachedAttribute()> _
+    Public CachedEmpfänger As String
+    <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.CachedAttribute()> _
+    Public CachedAdresse As String
+    <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.CachedAttribute()> _
+    Public CachedPLZ As String
+    <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.CachedAttribute()> _
+    Public CachedOrt As String
+    <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.CachedAttribute()> _
+    Public CachedLand As String
+    <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.CachedAttribute()> _
+    Public CachedBetreff As String
+
     Private Sub ThisDocument_Startup(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Startup
         'Kundendaten aus XML laden
         Try
