@@ -438,7 +438,7 @@ namespace Microsoft.Office.Interop.Word
         public int Insert(int pos, string text, Range self = null, Fmt fmt = null)
         {
             text = Wd.Marks(text);
-            if (pos >= T.Length && T.Length > 0 && T[T.Length - 1] == '\r' && Type == WdStoryType.wdMainTextStory) pos = T.Length - 1;
+            if (pos >= T.Length && T.Length > 0 && T[T.Length - 1] == '\r') pos = T.Length - 1;   // every story ends with its paragraph mark
             pos = Math.Max(0, Math.Min(pos, T.Length));
             if (text.Length == 0) return pos;
             var basis = fmt ?? (pos > 0 && T[pos - 1] != '\r' && T[pos - 1] != '\a' ? F[pos - 1] : pos < F.Count ? F[pos] : new Fmt());
@@ -489,7 +489,7 @@ namespace Microsoft.Office.Interop.Word
         {
             a = Math.Max(0, a); b = Math.Min(b, T.Length);
             var keep = new bool[T.Length];
-            if (Type == WdStoryType.wdMainTextStory && T.Length > 0 && b == T.Length) keep[T.Length - 1] = true;
+            if (T.Length > 0 && b == T.Length && T[T.Length - 1] == '\r') keep[T.Length - 1] = true;
             foreach (var t in TableList)
             {
                 if (a <= t.range.start && b >= t.range.end) continue;   // the whole table goes
