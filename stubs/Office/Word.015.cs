@@ -580,6 +580,14 @@ namespace Microsoft.Office.Interop.Word
         public override void Opened(Document doc, WordprocessingDocument package)
         {
             open.Clear();
+            var tables = doc.Main.TableList.OrderBy(t => t.range.start).ToList();
+            var read = package.MainDocumentPart.Document.Body.Elements<W.Table>().ToList();
+            for (int i = 0; i < Math.Min(tables.Count, read.Count); i++)
+            {
+                var b = read[i].GetFirstChild<W.TableProperties>()?.TableBorders;
+                if (b?.TopBorder != null) tables[i].Props["Outside"] = Line(b.TopBorder.Val?.Value);
+                if (b?.InsideHorizontalBorder != null) tables[i].Props["Inside"] = Line(b.InsideHorizontalBorder.Val?.Value);
+            }
             var settingsPart = package.MainDocumentPart.DocumentSettingsPart;
             var settings = settingsPart?.Settings;
             var prot = settings?.GetFirstChild<W.DocumentProtection>();
@@ -614,6 +622,12 @@ namespace Microsoft.Office.Interop.Word
             doc.MailMerge.ViewMailMergeFieldCodes = mm.ViewMergedData == null;
             doc.MailMerge.Show();
             doc.Saved = true;
+        }
+
+        static WdLineStyle Line(W.BorderValues? v)
+        {
+            return v == null || v == W.BorderValues.None || v == W.BorderValues.Nil ? WdLineStyle.wdLineStyleNone
+                 : v == W.BorderValues.Double ? WdLineStyle.wdLineStyleDouble : v == W.BorderValues.Dotted ? WdLineStyle.wdLineStyleDot : WdLineStyle.wdLineStyleSingle;
         }
 
         public override void Describe(Document doc, List<string> lines)
