@@ -686,7 +686,7 @@ namespace Microsoft.Office.Interop.Word
         internal float Width, Height; internal MsoTriState Lock = MsoTriState.msoFalse;
         internal static Picture Load(string file, object link, object save)
         {
-            string local = Path.DirectorySeparatorChar == '/' ? file.Replace('\\', '/') : file;
+            string local = Wd.Local(file);
             if (!System.IO.File.Exists(local)) throw Wd.Error("Die Datei wurde nicht gefunden. (" + file + ")", unchecked((int)0x800A1436));
             var p = new Picture { File = file, Linked = Wd.Given(link) && Wd.True(link) };
             if (!p.Linked || (Wd.Given(save) && Wd.True(save))) p.Data = System.IO.File.ReadAllBytes(local);
