@@ -358,7 +358,7 @@ namespace Microsoft.VisualStudio.Tools.Applications.Runtime
         /// <summary>Before the document is written: the members' values (as text) become its cache.</summary>
         void Collect()
         {
-            if (HostItem == null || doc.CustomizationRemoved) return;
+            if (HostItem == null || doc.CustomizationRemoved || !Members(HostItem).Any()) return;
             doc.CachedData = new Dictionary<string, string>();
             foreach (var f in Members(HostItem))
             {

@@ -20,11 +20,11 @@ namespace WordHost
         {
             if (args.Length < 1)
             {
-                Console.Error.WriteLine("usage: WordHost.exe <customization-or-add-in dll> [document]");
+                Console.Error.WriteLine("usage: WordHost.exe <customization-or-add-in dll> [document] [entry class]");
                 return 2;
             }
             Application.EnableVisualStyles();
-            var host = new Host(args[0], args.Length > 1 ? args[1] : null);
+            var host = new Host(args[0], args.Length > 1 ? args[1] : null, args.Length > 2 ? args[2] : null);
             host.Start();
             Application.Run(host.Window);
             return 0;
@@ -32,16 +32,21 @@ namespace WordHost
     }
 
     /// <summary>Word with the document open and the customization loaded; also the runtime's services.</summary>
-    public class Host : IRuntimeServiceProvider, IHostItemProvider
+    public partial class Host : IRuntimeServiceProvider, IHostItemProvider
     {
         private readonly string assemblyPath;
 
-        public Host(string assemblyPath, string document)
+        private readonly string entryClass;
+
+        /// <summary>A template (.dotx, .dotm, .dot) is opened as Word does on a double click: a new document based on it.</summary>
+        public Host(string assemblyPath, string document, string entryClass = null)
         {
             this.assemblyPath = Path.GetFullPath(assemblyPath);
+            this.entryClass = entryClass;
             Word = new Word.Application();
             object file = document == null ? null : Path.GetFullPath(document), m = Type.Missing;
             Document = file == null ? Word.Documents.Add(ref m, ref m, ref m, ref m)
+                : Path.GetExtension(document).ToLowerInvariant().StartsWith(".dot") ? Word.Documents.Add(ref file, ref m, ref m, ref m)
                 : Word.Documents.Open(ref file, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m, ref m);
             Word.Visible = true;
         }
@@ -56,7 +61,7 @@ namespace WordHost
         public void Start()
         {
             Type entry = Assembly.LoadFrom(assemblyPath).GetTypes()
-                .First(t => t.IsDefined(typeof(StartupObjectAttribute), false));
+                .First(t => t.IsDefined(typeof(StartupObjectAttribute), false) && (entryClass == null || t.FullName == entryClass));
             try
             {
                 if (typeof(IStartup).IsAssignableFrom(entry))
@@ -67,6 +72,7 @@ namespace WordHost
                     startup.FinishInitialization();
                     startup.InitializeDataBindings();
                 }
+                else if (typeof(Tools.DocumentBase).IsAssignableFrom(entry)) StartDocumentBase(entry);
             }
             catch (Exception ex)
             {
@@ -92,6 +98,7 @@ namespace WordHost
             Window.Controls.Add(bar);
             Window.Controls.SetChildIndex(side, 0);
             ListSmartTags();
+            ShowOfficeUi();
         }
 
         readonly ListBox tags = new ListBox { Name = "smartTags", Dock = DockStyle.Fill, IntegralHeight = false };
@@ -137,6 +144,7 @@ namespace WordHost
         public void Save()
         {
             if (Customization is Tools.Document doc && !doc.RaiseBeforeSave(false)) return;
+            if (Customization is Tools.DocumentBase item && !item.RaiseBeforeSave(false)) return;
             Document.Save();
         }
 
@@ -147,10 +155,11 @@ namespace WordHost
             if (shutDown) return;
             shutDown = true;
             (Customization as Tools.Document)?.OnShutdown();
+            (Customization as Tools.DocumentBase)?.Stop();
         }
 
         object IServiceProvider.GetService(Type serviceType) =>
-            serviceType == typeof(IHostItemProvider) ? this : null;
+            serviceType == typeof(IHostItemProvider) ? this : serviceType == typeof(ICachedDataProvider) ? Cache : (object)null;
 
         bool IHostItemProvider.GetHostObject(string primaryType, string primaryCookie, out object hostObject)
         {
