@@ -465,6 +465,7 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>PAGE and NUMPAGES as the document shows them, INCLUDETEXT the text of its file; others stay.</summary>
         internal bool UpdateResult()
         {
+            if (InText) return UpdateInText();
             string result;
             bool ok = true;
             var words = Regex.Match(code ?? "", "^\\s*(\\S+)\\s*(\"(?<q>[^\"]*)\"|(?<q>\\S+))?");
@@ -603,7 +604,7 @@ namespace Microsoft.Office.Interop.Word
 
         public override void Describe(Document doc, List<string> lines)
         {
-            foreach (var f in doc.FieldList.Where(x => x.range.story == doc.Main && x.Type != WdFieldType.wdFieldPage && x.Type != WdFieldType.wdFieldNumPages))
+            foreach (var f in doc.FieldList.Where(x => x.range.story == doc.Main && !x.InText && x.Type != WdFieldType.wdFieldPage && x.Type != WdFieldType.wdFieldNumPages))
                 lines.Add("[Feld { " + f.code + " }: " + f.range.Text.Replace("\r", " / ") + "]");
             foreach (var s in doc.HeaderShapeList.Where(x => x.frame != null))
                 lines.Add("[Textfeld in " + (s.Anchor.story.Type == WdStoryType.wdPrimaryFooterStory || s.Anchor.story.Type == WdStoryType.wdEvenPagesFooterStory

@@ -39,7 +39,8 @@ namespace Microsoft.Office.Interop.Word
     public enum WdOrientation { wdOrientPortrait = 0, wdOrientLandscape = 1 }
     public enum WdFieldType
     {
-        wdFieldEmpty = -1, wdFieldIndex = 8, wdFieldNumPages = 26, wdFieldPage = 33, wdFieldMergeField = 59,
+        wdFieldEmpty = -1, wdFieldSet = 6, wdFieldIf = 7, wdFieldAsk = 38, wdFieldFillIn = 39, wdFieldNext = 41, wdFieldMergeRec = 44,
+        wdFieldMergeSeq = 75, wdFieldDatabase = 78, wdFieldIndex = 8, wdFieldNumPages = 26, wdFieldPage = 33, wdFieldMergeField = 59,
         wdFieldFormTextInput = 70, wdFieldFormCheckBox = 71, wdFieldFormDropDown = 83
     }
     public enum WdWrapType { wdWrapSquare = 0, wdWrapTight = 1, wdWrapThrough = 2, wdWrapNone = 3, wdWrapFront = 3, wdWrapTopBottom = 4, wdWrapBehind = 5, wdWrapInline = 7 }
@@ -625,6 +626,8 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>A field in place of Range; its result is worked out now (PAGE: the page number there).</summary>
         public Field Add(Range Range, [Optional] ref object Type, [Optional] ref object Text, [Optional] ref object PreserveFormatting)
         {
+            var inText = AddInText(Range, Type, Text);
+            if (inText != null) return inText;
             var type = Wd.Arg(Type, WdFieldType.wdFieldEmpty);
             string code = (type == WdFieldType.wdFieldPage ? "PAGE" : type == WdFieldType.wdFieldNumPages ? "NUMPAGES" : Field.CodeName(type)) + (Wd.Given(Text) ? " " + Text : "");
             if (type == WdFieldType.wdFieldEmpty) type = Field.TypeOf(code);
@@ -643,8 +646,9 @@ namespace Microsoft.Office.Interop.Word
         readonly Document doc;
         internal Range range;
         internal string code;
-        internal Field(Document doc, WdFieldType type, string code) { this.doc = doc; Type = type; this.code = code; }
-        public WdFieldType Type { get; }
+        internal Field(Document doc, WdFieldType type, string code) { this.doc = doc; this.type = type; this.code = code; }
+        readonly WdFieldType type;
+        public WdFieldType Type => InText ? TextType() : type;
         public Range Result => new Range(range.story, range.start, range.end);
 
         /// <summary>The field's result at pos of story (a header shows the page of the first section using it).</summary>

@@ -1478,7 +1478,7 @@ namespace Microsoft.Office.Interop.Word
                     foreach (char k in now) sb.Append(k == '_' ? "_{" : k == '^' ? "^{" : k.ToString());
                     open = now;
                 }
-                if (i < b) { char ch = st.T[i]; sb.Append(ch == '\a' ? "" : ch == '\v' ? " | " : ch.ToString()); }
+                if (i < b && !FieldCodeAt(st, i)) { char ch = st.T[i]; sb.Append(ch == '\a' ? "" : ch == '\v' ? " | " : ch.ToString()); }
             }
             return sb.ToString();
         }
