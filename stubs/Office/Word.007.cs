@@ -1,6 +1,6 @@
 // Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 007_BspVSTOVB2008
 // calls: content controls (read from w:sdt and written back, each on a live range), the XML schemas attached
-// to a document (settings w:attachedSchema), the document's VSTO data cache (a custom XML part), Word's
+// to a document (settings w:attachedSchema), the template a document is based on (w:attachedTemplate), the document's VSTO data cache (a custom XML part), Word's
 // command bars with ExecuteMso "ViewDocumentActionsPane", the Document Actions task pane holding a
 // customization's actions pane, the window's view type and the WindowSelectionChange event.
 using System;
@@ -154,6 +154,9 @@ namespace Microsoft.Office.Interop.Word
             }
             doc.ContentControlList.RemoveAll(cc => cc.Range == null);
             var settings = package.MainDocumentPart?.DocumentSettingsPart?.Settings;
+            var template = settings?.GetFirstChild<W.AttachedTemplate>()?.Id?.Value;
+            var link = template == null ? null : package.MainDocumentPart.DocumentSettingsPart.ExternalRelationships.FirstOrDefault(r => r.Id == template);
+            if (link != null && link.Uri.IsAbsoluteUri && link.Uri.IsFile) doc.TemplatePath = link.Uri.LocalPath;
             foreach (var s in settings?.Elements<W.AttachedSchema>() ?? Enumerable.Empty<W.AttachedSchema>())
                 doc.SchemaList.Add(new XMLSchemaReference(doc, s.Val?.Value ?? ""));
             foreach (var part in package.MainDocumentPart?.CustomXmlParts ?? Enumerable.Empty<CustomXmlPart>())
@@ -186,6 +189,13 @@ namespace Microsoft.Office.Interop.Word
             var settings = main.DocumentSettingsPart?.Settings;
             foreach (var s in settings?.Elements<W.AttachedSchema>().ToList() ?? new List<W.AttachedSchema>())
                 if (!doc.SchemaList.Any(x => x.NamespaceURI == s.Val?.Value)) s.Remove();
+            // the template the document is based on
+            if (settings != null && doc.TemplatePath != null && settings.GetFirstChild<W.AttachedTemplate>() == null)
+            {
+                var rel = main.DocumentSettingsPart.AddExternalRelationship(
+                    "http://schemas.openxmlformats.org/officeDocument/2006/relationships/attachedTemplate", new Uri(Path.GetFullPath(doc.TemplatePath)));
+                settings.PrependChild(new W.AttachedTemplate { Id = rel.Id });
+            }
             settings?.Save();
             // the data cache
             doc.OnWriting();
