@@ -32,7 +32,7 @@ namespace WordHost
 
         readonly FlowLayoutPanel officeBar = new FlowLayoutPanel { Name = "officeBar", Dock = DockStyle.Top, AutoSize = true };
         readonly FlowLayoutPanel toolbars = new FlowLayoutPanel { Name = "toolbars", AutoSize = true };
-        readonly Panel documentActions = new Panel { Name = "documentActions", Dock = DockStyle.Right, Width = 400, Visible = false };
+        readonly Panel documentActions = new Panel { Name = "documentActions", Dock = DockStyle.Right, Width = 400, Visible = false, AutoScroll = true };
         readonly ListBox bookmarks = new ListBox { Name = "bookmarks", Dock = DockStyle.Fill, IntegralHeight = false };
         readonly TextBox typing = new TextBox { Name = "typing", Dock = DockStyle.Bottom };
         readonly List<Action> syncs = new List<Action>();
