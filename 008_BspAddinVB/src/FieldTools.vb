@@ -37,9 +37,10 @@ Public Class FieldTools
         Dim blnIstFeldCode As Boolean = False
         Dim i As Long
         Dim strText As String = ""
-        Dim rngZielBereichStart As Range
-        ' Keeps the original start, because rngZielBereich is collapsed and moved below.
-        rngZielBereichStart = rngZielBereich.Duplicate
+        Dim lngZielBereichStart As Integer
+        ' Keeps the original start, because rngZielBereich is collapsed and moved below. A number: a range
+        ' there would move along with the text inserted at it.
+        lngZielBereichStart = rngZielBereich.Start
 
         Dim strZeichen As String
         ' Makes the range text count field codes rather than field results.
@@ -71,7 +72,7 @@ Public Class FieldTools
                         'Nun kümmern wir uns um den Feldcode.
                         'Damit sich rngZielBereich nach der Textänderung auch weiterhin auf den
                         'Einfügebereich bezieht, wird er auf den Cursorpunkt zurückgesetzt:
-                        rngZielBereich.Collapse(WdCollapseDirection.wdCollapseStart)
+                        rngZielBereich.Collapse(WdCollapseDirection.wdCollapseEnd)
                         'An dieser Stelle wird nun ein Feld eingefügt
                         rngZielBereich.Fields.Add(rngZielBereich, WdFieldType.wdFieldEmpty, "", False)
                         'Cursor hinter das Feldzeichen setzen und das Feldzeichen selbst wieder löschen:
@@ -94,7 +95,7 @@ Public Class FieldTools
                         strText = ""
                         'Damit sich rngZielBereich nach der Textänderung auch weiterhin auf den
                         'Einfügebereich bezieht, wird er auf den Cursorpunkt zurückgesetzt:
-                        rngZielBereich.Collapse(WdCollapseDirection.wdCollapseStart)
+                        rngZielBereich.Collapse(WdCollapseDirection.wdCollapseEnd)
 
                         ' Steps one character past the collapsed point so the following text lands
                         ' after the field.
@@ -110,7 +111,7 @@ Public Class FieldTools
         rngZielBereich.InsertAfter(strText)
 
         ' Widens the result back to the original start so it spans everything inserted.
-        rngZielBereich.Start = rngZielBereichStart.Start
+        rngZielBereich.Start = lngZielBereichStart
 
         Return rngZielBereich
 

@@ -14,7 +14,9 @@ using System.Linq;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Text.RegularExpressions;
+using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Packaging;
+using W = DocumentFormat.OpenXml.Wordprocessing;
 using WinForms = System.Windows.Forms;
 
 namespace Microsoft.Office.Interop.Word
@@ -112,6 +114,9 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
+        /// <summary>The result of a field kept in the text: between separator and end mark.</summary>
+        Range TextResult() { var m = Marks(); return new Range(range.story, m[1] >= 0 ? m[1] + 1 : m[2], m[2]); }
+
         /// <summary>Removes the field with its code and result.</summary>
         public void Delete()
         {
@@ -141,6 +146,7 @@ namespace Microsoft.Office.Interop.Word
             var st = range.story;
             int at;
             if (m[1] >= 0) { st.Remove(m[1] + 1, m[2]); at = m[1] + 1; }
+            else if (result == "" && table == null) return ok;   // no result: no separator either
             else { st.Insert(m[2], Separator.ToString()); at = m[2] + 1; }
             if (table == null) st.Insert(at, result);
             else
@@ -179,7 +185,12 @@ namespace Microsoft.Office.Interop.Word
                 char ch = st.T[i];
                 if (ch == Begin) { depth++; sb.Append('{'); }
                 else if (ch == End) { depth--; sb.Append('}'); }
-                else if (ch == Separator) { int d = 1; while (++i < b && d > 0) { if (st.T[i] == Begin) d++; else if (st.T[i] == End) d--; } i--; }
+                else if (ch == Separator)
+                {
+                    int j = i + 1, d = 0;   // the result is left out: on to the field's end mark
+                    for (; j < b; j++) { if (st.T[j] == Begin) d++; else if (st.T[j] == End && d-- == 0) break; }
+                    i = j - 1;
+                }
                 else sb.Append(ch);
             }
             return sb.ToString();
@@ -348,6 +359,43 @@ namespace Microsoft.Office.Interop.Word
             };
         }
 
+        /// <summary>The field marks written as Word writes them: w:fldChar begin, separate, end; the code as w:instrText.</summary>
+        public override void Saving(Document doc, WordprocessingDocument package)
+        {
+            var body = package.MainDocumentPart?.Document?.Body;
+            if (body == null) return;
+            var open = new Stack<bool>();   // per open field: still in its code
+            foreach (var run in body.Descendants<W.Run>().ToList())
+            {
+                var text = run.GetFirstChild<W.Text>();
+                if (text == null || (text.Text.IndexOfAny(new[] { Field.Begin, Field.Separator, Field.End }) < 0 && !(open.Count > 0 && open.Peek()))) continue;
+                var parts = new List<W.Run>();
+                var sb = new StringBuilder();
+                Action flush = () =>
+                {
+                    if (sb.Length == 0) return;
+                    var r = new W.Run();
+                    if (run.RunProperties != null) r.Append(run.RunProperties.CloneNode(true));
+                    r.Append(open.Count > 0 && open.Peek() ? (OpenXmlElement)new W.FieldCode(sb.ToString()) { Space = SpaceProcessingModeValues.Preserve }
+                                                 : new W.Text(sb.ToString()) { Space = SpaceProcessingModeValues.Preserve });
+                    parts.Add(r); sb.Clear();
+                };
+                foreach (char ch in text.Text)
+                {
+                    var kind = ch == Field.Begin ? W.FieldCharValues.Begin : ch == Field.Separator ? W.FieldCharValues.Separate : ch == Field.End ? W.FieldCharValues.End : (W.FieldCharValues?)null;
+                    if (kind == null) { sb.Append(ch); continue; }
+                    flush();
+                    parts.Add(new W.Run(new W.FieldChar { FieldCharType = kind.Value }));
+                    if (ch == Field.Begin) open.Push(true);
+                    else if (ch == Field.Separator && open.Count > 0) { open.Pop(); open.Push(false); }
+                    else if (open.Count > 0) open.Pop();
+                }
+                flush();
+                foreach (var r in parts) run.InsertBeforeSelf(r);
+                run.Remove();
+            }
+        }
+
         /// <summary>The fields kept in the main text, with their codes (nested ones as { }).</summary>
         public override void Describe(Document doc, List<string> lines)
         {
@@ -355,7 +403,7 @@ namespace Microsoft.Office.Interop.Word
             {
                 if (doc.FieldList.Any(o => o != f && o.InText && o.range.story == f.range.story && o.range.start < f.range.start && o.range.end >= f.range.end)) continue;
                 string all = Field.Readable(f.range.story, f.range.start, f.range.end);
-                lines.Add("[Feld " + all + ": " + f.Result.Text.Replace("\r\a", " ").Replace("\r", " / ").Trim(Field.Begin, Field.Separator, Field.End, ' ') + "]");
+                lines.Add("[Feld " + all + ": " + f.Result.Text.Replace("\r\a", " ").Replace("\r", " / ").Trim() + "]");
             }
         }
     }

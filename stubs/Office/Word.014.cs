@@ -649,7 +649,7 @@ namespace Microsoft.Office.Interop.Word
         internal Field(Document doc, WdFieldType type, string code) { this.doc = doc; this.type = type; this.code = code; }
         readonly WdFieldType type;
         public WdFieldType Type => InText ? TextType() : type;
-        public Range Result => new Range(range.story, range.start, range.end);
+        public Range Result => InText ? TextResult() : new Range(range.story, range.start, range.end);
 
         /// <summary>The field's result at pos of story (a header shows the page of the first section using it).</summary>
         internal string Evaluate(Story story, int pos, Section shownIn = null)

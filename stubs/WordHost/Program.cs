@@ -99,6 +99,7 @@ namespace WordHost
             Window.Controls.SetChildIndex(side, 0);
             ListSmartTags();
             ShowOfficeUi();
+            ShowAddIn();
         }
 
         readonly ListBox tags = new ListBox { Name = "smartTags", Dock = DockStyle.Fill, IntegralHeight = false };
@@ -156,6 +157,7 @@ namespace WordHost
             shutDown = true;
             (Customization as Tools.Document)?.OnShutdown();
             (Customization as Tools.DocumentBase)?.Stop();
+            (Customization as Microsoft.Office.Tools.AddIn)?.Stop();
         }
 
         object IServiceProvider.GetService(Type serviceType) =>
