@@ -31,10 +31,6 @@ namespace Microsoft.Office.Interop.Excel
             foreach (var book in Workbooks.List.ToArray()) book.Close(false);
         }
 
-        // Excel's paths are Windows paths; under Mono the backslashes are folder separators too.
-        internal static string LocalPath(string path) =>
-            Path.DirectorySeparatorChar == '/' ? path.Replace('\\', '/') : path;
-
         internal static bool Given(object arg) => arg != null && !(arg is Missing);
     }
 
@@ -84,7 +80,7 @@ namespace Microsoft.Office.Interop.Excel
             if (Application.Given(SaveChanges) && Convert.ToBoolean(SaveChanges))
             {
                 if (Application.Given(Filename)) FullName = Filename.ToString();
-                X.SaveAs(Application.LocalPath(FullName));
+                X.SaveAs(Word.Wd.Local(FullName));   // a Windows path, found as Word finds it
             }
             app.Workbooks.List.Remove(this);
         }

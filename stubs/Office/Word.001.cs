@@ -110,8 +110,7 @@ namespace Microsoft.Office.Interop.Word
         internal string SourceFullName;
         internal bool Linked;
         internal byte[] Data;       // the embedded file's content
-        // Word's paths are Windows paths; under Mono the backslashes are folder separators too.
-        internal string LocalPath => Path.DirectorySeparatorChar == '/' ? SourceFullName.Replace('\\', '/') : SourceFullName;
+        internal string LocalPath => Wd.Local(SourceFullName);
         internal object server;
         public string ClassType { get; internal set; }
 
