@@ -99,6 +99,24 @@ namespace Enterprise.Tests
     }
 
     [Fact]
+    public void Listing12_9WithTwoDataRowsReportsTheMissingThirdSeries()
+    {
+      // The chart's sample data is cleared, so a table of two regions gives two series only.
+      string dir = Path.Combine(Path.GetTempPath(), "Kap12Tests");
+      Directory.CreateDirectory(Path.Combine(dir, "C:/Test/Kap12"));
+      string copy = Path.Combine(dir, "C:/Test/Kap12/Bsp12_03.docm");
+      File.Copy("C:/Test/Kap12/Bsp12_03.docm", copy, true);
+      using (var package = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Open(copy, true))
+        package.MainDocumentPart.Document.Body.Descendants<DocumentFormat.OpenXml.Wordprocessing.TableRow>().Last().Remove();
+      Environment.CurrentDirectory = dir;
+      Word.Application word = Click("Listing12_9_Click", out var mb);
+      Assert.StartsWith("Fehlermeldung: ", Assert.Single(mb.Texts));
+      var chart = (Graph.Chart)word.ActiveDocument.InlineShapes[1].OLEFormat.Object;
+      Assert.Equal("Süd", ((Graph.Series)chart.SeriesCollection(2)).Name);
+      Quit(word);
+    }
+
+    [Fact]
     public void Listing12_11AnchorsThirtyEffectsAndFortyPresetShapesInTheirParagraphs()
     {
       Word.Application word = Click("Listing12_11_Click", out var mb);
