@@ -200,6 +200,7 @@ namespace Microsoft.Office.Interop.Word
             foreach (InlineShape s in doc.InlineShapes)
             {
                 var ole = s.OLEFormat;
+                if (ole == null) continue;
                 if (ole == null) continue;   // a picture
                 lines.Add($"[Objekt {++n} in Absatz {Para(s.range)}: {ole.ClassType}" +
                     (ole.SourceFullName == null ? "" : (ole.Linked ? ", verknüpft mit " : ", aus ") + ole.SourceFullName) + "]");
@@ -207,7 +208,7 @@ namespace Microsoft.Office.Interop.Word
                 lines.AddRange(data.Split(new[] { '\r' }, StringSplitOptions.RemoveEmptyEntries).Select(l => "    " + l));
             }
             n = 0;
-            foreach (var s in doc.ShapeList)
+            foreach (var s in doc.ShapeList.Where(x => x.TextEffect != null))
             {
                 var t = s.TextEffect;
                 if (t == null) continue;   // a picture
