@@ -143,7 +143,7 @@ namespace Microsoft.Office.Interop.Graph
         public Border Border { get; } = new Border();
 
         internal string Describe() =>
-            $"[{MarkerStyle}, {MarkerSize} pt, Linie {Rgb(Convert.ToInt32(Border.Color))}, " +
+            $"[{MarkerStyle.ToString().Substring(13)} {MarkerSize} pt, Linie {Rgb(Convert.ToInt32(Border.Color))}, " +
             $"Punkt {Rgb(MarkerForegroundColor)}/{Rgb(MarkerBackgroundColor)}]";
 
         // Office colours hold red in the low byte, then green, then blue.
