@@ -243,7 +243,7 @@ namespace Microsoft.Office.Interop.Word
             string a = w[1], op = w[2], b = w[3];
             int then = 4;
             var glued = Regex.Match(op, "^(<>|<=|>=|=|<|>)(.+)$");
-            if (glued.Success) { op = glued.Groups[1].Value; b = glued.Groups[2].Value.Trim('\''); then = 3; }
+            if (glued.Success && !Regex.IsMatch(op, "^(<>|<=|>=)$")) { op = glued.Groups[1].Value; b = glued.Groups[2].Value.Trim('\''); then = 3; }
             int cmp;
             bool numbers = double.TryParse(a, NumberStyles.Float, CultureInfo.GetCultureInfo("de-DE"), out double x) & double.TryParse(b, NumberStyles.Float, CultureInfo.GetCultureInfo("de-DE"), out double y);
             if (numbers) cmp = x.CompareTo(y);
