@@ -69,7 +69,8 @@ namespace WordHost
                 int n = 0;
                 foreach (Word.Paragraph p in Document.Paragraphs)
                 {
-                    string t = new string(p.Range.Text.Where(c => c >= ' ').Take(30).ToArray());
+                    var r = p.Range;
+                    string t = new string(r.Text.Where((c, i) => c >= ' ' && !Microsoft.Office.Interop.Word.WordWindow.FieldCodeAt(r.Story, r.Start + i)).Take(30).ToArray());
                     paragraphs.Items.Add(++n + ": " + t);
                 }
             };
