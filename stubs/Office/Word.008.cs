@@ -399,6 +399,7 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>The fields kept in the main text, with their codes (nested ones as { }).</summary>
         public override void Describe(Document doc, List<string> lines)
         {
+            WordWindow.Forget();
             foreach (var f in doc.FieldList.Where(x => x.InText && x.range.story == doc.Main).OrderBy(x => x.range.start).ToList())
             {
                 if (doc.FieldList.Any(o => o != f && o.InText && o.range.story == f.range.story && o.range.start < f.range.start && o.range.end >= f.range.end)) continue;
@@ -410,13 +411,14 @@ namespace Microsoft.Office.Interop.Word
 
     internal partial class WordWindow
     {
-        /// <summary>Field marks and codes are not shown (Word shows the results).</summary>
+        /// <summary>Field marks and codes are not shown (Word shows the results). The window asks for the characters in
+        /// order: the state of the open fields is carried on from the last call (reset after each listing).</summary>
         internal static bool FieldCodeAt(Story st, int i)
         {
-            var open = new Stack<bool>();   // per open field: still in its code
-            for (int k = 0; k < i; k++)
+            if (st != seen || i < seenAt || st.Length != seenLength) { seen = st; seenAt = 0; seenLength = st.Length; open.Clear(); }
+            for (; seenAt < i; seenAt++)
             {
-                char c = st.T[k];
+                char c = st.T[seenAt];
                 if (c == Field.Begin) open.Push(true);
                 else if (c == Field.Separator && open.Count > 0) { open.Pop(); open.Push(false); }
                 else if (c == Field.End && open.Count > 0) open.Pop();
@@ -424,6 +426,11 @@ namespace Microsoft.Office.Interop.Word
             char ch = st.T[i];
             return ch == Field.Begin || ch == Field.Separator || ch == Field.End || open.Contains(true);
         }
+
+        static Story seen;
+        static int seenAt, seenLength;
+        static readonly Stack<bool> open = new Stack<bool>();   // per open field: still in its code
+        internal static void Forget() { seen = null; }
     }
 
     // ------------------------------------------------------------------ the mail-merge insert dialogs
