@@ -214,7 +214,8 @@ namespace Kap07_CS
 
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
 		{
-			frm.Hide();
+			// Setting DialogResult hides the dialog and ends ShowDialog; Hide alone leaves Mono's modal loop running.
+			frm.DialogResult = DialogResult.OK;
 		}
 		#endregion
 

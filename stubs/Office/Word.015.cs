@@ -529,7 +529,7 @@ namespace Microsoft.Office.Interop.Word
     // ------------------------------------------------------------------ reading and the window
 
     /// <summary>Reads legacy form fields, merge fields, protection and the mail-merge settings of an opened document, and
-    /// lists them, the tables' formatting and INDEX fields in the Word window.</summary>
+    /// lists them, the tables' formatting and the bookmarks in the Word window.</summary>
     sealed class FormsMergeReader : WordExtension
     {
         sealed class Open { internal int start, sep = -1; internal W.FormFieldData ff; internal string code = ""; }
@@ -630,36 +630,49 @@ namespace Microsoft.Office.Interop.Word
                  : v == W.BorderValues.Double ? WdLineStyle.wdLineStyleDouble : v == W.BorderValues.Dotted ? WdLineStyle.wdLineStyleDot : WdLineStyle.wdLineStyleSingle;
         }
 
+        static readonly Dictionary<string, string> german = new Dictionary<string, string>
+        {
+            { "LeftIndent", "Einzug" }, { "AllowBreak", "Seitenwechsel in der Zeile" }, { "Heading", "Überschrift" }, { "RowAlignment", "Ausrichtung" },
+            { "Shading", "Schattierung" }, { "VAlign", "vertikal" }, { "LeftPadding", "Abstand links" }, { "RightPadding", "Abstand rechts" },
+            { "FitText", "Text einpassen" }, { "WordWrap", "Zeilenumbruch" }
+        };
+        static string V(object v)
+        {
+            if (v is Enum) return System.Text.RegularExpressions.Regex.Replace(v.ToString(), "^wd(LineStyle|Color|CellAlignVertical|AlignRow|FieldForm)?", "");
+            if (v is bool b) return b ? "ja" : "nein";
+            if (v is int i && (i == -1 || i == 0)) return i == -1 ? "ja" : "nein";
+            return v is float f ? Math.Round(f, 2) + " pt" : v?.ToString();
+        }
+        static string Props(Dictionary<string, object> p) { return string.Join(", ", p.Select(kv => (german.TryGetValue(kv.Key, out var g) ? g : kv.Key) + " " + V(kv.Value))); }
+
         public override void Describe(Document doc, List<string> lines)
         {
             int n = 0;
             foreach (var t in doc.Main.TableList.OrderBy(x => x.range.start).ToList())
             {
-                n++;
-                var parts = new List<string>();
                 var b = t.Borders;
-                parts.Add($"Rahmen außen {b.OutsideLineStyle}, innen {b.InsideLineStyle}");
-                if (t.Props.ContainsKey("LeftPadding") || t.Props.ContainsKey("RightPadding")) parts.Add($"Zellenabstand links {t.LeftPadding} pt, rechts {t.RightPadding} pt");
+                lines.Add($"[Tabelle {++n}: Rahmen außen {V(b.OutsideLineStyle)}, innen {V(b.InsideLineStyle)}" +
+                          (t.Props.ContainsKey("LeftPadding") || t.Props.ContainsKey("RightPadding") ? $", Zellenabstand links {V(t.LeftPadding)}, rechts {V(t.RightPadding)}" : "") + "]");
                 int r = 0;
                 foreach (Row row in t.Rows)
                 {
-                    r++;
                     var p = Marks.Of(row.range).P;
-                    if (p.Count > 0) parts.Add($"Zeile {r}: " + string.Join(", ", p.Select(kv => kv.Key + " " + kv.Value)));
+                    if (p.Count > 0) lines.Add($"    Zeile {++r}: " + Props(p)); else r++;
                 }
                 foreach (var c in t.AllCells())
                 {
                     var p = Marks.Of(c.range).P;
-                    if (p.Count > 0) parts.Add($"Zelle ({c.RowIndex},{c.ColumnIndex}): " + string.Join(", ", p.Select(kv => kv.Key + " " + kv.Value)));
+                    if (p.Count > 0) lines.Add($"    Zelle ({c.RowIndex},{c.ColumnIndex}): " + Props(p));
                 }
-                lines.Add($"[Tabelle {n}: " + string.Join("; ", parts) + "]");
             }
+            foreach (Bookmark m in doc.Bookmarks)
+                if (!doc.FormFieldList.Any(f => f.Name == m.Name)) lines.Add($"[Textmarke \"{m.Name}\": {m.Range.Text.Replace("\r", " / ")}]");
             foreach (var f in doc.FormFieldList.Where(x => x.range.end > x.range.start))
-                lines.Add($"[Formularfeld \"{f.Name}\" ({f.Type}): {f.Result}]");
+                lines.Add($"[Formularfeld \"{f.Name}\" ({V(f.Type)}): {f.Result}]");
             var mm = doc.MailMerge;
             if (mm.MainDocumentType != WdMailMergeMainDocType.wdNotAMergeDocument)
-                lines.Add($"[Seriendruck: {mm.MainDocumentType}, Datenquelle {Wd.FileName(mm.DataSource.Name)}, Felder {string.Join(", ", mm.DataSource.names)}, " +
-                          $"Datensatz {(int)mm.DataSource.ActiveRecord} von {mm.DataSource.RecordCount}]");
+                lines.Add($"[Seriendruck: {V(mm.MainDocumentType)}, Datenquelle {Wd.FileName(mm.DataSource.Name)}, Felder {string.Join(", ", mm.DataSource.names)},\r\n" +
+                          $"    Datensatz {(int)mm.DataSource.ActiveRecord} von {mm.DataSource.RecordCount}]");
         }
     }
 }
