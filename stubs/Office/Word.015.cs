@@ -472,16 +472,15 @@ namespace Microsoft.Office.Interop.Word
         /// starts an undo step, which keeps the story as it was.</summary>
         internal void Undoable(Story st)
         {
-            if (!Stories.Contains(st)) return;
-            var frames = new StackTrace(2, false).GetFrames() ?? new StackFrame[0];
+            if (!Stories.Contains(st) || !Application.docs.Contains(this)) return;   // not while a file is read
             var own = typeof(Document).Assembly;
             string key = null;
-            for (int i = 0; i < frames.Length; i++)
+            for (int i = 2; i < 200; i++)
             {
-                var m = frames[i].GetMethod();
-                if (m == null) continue;
-                if (m.DeclaringType == typeof(DocxIO)) return;   // reading a file
-                if (m.DeclaringType?.Assembly != own) { key = m.MetadataToken + "/" + frames[i].GetILOffset() + "/" + (frames.Length - i); break; }
+                var f = new StackFrame(i, false);
+                var m = f.GetMethod();
+                if (m == null) break;
+                if (m.DeclaringType?.Assembly != own) { key = m.MetadataToken + "/" + f.GetILOffset() + "/" + i; break; }
             }
             if (key == null) return;
             var now = DateTime.UtcNow;
