@@ -229,14 +229,14 @@ namespace Microsoft.Office.Interop.Word
     public partial class Rows
     {
         internal int first = 1, count = -1;
-        IEnumerable<Fmt> Marks_ => Enumerable.Range(first, Count).Select(i => Marks.Of(new Row(t, i).range)).ToList();
+        IEnumerable<Fmt> RowMarks => Enumerable.Range(first, Count).Select(i => Marks.Of(new Row(t, i).range)).ToList();
 
-        public float LeftIndent { get { return Convert.ToSingle(Marks.Get(Marks_, "LeftIndent", 0f)); } set { Marks.Set(Marks_, "LeftIndent", value); } }
+        public float LeftIndent { get { return Convert.ToSingle(Marks.Get(RowMarks, "LeftIndent", 0f)); } set { Marks.Set(RowMarks, "LeftIndent", value); } }
         /// <summary>-1 (true) when rows may break across pages.</summary>
-        public int AllowBreakAcrossPages { get { return Convert.ToInt32(Marks.Get(Marks_, "AllowBreak", -1)); } set { Marks.Set(Marks_, "AllowBreak", value != 0 ? -1 : 0); } }
+        public int AllowBreakAcrossPages { get { return Convert.ToInt32(Marks.Get(RowMarks, "AllowBreak", -1)); } set { Marks.Set(RowMarks, "AllowBreak", value != 0 ? -1 : 0); } }
         /// <summary>-1 (true) for heading rows repeated on each page.</summary>
-        public int HeadingFormat { get { return Convert.ToInt32(Marks.Get(Marks_, "Heading", 0)); } set { Marks.Set(Marks_, "Heading", value != 0 ? -1 : 0); } }
-        public WdRowAlignment Alignment { get { return (WdRowAlignment)Convert.ToInt32(Marks.Get(Marks_, "RowAlignment", WdRowAlignment.wdAlignRowLeft)); } set { Marks.Set(Marks_, "RowAlignment", value); } }
+        public int HeadingFormat { get { return Convert.ToInt32(Marks.Get(RowMarks, "Heading", 0)); } set { Marks.Set(RowMarks, "Heading", value != 0 ? -1 : 0); } }
+        public WdRowAlignment Alignment { get { return (WdRowAlignment)Convert.ToInt32(Marks.Get(RowMarks, "RowAlignment", WdRowAlignment.wdAlignRowLeft)); } set { Marks.Set(RowMarks, "RowAlignment", value); } }
 
         /// <summary>A new row before BeforeRow (default: after the last row), with as many cells as its neighbour.</summary>
         public Row Add([Optional] ref object BeforeRow)
