@@ -1,8 +1,8 @@
 // Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word): Word cannot be had here.
 // Core: Application, Documents, Document, Windows/Window, the story text model, Range, Selection,
 // Paragraphs, Characters, Font, ParagraphFormat, Tables/Rows/Columns/Cells, Bookmarks, the .docx
-// reader/writer (Open XML SDK) and the plain Word window. Other areas add members in Word.NNN.cs files
-// (every class here is partial).
+// reader/writer (Open XML SDK) and the plain Word window. After the core, each program's section adds the
+// members that program calls (the classes are partial, so a section extends them).
 //
 // Model: each story (Document.Stories; main text first) is a text buffer as in Word: "\r" ends a
 // paragraph, a table cell ends with "\r\a" and so does each row (end-of-row mark). Every character has a
@@ -18,13 +18,21 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Diagnostics;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Reflection.Emit;
 using System.Runtime.InteropServices;
 using System.Text;
+using System.Text.RegularExpressions;
+using System.Xml.Linq;
 using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Packaging;
+using Microsoft.Office.Core;
+using CP = DocumentFormat.OpenXml.CustomProperties;
+using VT = DocumentFormat.OpenXml.VariantTypes;
 using W = DocumentFormat.OpenXml.Wordprocessing;
 using WinForms = System.Windows.Forms;
 
@@ -1481,6 +1489,3244 @@ namespace Microsoft.Office.Interop.Word
                 if (i < b && !FieldCodeAt(st, i)) { char ch = st.T[i]; sb.Append(ch == '\a' ? "" : ch == '\v' ? " | " : ch.ToString()); }
             }
             return sb.ToString();
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 001_Kap12 calls:
+// inline OLE objects (InlineShapes.AddOLEObject, OLEFormat), WordArt shapes (Shapes.AddTextEffect,
+// TextEffectFormat) and line spacing. An inline shape takes one character ("\u0001") of its story; a
+// floating shape keeps an anchor in the paragraph it was added to. The Word window lists both.
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdOLEVerb { wdOLEVerbPrimary = 0, wdOLEVerbShow = -1, wdOLEVerbOpen = -2, wdOLEVerbHide = -3 }
+
+    public enum WdLineSpacing
+    {
+        wdLineSpaceSingle = 0, wdLineSpace1pt5 = 1, wdLineSpaceDouble = 2,
+        wdLineSpaceAtLeast = 3, wdLineSpaceExactly = 4, wdLineSpaceMultiple = 5
+    }
+
+    public partial class ParagraphFormat
+    {
+        public WdLineSpacing LineSpacingRule
+        {
+            get { var v = r.GetPara("LineSpacingRule", WdLineSpacing.wdLineSpaceSingle); return v == null ? (WdLineSpacing)WdConstants.wdUndefined : (WdLineSpacing)v; }
+            set { r.SetPara("LineSpacingRule", value); }
+        }
+        public float LineSpacing
+        {
+            get { var v = r.GetPara("LineSpacing", 12f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); }
+            set { r.SetPara("LineSpacing", value); }
+        }
+    }
+
+    public partial class Document
+    {
+        internal readonly List<InlineShape> InlineShapeList = new List<InlineShape>();
+        internal readonly List<Shape> ShapeList = new List<Shape>();
+        public InlineShapes InlineShapes => Content.InlineShapes;
+        public Shapes Shapes => new Shapes(this, ShapeList);
+    }
+
+    public partial class Range
+    {
+        public InlineShapes InlineShapes => new InlineShapes(this);
+    }
+
+    // ------------------------------------------------------------------ inline shapes, OLE objects
+
+    public partial class InlineShapes : IEnumerable
+    {
+        readonly Range owner;
+        internal InlineShapes(Range owner) { this.owner = owner; }
+
+        // The inline shapes whose character lies in the range, in text order (deleted ones drop out).
+        List<InlineShape> List
+        {
+            get
+            {
+                var all = owner.Document.InlineShapeList;
+                all.RemoveAll(s => s.range.end <= s.range.start);
+                return all.Where(s => s.range.story == owner.story && s.range.start >= owner.start && s.range.end <= Math.Max(owner.end, owner.start + 1))
+                          .OrderBy(s => s.range.start).ToList();
+            }
+        }
+        public int Count => List.Count;
+        public InlineShape this[int Index] => Index >= 1 && Index <= Count ? List[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public IEnumerator GetEnumerator() { return List.GetEnumerator(); }
+
+        /// <summary>An OLE object of ClassType, or made from FileName (embedded, or linked when LinkToFile),
+        /// in place of Range (default: the start of this collection's range).</summary>
+        public InlineShape AddOLEObject([Optional] ref object ClassType, [Optional] ref object FileName, [Optional] ref object LinkToFile,
+            [Optional] ref object DisplayAsIcon, [Optional] ref object IconFileName, [Optional] ref object IconIndex,
+            [Optional] ref object IconLabel, [Optional] ref object Range)
+        {
+            var ole = new OLEFormat { Linked = Wd.Given(LinkToFile) && Wd.True(LinkToFile) };
+            if (Wd.Given(FileName))
+            {
+                ole.SourceFullName = FileName.ToString();
+                if (!File.Exists(ole.LocalPath)) throw Wd.Error("Die Datei wurde nicht gefunden. (" + ole.SourceFullName + ")", unchecked((int)0x800A1436));
+                if (!ole.Linked) ole.Data = File.ReadAllBytes(ole.LocalPath);
+                string ext = Path.GetExtension(ole.SourceFullName).ToLowerInvariant();
+                ole.ClassType = ext == ".xlsx" ? "Excel.Sheet.12" : ext == ".docx" ? "Word.Document.12" : "Package";
+            }
+            if (Wd.Given(ClassType)) ole.ClassType = ClassType.ToString();
+            else if (ole.ClassType == null) throw Wd.Error("Der Klassentyp oder der Dateiname muss angegeben werden.");
+            if (ole.ClassType.StartsWith("MSGraph.Chart", StringComparison.OrdinalIgnoreCase)) ole.Object = new Graph.Chart();
+
+            var at = Range as Range ?? new Range(owner.story, owner.start, owner.start);
+            at.story.RemoveContent(at.start, at.end);
+            int p = at.story.Insert(at.start, "\u0001", at);
+            var shape = new InlineShape(new Range(at.story, p, p + 1), ole);
+            owner.Document.InlineShapeList.Add(shape);
+            return shape;
+        }
+    }
+
+    public partial class InlineShape
+    {
+        internal readonly Range range;
+        internal InlineShape(Range range, OLEFormat ole) { this.range = range; OLEFormat = ole; }
+        public Range Range => new Range(range.story, range.start, range.end);
+        public OLEFormat OLEFormat { get; }
+    }
+
+    public partial class OLEFormat
+    {
+        internal string SourceFullName;
+        internal bool Linked;
+        internal byte[] Data;       // the embedded file's content
+        internal string LocalPath => Wd.Local(SourceFullName);
+        internal object server;
+        public string ClassType { get; internal set; }
+
+        /// <summary>The object of the server: a Graph chart, or the Excel workbook once the object is opened.</summary>
+        public object Object
+        {
+            get { return server ?? throw Wd.Error("Das Objekt ist nicht aktiviert.", unchecked((int)0x800A1776)); }
+            internal set { server = value; }
+        }
+
+        /// <summary>Any verb opens the object in its server: an Excel sheet is read from its data (or linked file).</summary>
+        public void DoVerb([Optional] ref object VerbIndex)
+        {
+            if (server == null && ClassType.StartsWith("Excel.Sheet", StringComparison.OrdinalIgnoreCase))
+                server = Excel.Workbooks.Load(Linked ? File.ReadAllBytes(LocalPath) : Data);
+            Application.Changes++;
+        }
+    }
+
+    // ------------------------------------------------------------------ floating shapes, WordArt
+
+    public partial class Shapes : IEnumerable
+    {
+        readonly Document doc;
+        readonly List<Shape> list;
+        internal Shapes(Document doc, List<Shape> list) { this.doc = doc; this.list = list; }
+        public int Count => list.Count;
+        public Shape this[object Index] => list[Convert.ToInt32(Index) - 1];
+        public IEnumerator GetEnumerator() { return list.ToList().GetEnumerator(); }
+
+        /// <summary>A WordArt shape anchored in the paragraph of Anchor (default: the first paragraph).</summary>
+        public Shape AddTextEffect(MsoPresetTextEffect PresetTextEffect, string Text, string FontName, float FontSize,
+            MsoTriState FontBold, MsoTriState FontItalic, float Left, float Top, [Optional] ref object Anchor)
+        {
+            var a = Anchor as Range ?? doc.Content;
+            var shape = new Shape(doc, new Range(a.story, a.start, a.start) { Sticky = true })
+            {
+                Left = Left, Top = Top,
+                TextEffect = new TextEffectFormat
+                {
+                    PresetTextEffect = PresetTextEffect, Text = Text, FontName = FontName, FontSize = FontSize,
+                    FontBold = FontBold, FontItalic = FontItalic
+                }
+            };
+            shape.TextEffect.doc = doc;
+            list.Add(shape);
+            doc.Saved = false;
+            return shape;
+        }
+    }
+
+    public partial class Shape
+    {
+        readonly Document doc;
+        internal Shape(Document doc, Range anchor) { this.doc = doc; Anchor = anchor; }
+        public Range Anchor { get; }
+        public float Left { get; set; }
+        public float Top { get; set; }
+        public TextEffectFormat TextEffect { get; internal set; }
+    }
+
+    public partial class TextEffectFormat
+    {
+        internal Document doc;
+        MsoPresetTextEffectShape shape = MsoPresetTextEffectShape.msoTextEffectShapePlainText;
+        public MsoPresetTextEffect PresetTextEffect { get; set; }
+        public MsoPresetTextEffectShape PresetShape
+        {
+            get { return shape; }
+            set { shape = value; doc.Saved = false; }
+        }
+        public string Text { get; set; }
+        public string FontName { get; set; }
+        public float FontSize { get; set; }
+        public MsoTriState FontBold { get; set; }
+        public MsoTriState FontItalic { get; set; }
+    }
+
+    /// <summary>The Word window lists the OLE objects (with a chart's or sheet's data) and the WordArt shapes.</summary>
+    sealed class ObjectLister : WordExtension
+    {
+        public override void Describe(Document doc, List<string> lines)
+        {
+            var paras = doc.Main.ParagraphSpans();
+            int Para(Range r) => paras.FindIndex(p => r.start < p[1]) + 1;
+            int n = 0;
+            foreach (InlineShape s in doc.InlineShapes)
+            {
+                var ole = s.OLEFormat;
+                if (ole == null) continue;
+                if (ole == null) continue;   // a picture
+                lines.Add($"[Objekt {++n} in Absatz {Para(s.range)}: {ole.ClassType}" +
+                    (ole.SourceFullName == null ? "" : (ole.Linked ? ", verknüpft mit " : ", aus ") + ole.SourceFullName) + "]");
+                string data = ole.server is Graph.Chart chart ? chart.Listing() : ole.server is Excel.Workbook book ? book.Listing() : "";
+                lines.AddRange(data.Split(new[] { '\r' }, StringSplitOptions.RemoveEmptyEntries).Select(l => "    " + l));
+            }
+            n = 0;
+            foreach (var s in doc.ShapeList.Where(x => x.TextEffect != null))
+            {
+                var t = s.TextEffect;
+                if (t == null) continue;   // a picture
+                lines.Add($"[WordArt {++n} in Absatz {Para(s.Anchor)}: \"{t.Text}\" {t.PresetTextEffect}, {t.PresetShape}, " +
+                    $"{t.FontName} {t.FontSize}{(t.FontBold != MsoTriState.msoFalse ? " fett" : "")}{(t.FontItalic != MsoTriState.msoFalse ? " kursiv" : "")}, " +
+                    $"links {s.Left}, oben {s.Top}]");
+            }
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), added for 006: smart tags
+// (Word.SmartTag with Name, Range and Delete, kept on live ranges) and the templates a document is based on.
+namespace Microsoft.Office.Interop.Word
+{
+    public partial class Application
+    {
+        Template normal;
+        /// <summary>Normal.dotm, the template of every document not made from another one.</summary>
+        public Template NormalTemplate => normal ?? (normal = new Template(System.IO.Path.Combine(
+            Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft", "Templates", "Normal.dotm")));
+    }
+
+    public partial class Document
+    {
+        internal readonly List<SmartTag> SmartTagList = new List<SmartTag>();
+        Template attached;
+
+        public SmartTags SmartTags => new SmartTags(this, null);
+
+        /// <summary>The template the document is based on (Normal.dotm unless made from another).</summary>
+        public object AttachedTemplate =>
+            attached ?? (TemplatePath != null ? attached = new Template(System.IO.Path.GetFullPath(TemplatePath)) : Application.NormalTemplate);
+    }
+
+    public partial class Template
+    {
+        internal Template(string fullName) { FullName = fullName; }
+        public string FullName { get; }
+        public string Path => System.IO.Path.GetDirectoryName(FullName);
+        public bool Saved { get; set; } = true;
+    }
+
+    public partial class Range
+    {
+        /// <summary>The smart tags over the range.</summary>
+        public SmartTags SmartTags => new SmartTags(Document, this);
+    }
+
+    /// <summary>Smart tags of a document or of a range, in text order.</summary>
+    public partial class SmartTags : IEnumerable
+    {
+        readonly Document doc;
+        readonly Range within;
+        internal SmartTags(Document doc, Range within) { this.doc = doc; this.within = within; }
+
+        List<SmartTag> Items => doc.SmartTagList
+            .Where(t => within == null || (t.Range.story == within.story && (within.start == within.end
+                ? t.Range.start <= within.start && within.start < t.Range.end
+                : t.Range.start < within.end && within.start < t.Range.end)))
+            .OrderBy(t => t.Range.start).ToList();
+
+        public int Count => Items.Count;
+        public SmartTag this[object Index]
+        {
+            get
+            {
+                var list = Items;
+                int i = Convert.ToInt32(Index);
+                return i >= 1 && i <= list.Count ? list[i - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+            }
+        }
+        public IEnumerator GetEnumerator() { return Items.GetEnumerator(); }
+
+        /// <summary>Marks Range (default: the selection) with the smart tag type Name ("namespace#tag").</summary>
+        public SmartTag Add(string Name, [Optional] ref object Range, [Optional] ref object Properties)
+        {
+            var r = Range as Range ?? doc.ActiveWindow.Selection.Range;
+            var t = new SmartTag(doc, Name, new Range(r.story, r.start, r.end));
+            doc.SmartTagList.Add(t);
+            Application.Changes++;
+            return t;
+        }
+    }
+
+    public partial class SmartTag
+    {
+        readonly Document doc;
+        internal SmartTag(Document doc, string name, Range r) { this.doc = doc; Name = name; Range = r; }
+        /// <summary>The smart tag type: namespace URI and tag name, "uri#name".</summary>
+        public string Name { get; }
+        /// <summary>The live range of the recognized text.</summary>
+        public Range Range { get; }
+        /// <summary>Removes the mark; the text stays.</summary>
+        public void Delete() { doc.SmartTagList.Remove(this); Application.Changes++; }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 007_BspVSTOVB2008
+// calls: content controls (read from w:sdt and written back, each on a live range), the XML schemas attached
+// to a document (settings w:attachedSchema), the template a document is based on (w:attachedTemplate), the document's VSTO data cache (a custom XML part), Word's
+// command bars with ExecuteMso "ViewDocumentActionsPane", the Document Actions task pane holding a
+// customization's actions pane, the window's view type and the WindowSelectionChange event.
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdViewType { wdNormalView = 1, wdOutlineView = 2, wdPrintView = 3, wdPrintPreview = 4, wdMasterView = 5, wdWebView = 6, wdReadingView = 7 }
+    public enum WdContentControlType { wdContentControlRichText = 0, wdContentControlText = 1 }
+
+    public delegate void ApplicationEvents4_WindowSelectionChangeEventHandler(Selection Sel);
+
+    public partial class Application
+    {
+        CommandBars commandBars;
+
+        /// <summary>Word's command bars: the built-in "Task Pane" bar (its first control focuses the task pane shown)
+        /// and the toolbars customizations add; ExecuteMso runs "ViewDocumentActionsPane".</summary>
+        public CommandBars CommandBars
+        {
+            get
+            {
+                if (commandBars != null) return commandBars;
+                commandBars = new CommandBars();
+                commandBars.Execute = id =>
+                {
+                    if (id != "ViewDocumentActionsPane") throw new System.Runtime.InteropServices.COMException("Der Befehl " + id + " ist nicht verfügbar.");
+                    var pane = TaskPanes[WdTaskPanes.wdTaskPaneDocumentActions];
+                    pane.Visible = !pane.Visible;
+                };
+                var taskPane = new CommandBar(commandBars, "Task Pane", true);
+                taskPane.Controls.Add();
+                taskPane.Controls[1].Focus = () =>
+                {
+                    var shown = PanesShown.FirstOrDefault(p => p.Content != null)?.Content;
+                    var first = shown == null ? null : Selectable(shown).FirstOrDefault();
+                    first?.Focus();
+                };
+                commandBars.List.Add(taskPane);
+                return commandBars;
+            }
+        }
+
+        static IEnumerable<WinForms.Control> Selectable(WinForms.Control c)
+        {
+            foreach (var child in c.Controls.Cast<WinForms.Control>().OrderBy(x => x.TabIndex))
+            {
+                if (child.CanSelect) yield return child;
+                foreach (var x in Selectable(child)) yield return x;
+            }
+        }
+
+        /// <summary>Raised when the selection of the active window moved (the Word host moves it where a person clicks).</summary>
+        public event ApplicationEvents4_WindowSelectionChangeEventHandler WindowSelectionChange;
+        internal void OnSelectionChange() { WindowSelectionChange?.Invoke(ActiveWindow.Selection); }
+    }
+
+    public partial class TaskPane
+    {
+        /// <summary>What the pane shows: for the Document Actions pane, a customization's actions pane.</summary>
+        internal WinForms.Control Content;
+    }
+
+    public partial class View
+    {
+        WdViewType type = WdViewType.wdPrintView;
+        public WdViewType Type { get { return type; } set { type = value; Application.Changes++; } }
+    }
+
+    public partial class Document
+    {
+        internal readonly List<ContentControl> ContentControlList = new List<ContentControl>();
+        internal readonly List<XMLSchemaReference> SchemaList = new List<XMLSchemaReference>();
+        /// <summary>The VSTO data cache kept in the document (member name -> value), null when it holds none.</summary>
+        internal Dictionary<string, string> CachedData;
+        /// <summary>Set once RemoveCustomization ran: the document keeps no cache any more.</summary>
+        internal bool CustomizationRemoved;
+        /// <summary>Runs just before the document is written (the data cache collects its members).</summary>
+        internal event System.Action Writing;
+        internal void OnWriting() { Writing?.Invoke(); }
+
+        public XMLSchemaReferences XMLSchemaReferences => new XMLSchemaReferences(this);
+    }
+
+    /// <summary>A content control: its content is a live range (text typed at its start goes inside).</summary>
+    public partial class ContentControl
+    {
+        internal ContentControl(string id, W.SdtProperties props) { ID = id; Props = props; }
+        internal readonly W.SdtProperties Props;
+        public string ID { get; }
+        public string Tag => Props.GetFirstChild<W.Tag>()?.Val?.Value ?? "";
+        public string Title => Props.GetFirstChild<W.SdtAlias>()?.Val?.Value ?? "";
+        public WdContentControlType Type => Props.GetFirstChild<W.SdtContentText>() != null ? WdContentControlType.wdContentControlText : WdContentControlType.wdContentControlRichText;
+        public Range Range { get; internal set; }
+    }
+
+    public partial class XMLSchemaReferences : IEnumerable
+    {
+        readonly Document doc;
+        internal XMLSchemaReferences(Document doc) { this.doc = doc; }
+        public int Count => doc.SchemaList.Count;
+        public XMLSchemaReference this[object Index] => doc.SchemaList.ElementAtOrDefault(Convert.ToInt32(Index) - 1)
+            ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public IEnumerator GetEnumerator() { return doc.SchemaList.ToList().GetEnumerator(); }
+    }
+
+    public partial class XMLSchemaReference
+    {
+        readonly Document doc;
+        internal XMLSchemaReference(Document doc, string uri) { this.doc = doc; NamespaceURI = uri; }
+        public string NamespaceURI { get; }
+        public void Delete() { doc.SchemaList.Remove(this); doc.Saved = false; }
+    }
+
+    /// <summary>Reads and writes content controls, attached schemas and the data cache; lists them in the Word window.</summary>
+    sealed class CustomizationPartsIO : WordExtension
+    {
+        const string Marker = "_CC";
+        internal const string CacheNs = "urn:schemas-microsoft-com:vsto:cachedata";
+
+        /// <summary>A run-level content control: the core reads its text; a hidden bookmark put around the content gives its range.</summary>
+        public override bool ReadElement(Document doc, Story story, OpenXmlElement e)
+        {
+            if (!(e is W.SdtRun sdt) || story != doc.Main) return false;
+            string id = sdt.SdtProperties?.GetFirstChild<W.SdtId>()?.Val?.Value.ToString();
+            var content = sdt.SdtContentRun;
+            if (id == null || content == null) return false;
+            content.PrependChild(new W.BookmarkStart { Id = Marker + id, Name = Marker + id });
+            content.AppendChild(new W.BookmarkEnd { Id = Marker + id });
+            doc.ContentControlList.Add(new ContentControl(id, (W.SdtProperties)sdt.SdtProperties.CloneNode(true)));
+            return false;
+        }
+
+        public override void Opened(Document doc, WordprocessingDocument package)
+        {
+            foreach (var cc in doc.ContentControlList)
+            {
+                var mark = doc.BookmarkList.FirstOrDefault(b => b.Name == Marker + cc.ID);
+                if (mark == null) continue;
+                mark.Range.Sticky = true;
+                cc.Range = mark.Range;
+            }
+            doc.ContentControlList.RemoveAll(cc => cc.Range == null);
+            var settings = package.MainDocumentPart?.DocumentSettingsPart?.Settings;
+            var template = settings?.GetFirstChild<W.AttachedTemplate>()?.Id?.Value;
+            var link = template == null ? null : package.MainDocumentPart.DocumentSettingsPart.ExternalRelationships.FirstOrDefault(r => r.Id == template);
+            if (link != null && link.Uri.IsAbsoluteUri && link.Uri.IsFile) doc.TemplatePath = link.Uri.LocalPath;
+            foreach (var s in settings?.Elements<W.AttachedSchema>() ?? Enumerable.Empty<W.AttachedSchema>())
+                doc.SchemaList.Add(new XMLSchemaReference(doc, s.Val?.Value ?? ""));
+            foreach (var part in package.MainDocumentPart?.CustomXmlParts ?? Enumerable.Empty<CustomXmlPart>())
+            {
+                XElement root;
+                using (var s = part.GetStream()) root = XDocument.Load(s).Root;
+                if (root?.Name != XName.Get("cachedData", CacheNs)) continue;
+                doc.CachedData = root.Elements(XName.Get("member", CacheNs)).ToDictionary(m => (string)m.Attribute("name"), m => m.Value);
+            }
+        }
+
+        public override void Saving(Document doc, WordprocessingDocument package)
+        {
+            var main = package.MainDocumentPart;
+            // content controls: the core wrote their hidden bookmarks; the runs between become the control again
+            foreach (var start in main.Document.Body.Descendants<W.BookmarkStart>().Where(b => b.Name?.Value?.StartsWith(Marker) == true).ToList())
+            {
+                var cc = doc.ContentControlList.FirstOrDefault(c => Marker + c.ID == start.Name.Value);
+                var end = start.ElementsAfter().OfType<W.BookmarkEnd>().FirstOrDefault(b => b.Id?.Value == start.Id?.Value);
+                if (cc == null || end == null) continue;
+                var inner = start.ElementsAfter().TakeWhile(x => x != end).ToList();
+                var content = new W.SdtContentRun();
+                foreach (var x in inner) { x.Remove(); content.Append(x); }
+                if (!content.HasChildren) content.Append(new W.Run());
+                start.InsertBeforeSelf(new W.SdtRun((W.SdtProperties)cc.Props.CloneNode(true), content));
+                start.Remove();
+                end.Remove();
+            }
+            // attached schemas: a deleted reference leaves the settings
+            var settings = main.DocumentSettingsPart?.Settings;
+            foreach (var s in settings?.Elements<W.AttachedSchema>().ToList() ?? new List<W.AttachedSchema>())
+                if (!doc.SchemaList.Any(x => x.NamespaceURI == s.Val?.Value)) s.Remove();
+            // the template the document is based on
+            if (settings != null && doc.TemplatePath != null && settings.GetFirstChild<W.AttachedTemplate>() == null)
+            {
+                var rel = main.DocumentSettingsPart.AddExternalRelationship(
+                    "http://schemas.openxmlformats.org/officeDocument/2006/relationships/attachedTemplate", new Uri(Path.GetFullPath(doc.TemplatePath)));
+                settings.PrependChild(new W.AttachedTemplate { Id = rel.Id });
+            }
+            settings?.Save();
+            // the data cache
+            doc.OnWriting();
+            foreach (var part in main.CustomXmlParts.ToList())
+            {
+                XElement root;
+                using (var s = part.GetStream()) root = XDocument.Load(s).Root;
+                if (root?.Name == XName.Get("cachedData", CacheNs)) main.DeletePart(part);
+            }
+            if (doc.CachedData == null) return;
+            var xml = new XElement(XName.Get("cachedData", CacheNs),
+                doc.CachedData.Select(kv => new XElement(XName.Get("member", CacheNs), new XAttribute("name", kv.Key), kv.Value)));
+            var cache = main.AddCustomXmlPart(CustomXmlPartType.CustomXml);
+            using (var ms = new MemoryStream())
+            {
+                new XDocument(xml).Save(ms);
+                ms.Position = 0;
+                cache.FeedData(ms);
+            }
+        }
+
+        public override void Describe(Document doc, List<string> lines)
+        {
+            foreach (var cc in doc.ContentControlList)
+                lines.Add("Inhaltssteuerelement " + (cc.Title != "" ? cc.Title : cc.Tag) + " (" + cc.ID + "): \"" + cc.Range.Text + "\""
+                    + (cc.Range.Text.Length > 0 && cc.Range.Font.Hidden == -1 ? " (ausgeblendet)" : ""));
+            foreach (var s in doc.SchemaList) lines.Add("XML-Schema: " + s.NamespaceURI);
+            foreach (var kv in doc.CachedData ?? new Dictionary<string, string>()) lines.Add("Zwischenspeicher " + kv.Key + ": \"" + kv.Value + "\"");
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 008_BspAddinVB calls:
+// fields kept in the text as Word keeps them (field begin "\u0013", code, separator "\u0014", result, end "\u0015"),
+// so code typed into a field's code makes nested fields; their Code, Type (from the code), Delete and Update
+// (MERGEFIELD, MERGEREC, MERGESEQ, NEXT, ASK, FILLIN, SET, IF and DATABASE: a query on a text data source with
+// SELECT ... FROM ... WHERE ... ORDER BY, the result a table); the data source's field names; the mail-merge
+// insert dialogs (a plain box asking what the real one asks, then inserting the field); the mail-merge commands
+// run with ExecuteMso. The Word window shows field results; the fields' codes are listed below the text.
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdWordDialog
+    {
+        wdDialogMailMergeInsertAsk = 4047, wdDialogMailMergeInsertFillIn = 4048, wdDialogMailMergeInsertSet = 4054,
+        wdDialogMailMergeInsertDatabase = 341
+    }
+
+    public partial class Application
+    {
+        public Dialogs Dialogs => new Dialogs(this);
+    }
+
+    public partial class Document
+    {
+        public Fields Fields => Content.Fields;
+    }
+
+    // ------------------------------------------------------------------ fields in the text
+
+    public partial class Fields
+    {
+        static readonly WdFieldType[] inText =
+        {
+            WdFieldType.wdFieldMergeRec, WdFieldType.wdFieldMergeSeq, WdFieldType.wdFieldNext, WdFieldType.wdFieldAsk,
+            WdFieldType.wdFieldFillIn, WdFieldType.wdFieldSet, WdFieldType.wdFieldIf, WdFieldType.wdFieldDatabase
+        };
+
+        /// <summary>An empty field (no text) or one of the types above: begin mark, code " NAME text ", end mark in
+        /// place of Range, which stays at the begin mark; the result is worked out at once. Null for other fields.</summary>
+        internal Field AddInText(Range Range, object Type, object Text)
+        {
+            var type = Wd.Arg(Type, WdFieldType.wdFieldEmpty);
+            string text = Wd.Given(Text) ? Text.ToString() : "";
+            if (!inText.Contains(type) && !(type == WdFieldType.wdFieldEmpty && text == "")) return null;
+            string code = " " + (Field.TextName(type) + " " + text).Trim() + " ";
+            if (code.Trim() == "") code = "  ";
+            var st = Range.story;
+            st.RemoveContent(Range.start, Range.end);
+            int p = st.Insert(Range.start, Field.Begin + code + Field.End, Range);
+            var f = new Field(Range.Document, type, null) { InText = true, range = new Range(st, p, p + code.Length + 2) };
+            Range.Document.FieldList.Add(f);
+            f.UpdateInText();
+            return f;
+        }
+    }
+
+    public partial class Field
+    {
+        internal const char Begin = '\u0013', Separator = '\u0014', End = '\u0015';
+        static readonly Dictionary<string, WdFieldType> textNames = new Dictionary<string, WdFieldType>(StringComparer.OrdinalIgnoreCase)
+        {
+            { "MERGEREC", WdFieldType.wdFieldMergeRec }, { "MERGESEQ", WdFieldType.wdFieldMergeSeq }, { "NEXT", WdFieldType.wdFieldNext },
+            { "ASK", WdFieldType.wdFieldAsk }, { "FILLIN", WdFieldType.wdFieldFillIn }, { "SET", WdFieldType.wdFieldSet },
+            { "IF", WdFieldType.wdFieldIf }, { "DATABASE", WdFieldType.wdFieldDatabase }
+        };
+        internal static string TextName(WdFieldType type) => textNames.FirstOrDefault(kv => kv.Value == type).Key ?? CodeName(type);
+
+        /// <summary>The field keeps its code in the text: range spans it from begin to end mark.</summary>
+        internal bool InText;
+        /// <summary>The type the code's first word names, as Word reads it again whenever the code changed.</summary>
+        WdFieldType TextType()
+        {
+            string word = CodeText().Trim().Split(' ', Begin)[0];
+            return textNames.TryGetValue(word, out var t) ? t : TypeOf(word);
+        }
+
+        /// <summary>Begin, separator (-1 when none) and end mark of the field in its story.</summary>
+        int[] Marks()
+        {
+            var T = range.story.T;
+            int a = range.start, sep = -1, depth = 0;
+            for (int i = a; i < T.Length; i++)
+            {
+                if (T[i] == Begin) depth++;
+                else if (T[i] == Separator && depth == 1) sep = i;
+                else if (T[i] == End && --depth == 0) return new[] { a, sep, i };
+            }
+            return new[] { a, sep, Math.Max(a, range.end - 1) };
+        }
+
+        string CodeText() { var m = Marks(); return range.story.T.ToString(m[0] + 1, (m[1] >= 0 ? m[1] : m[2]) - m[0] - 1); }
+
+        /// <summary>The field code: in the text for a field kept there, else the code as read.</summary>
+        public Range Code
+        {
+            get
+            {
+                if (InText) { var m = Marks(); return new Range(range.story, m[0] + 1, m[1] >= 0 ? m[1] : m[2]); }
+                var st = new Story(doc, WdStoryType.wdMainTextStory);
+                st.Reset(" " + code + " ");
+                return new Range(st, 0, st.Length);
+            }
+        }
+
+        /// <summary>The result of a field kept in the text: between separator and end mark.</summary>
+        Range TextResult() { var m = Marks(); return new Range(range.story, m[1] >= 0 ? m[1] + 1 : m[2], m[2]); }
+
+        /// <summary>Removes the field with its code and result.</summary>
+        public void Delete()
+        {
+            if (InText) range.story.Remove(range.start, range.end);
+            else range.story.RemoveContent(range.start, range.end);
+            doc.FieldList.Remove(this);
+        }
+
+        /// <summary>Works out the result again; false when it failed.</summary>
+        public bool Update() => InText ? UpdateInText() : UpdateResult();
+
+        /// <summary>The nested fields of the code first, then the result from the code as they make it.</summary>
+        internal bool UpdateInText()
+        {
+            var m = Marks();
+            int codeEnd = m[1] >= 0 ? m[1] : m[2];
+            foreach (var inner in doc.FieldList.Where(f => f.InText && f != this && f.range.story == range.story && f.range.start > m[0] && f.range.end <= codeEnd).ToList())
+                inner.UpdateInText();
+            m = Marks();
+            codeEnd = m[1] >= 0 ? m[1] : m[2];
+            string code = Shown(range.story, m[0] + 1, codeEnd).Trim();
+            bool ok = true;
+            string result;
+            string[][] table = null;
+            try { result = Evaluate(code, out table); }
+            catch (Exception e) { result = "Fehler! " + e.Message; ok = false; }
+            var st = range.story;
+            int at;
+            if (m[1] >= 0) { st.Remove(m[1] + 1, m[2]); at = m[1] + 1; }
+            else if (result == "" && table == null) return ok;   // no result: no separator either
+            else { st.Insert(m[2], Separator.ToString()); at = m[2] + 1; }
+            if (table == null) st.Insert(at, result);
+            else
+            {
+                st.Insert(at, "\r");
+                var t = st.InsertTable(at + 1, table.Length, table[0].Length);
+                for (int r = 0; r < table.Length; r++)
+                    for (int c = 0; c < table[r].Length; c++) t.Cell(r + 1, c + 1).Range.Text = table[r][c];
+            }
+            return ok;
+        }
+
+        /// <summary>Text of [a, b) as shown: a nested field by its result.</summary>
+        static string Shown(Story st, int a, int b)
+        {
+            var sb = new StringBuilder();
+            int depth = 0; var inCode = new Stack<bool>();
+            for (int i = a; i < b; i++)
+            {
+                char ch = st.T[i];
+                if (ch == Begin) { inCode.Push(true); continue; }
+                if (ch == Separator && inCode.Count > 0) { inCode.Pop(); inCode.Push(false); continue; }
+                if (ch == End && inCode.Count > 0) { inCode.Pop(); continue; }
+                if (!inCode.Contains(true) && ch != '\a') sb.Append(ch);
+            }
+            return sb.ToString();
+        }
+
+        /// <summary>The code with nested fields written as { code }.</summary>
+        internal static string Readable(Story st, int a, int b)
+        {
+            var sb = new StringBuilder();
+            int depth = 0;
+            for (int i = a; i < b; i++)
+            {
+                char ch = st.T[i];
+                if (ch == Begin) { depth++; sb.Append('{'); }
+                else if (ch == End) { depth--; sb.Append('}'); }
+                else if (ch == Separator)
+                {
+                    int j = i + 1, d = 0;   // the result is left out: on to the field's end mark
+                    for (; j < b; j++) { if (st.T[j] == Begin) d++; else if (st.T[j] == End && d-- == 0) break; }
+                    i = j - 1;
+                }
+                else sb.Append(ch);
+            }
+            return sb.ToString();
+        }
+
+        static List<string> Words(string code)
+        {
+            var list = new List<string>();
+            foreach (Match w in Regex.Matches(code, "\"(?<w>[^\"]*)\"|(?<w>[^\\s\"]+)")) list.Add(w.Groups["w"].Value);
+            return list;
+        }
+
+        static string Switch(string code, char name)
+        {
+            var m = Regex.Match(code, "\\\\" + name + "\\s+(\"(?<v>[^\"]*)\"|(?<v>\\S+))", RegexOptions.IgnoreCase);
+            return m.Success ? m.Groups["v"].Value.Replace("\\\\", "\\") : null;
+        }
+
+        string Evaluate(string code, out string[][] table)
+        {
+            table = null;
+            var w = Words(code);
+            var mm = doc.MailMerge;
+            var ds = mm.DataSource;
+            switch (TextType())
+            {
+                case WdFieldType.wdFieldMergeField:
+                    {
+                        string name = w.ElementAtOrDefault(1) ?? "";
+                        int i = ds.names.FindIndex(n => string.Equals(n, name, StringComparison.OrdinalIgnoreCase));
+                        var rec = ds.Record();
+                        return rec != null && i >= 0 && i < rec.Length ? rec[i] : "«" + name + "»";
+                    }
+                case WdFieldType.wdFieldMergeRec:
+                case WdFieldType.wdFieldMergeSeq:
+                    return ds.Record() != null ? ((int)ds.ActiveRecord).ToString() : "";
+                case WdFieldType.wdFieldFillIn: return Switch(code, 'd') ?? "";
+                case WdFieldType.wdFieldIf: return If(w);
+                case WdFieldType.wdFieldDatabase:
+                    table = Query(Switch(code, 'd'), Switch(code, 's'), Regex.IsMatch(code, "\\\\h\\b", RegexOptions.IgnoreCase));
+                    return "";
+                default: return "";   // NEXT, ASK and SET show nothing; an empty field neither
+            }
+        }
+
+        /// <summary>IF value1 operator value2 "then" "else": numbers compared as numbers, else the texts (= and &lt;&gt; with ? and *).</summary>
+        static string If(List<string> w)
+        {
+            if (w.Count < 4) throw new FormatException("Unbekannter Vergleichsoperator.");
+            string a = w[1], op = w[2], b = w[3];
+            int then = 4;
+            var glued = Regex.Match(op, "^(<>|<=|>=|=|<|>)(.+)$");
+            if (glued.Success && !Regex.IsMatch(op, "^(<>|<=|>=)$")) { op = glued.Groups[1].Value; b = glued.Groups[2].Value.Trim('\''); then = 3; }
+            int cmp;
+            bool numbers = double.TryParse(a, NumberStyles.Float, CultureInfo.GetCultureInfo("de-DE"), out double x) & double.TryParse(b, NumberStyles.Float, CultureInfo.GetCultureInfo("de-DE"), out double y);
+            if (numbers) cmp = x.CompareTo(y);
+            else if ((op == "=" || op == "<>") && (b.Contains("*") || b.Contains("?")))
+                cmp = Regex.IsMatch(a, "^" + Regex.Escape(b).Replace("\\*", ".*").Replace("\\?", ".") + "$") ? 0 : 1;
+            else cmp = string.CompareOrdinal(a, b);
+            bool yes;
+            switch (op)
+            {
+                case "=": yes = cmp == 0; break;
+                case "<>": yes = cmp != 0; break;
+                case "<": yes = cmp < 0; break;
+                case ">": yes = cmp > 0; break;
+                case "<=": yes = cmp <= 0; break;
+                case ">=": yes = cmp >= 0; break;
+                default: throw new FormatException("Unbekannter Vergleichsoperator.");
+            }
+            return (yes ? w.ElementAtOrDefault(then) : w.ElementAtOrDefault(then + 1)) ?? "";
+        }
+
+        /// <summary>DATABASE: the query on the text data source (first line the field names), the rows as a table.</summary>
+        string[][] Query(string file, string query, bool heading)
+        {
+            if (file == null) throw new FormatException("Keine Datenquelle angegeben.");
+            string path = Wd.Local(file);
+            if (!File.Exists(path)) throw new FileNotFoundException("Die Datenquelle " + file + " wurde nicht gefunden.");
+            var src = new MailMergeDataSource(doc);
+            src.Load(path, 1);
+            var q = Regex.Match(query ?? "SELECT * FROM x", "^\\s*SELECT\\s+(?<cols>.+?)\\s+FROM\\s+(?<from>.+?)(\\s+WHERE\\s+(?<where>.+?))?(\\s+ORDER\\s+BY\\s+(?<order>.+?))?\\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+            if (!q.Success) throw new FormatException("Die SQL-Anweisung ist ungültig.");
+            Func<string, int> col = n =>
+            {
+                int i = src.names.FindIndex(x => string.Equals(x, n.Trim().Trim('[', ']', '`'), StringComparison.OrdinalIgnoreCase));
+                if (i < 0) throw new FormatException("Das Feld " + n.Trim() + " ist in der Datenquelle nicht vorhanden.");
+                return i;
+            };
+            IEnumerable<string[]> rows = src.records;
+            if (q.Groups["where"].Success)
+                foreach (string cond in Regex.Split(q.Groups["where"].Value, "\\s+AND\\s+", RegexOptions.IgnoreCase))
+                {
+                    var c = Regex.Match(cond.Trim(), "^(?<f>\\[[^\\]]+\\]|[^\\s=<>]+)\\s*(?<op><>|=)\\s*(?<v>'[^']*'|\\S+)$");
+                    if (!c.Success) throw new FormatException("Die SQL-Anweisung ist ungültig.");
+                    int i = col(c.Groups["f"].Value);
+                    string v = c.Groups["v"].Value.Trim('\'');
+                    bool eq = c.Groups["op"].Value == "=";
+                    rows = rows.Where(r => string.Equals(r.ElementAtOrDefault(i) ?? "", v, StringComparison.OrdinalIgnoreCase) == eq).ToList();
+                }
+            if (q.Groups["order"].Success)
+            {
+                var o = Regex.Match(q.Groups["order"].Value.Trim(), "^(?<f>.+?)(\\s+(?<d>ASC|DESC))?$", RegexOptions.IgnoreCase);
+                int i = col(o.Groups["f"].Value);
+                rows = o.Groups["d"].Value.Equals("DESC", StringComparison.OrdinalIgnoreCase)
+                    ? rows.OrderByDescending(r => r.ElementAtOrDefault(i)) : rows.OrderBy(r => r.ElementAtOrDefault(i));
+            }
+            string cols = q.Groups["cols"].Value.Trim();
+            int[] take = cols == "*" ? Enumerable.Range(0, src.names.Count).ToArray() : cols.Split(',').Select(col).ToArray();
+            var table = new List<string[]>();
+            if (heading) table.Add(take.Select(i => src.names[i]).ToArray());
+            table.AddRange(rows.Select(r => take.Select(i => r.ElementAtOrDefault(i) ?? "").ToArray()));
+            if (table.Count == 0) table.Add(take.Select(i => "").ToArray());
+            return table.ToArray();
+        }
+    }
+
+    // ------------------------------------------------------------------ mail merge: field names, commands
+
+    public partial class MailMergeDataSource
+    {
+        public MailMergeFieldNames FieldNames => new MailMergeFieldNames(names);
+    }
+
+    public class MailMergeFieldNames : IEnumerable
+    {
+        readonly List<MailMergeFieldName> list;
+        internal MailMergeFieldNames(IEnumerable<string> names) { list = names.Select(n => new MailMergeFieldName(n)).ToList(); }
+        public int Count => list.Count;
+        public MailMergeFieldName this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
+    }
+
+    public class MailMergeFieldName
+    {
+        internal MailMergeFieldName(string name) { Name = name; }
+        public string Name { get; }
+    }
+
+    /// <summary>The mail-merge commands of Word's ribbon that ExecuteMso runs; the dialogs among them only named.</summary>
+    sealed class MailMergeCommands : WordExtension
+    {
+        static readonly Dictionary<string, WdMailMergeMainDocType> start = new Dictionary<string, WdMailMergeMainDocType>
+        {
+            { "MailMergeStartLetters", WdMailMergeMainDocType.wdFormLetters }, { "MailMergeStartEnvelopes", WdMailMergeMainDocType.wdEnvelopes },
+            { "MailMergeStartLabels", WdMailMergeMainDocType.wdMailingLabels }, { "MailMergeStartDirectory", WdMailMergeMainDocType.wdCatalog },
+            { "MailMergeResetDocument", WdMailMergeMainDocType.wdNotAMergeDocument }
+        };
+        static readonly Dictionary<string, string> dialogs = new Dictionary<string, string>
+        {
+            { "EnvelopesAndLabelsDialog", "Umschläge und Etiketten" }, { "LabelsDialog", "Etiketten" }
+        };
+        static readonly HashSet<Core.CommandBars> joined = new HashSet<Core.CommandBars>();
+
+        public override void Opened(Document doc, WordprocessingDocument package)
+        {
+            var app = doc.Application;
+            var bars = app.CommandBars;
+            if (!joined.Add(bars)) return;
+            var other = bars.Execute;
+            bars.Execute = id =>
+            {
+                if (start.TryGetValue(id, out var type)) { app.ActiveDocument.MailMerge.MainDocumentType = type; Application.Changes++; }
+                else if (dialogs.TryGetValue(id, out var title)) WinForms.MessageBox.Show("Dialogfeld \"" + title + "\" (" + id + ")", "Microsoft Word");
+                else other(id);
+            };
+        }
+
+        /// <summary>The field marks written as Word writes them: w:fldChar begin, separate, end; the code as w:instrText.</summary>
+        public override void Saving(Document doc, WordprocessingDocument package)
+        {
+            var body = package.MainDocumentPart?.Document?.Body;
+            if (body == null) return;
+            var open = new Stack<bool>();   // per open field: still in its code
+            foreach (var run in body.Descendants<W.Run>().ToList())
+            {
+                var text = run.GetFirstChild<W.Text>();
+                if (text == null || (text.Text.IndexOfAny(new[] { Field.Begin, Field.Separator, Field.End }) < 0 && !(open.Count > 0 && open.Peek()))) continue;
+                var parts = new List<W.Run>();
+                var sb = new StringBuilder();
+                Action flush = () =>
+                {
+                    if (sb.Length == 0) return;
+                    var r = new W.Run();
+                    if (run.RunProperties != null) r.Append(run.RunProperties.CloneNode(true));
+                    r.Append(open.Count > 0 && open.Peek() ? (OpenXmlElement)new W.FieldCode(sb.ToString()) { Space = SpaceProcessingModeValues.Preserve }
+                                                 : new W.Text(sb.ToString()) { Space = SpaceProcessingModeValues.Preserve });
+                    parts.Add(r); sb.Clear();
+                };
+                foreach (char ch in text.Text)
+                {
+                    var kind = ch == Field.Begin ? W.FieldCharValues.Begin : ch == Field.Separator ? W.FieldCharValues.Separate : ch == Field.End ? W.FieldCharValues.End : (W.FieldCharValues?)null;
+                    if (kind == null) { sb.Append(ch); continue; }
+                    flush();
+                    parts.Add(new W.Run(new W.FieldChar { FieldCharType = kind.Value }));
+                    if (ch == Field.Begin) open.Push(true);
+                    else if (ch == Field.Separator && open.Count > 0) { open.Pop(); open.Push(false); }
+                    else if (open.Count > 0) open.Pop();
+                }
+                flush();
+                foreach (var r in parts) run.InsertBeforeSelf(r);
+                run.Remove();
+            }
+        }
+
+        /// <summary>The fields kept in the main text, with their codes (nested ones as { }).</summary>
+        public override void Describe(Document doc, List<string> lines)
+        {
+            WordWindow.Forget();
+            foreach (var f in doc.FieldList.Where(x => x.InText && x.range.story == doc.Main).OrderBy(x => x.range.start).ToList())
+            {
+                if (doc.FieldList.Any(o => o != f && o.InText && o.range.story == f.range.story && o.range.start < f.range.start && o.range.end >= f.range.end)) continue;
+                string all = Field.Readable(f.range.story, f.range.start, f.range.end);
+                lines.Add("[Feld " + all + ": " + f.Result.Text.Replace("\r\a", " ").Replace("\r", " / ").Trim() + "]");
+            }
+        }
+    }
+
+    internal partial class WordWindow
+    {
+        /// <summary>Field marks and codes are not shown (Word shows the results). The window asks for the characters in
+        /// order: the state of the open fields is carried on from the last call (reset after each listing).</summary>
+        internal static bool FieldCodeAt(Story st, int i)
+        {
+            if (st != seen || i < seenAt || st.Length != seenLength) { seen = st; seenAt = 0; seenLength = st.Length; open.Clear(); }
+            for (; seenAt < i; seenAt++)
+            {
+                char c = st.T[seenAt];
+                if (c == Field.Begin) open.Push(true);
+                else if (c == Field.Separator && open.Count > 0) { open.Pop(); open.Push(false); }
+                else if (c == Field.End && open.Count > 0) open.Pop();
+            }
+            char ch = st.T[i];
+            return ch == Field.Begin || ch == Field.Separator || ch == Field.End || open.Contains(true);
+        }
+
+        static Story seen;
+        static int seenAt, seenLength;
+        static readonly Stack<bool> open = new Stack<bool>();   // per open field: still in its code
+        internal static void Forget() { seen = null; }
+    }
+
+    // ------------------------------------------------------------------ the mail-merge insert dialogs
+
+    public partial class Dialogs
+    {
+        readonly Application app;
+        internal Dialogs(Application app) { this.app = app; }
+        public Dialog this[WdWordDialog Index] => new Dialog(app, Index);
+    }
+
+    /// <summary>A built-in dialog: a plain box asking what Word's asks; OK inserts the field at the selection.</summary>
+    public partial class Dialog
+    {
+        readonly Application app;
+        readonly WdWordDialog kind;
+        internal Dialog(Application app, WdWordDialog kind) { this.app = app; this.kind = kind; }
+
+        /// <summary>-1 for OK, 0 for Cancel.</summary>
+        public int Show([Optional] ref object TimeOut)
+        {
+            string title; string[] asks; string[] given;
+            var doc = app.ActiveDocument;
+            switch (kind)
+            {
+                case WdWordDialog.wdDialogMailMergeInsertAsk: title = "Bedingungsfeld einfügen: FRAGE"; asks = new[] { "Textmarke", "Eingabeaufforderung", "Standardtext für Textmarke" }; given = new[] { "Antwort", "", "" }; break;
+                case WdWordDialog.wdDialogMailMergeInsertFillIn: title = "Bedingungsfeld einfügen: EINGEBEN"; asks = new[] { "Eingabeaufforderung", "Standardtext" }; given = new[] { "", "" }; break;
+                case WdWordDialog.wdDialogMailMergeInsertSet: title = "Bedingungsfeld einfügen: TEXTMARKE BESTIMMEN"; asks = new[] { "Textmarke", "Wert" }; given = new[] { "Textmarke1", "" }; break;
+                default:
+                    title = "Datenbank einfügen"; asks = new[] { "Datenquelle", "Abfrage" };
+                    string src = doc.MailMerge.DataSource.Name;
+                    given = new[] { src, "SELECT * FROM " + Path.GetFileName(src) };
+                    break;
+            }
+            var boxes = asks.Select((a, i) => new WinForms.TextBox { Name = "ask" + i, Text = given[i], Width = 320 }).ToArray();
+            using (var form = new WinForms.Form { Text = title, FormBorderStyle = WinForms.FormBorderStyle.FixedDialog, MinimizeBox = false, MaximizeBox = false, StartPosition = WinForms.FormStartPosition.CenterScreen, AutoSize = true, AutoSizeMode = WinForms.AutoSizeMode.GrowAndShrink })
+            {
+                var grid = new WinForms.FlowLayoutPanel { FlowDirection = WinForms.FlowDirection.TopDown, AutoSize = true, Dock = WinForms.DockStyle.Fill };
+                for (int i = 0; i < asks.Length; i++) { grid.Controls.Add(new WinForms.Label { Text = asks[i], AutoSize = true }); grid.Controls.Add(boxes[i]); }
+                var ok = new WinForms.Button { Text = "OK", DialogResult = WinForms.DialogResult.OK };
+                var cancel = new WinForms.Button { Text = "Abbrechen", DialogResult = WinForms.DialogResult.Cancel };
+                var buttons = new WinForms.FlowLayoutPanel { AutoSize = true };
+                buttons.Controls.AddRange(new WinForms.Control[] { ok, cancel });
+                grid.Controls.Add(buttons);
+                form.Controls.Add(grid);
+                form.AcceptButton = ok; form.CancelButton = cancel;
+                if (form.ShowDialog() != WinForms.DialogResult.OK) return 0;
+            }
+            string[] v = boxes.Select(b => b.Text).ToArray();
+            Func<string, string> q = s => "\"" + s + "\"";
+            object type, text;
+            switch (kind)
+            {
+                case WdWordDialog.wdDialogMailMergeInsertAsk: type = WdFieldType.wdFieldAsk; text = v[0] + " " + q(v[1]) + (v[2] != "" ? " \\d " + q(v[2]) : ""); break;
+                case WdWordDialog.wdDialogMailMergeInsertFillIn: type = WdFieldType.wdFieldFillIn; text = q(v[0]) + (v[1] != "" ? " \\d " + q(v[1]) : ""); break;
+                case WdWordDialog.wdDialogMailMergeInsertSet: type = WdFieldType.wdFieldSet; text = v[0] + " " + q(v[1]); break;
+                default: type = WdFieldType.wdFieldDatabase; text = "\\d " + q(v[0].Replace("\\", "\\\\")) + " \\s " + q(v[1]) + " \\h"; break;
+            }
+            object keep = false;
+            var at = app.Selection.Range;
+            doc.Fields.Add(at, ref type, ref text, ref keep);
+            return -1;
+        }
+    }
+}
+
+// Stand-in for Microsoft Word (Microsoft.Office.Interop.Word), part for 009_OpenXMLSDK04: Word merges a document
+// embedded as w:altChunk (its WordprocessingML import part) into the text when it opens the file; here the chunk's
+// paragraphs are read into the main text in its place, so the Word window shows them.
+namespace Microsoft.Office.Interop.Word
+{
+    sealed class AltChunkReader : WordExtension
+    {
+        public override bool ReadElement(Document doc, Story story, OpenXmlElement e)
+        {
+            if (!(e is W.AltChunk chunk)) return false;
+            var main = e.Ancestors<W.Document>().FirstOrDefault()?.MainDocumentPart;
+            if (main == null || chunk.Id?.Value == null || !main.TryGetPartById(chunk.Id.Value, out var part)
+                || !part.ContentType.Contains("wordprocessingml")) return false;
+            using (var s = part.GetStream())
+            using (var ms = new MemoryStream())
+            {
+                s.CopyTo(ms);
+                ms.Position = 0;
+                using (var pkg = WordprocessingDocument.Open(ms, false))
+                    foreach (var p in pkg.MainDocumentPart.Document.Body.Descendants<W.Paragraph>())
+                    {
+                        foreach (char ch in string.Concat(p.Descendants<W.Text>().Select(t => t.Text))) { story.T.Append(ch); story.F.Add(new Fmt()); }
+                        var mark = new Fmt();
+                        mark.P["Style"] = "Standard";
+                        story.T.Append('\r'); story.F.Add(mark);
+                    }
+            }
+            return true;
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 013_Kap05CS calls:
+// Find and Replace (plain text with Word's ^ codes, and Word's wildcard patterns), the text retrieval mode,
+// story ranges, header/footer shapes with text frames, headers, footers and fields read from a .docx,
+// field codes and their update (INCLUDETEXT), Range.Calculate and MoveStartWhile, ScreenUpdating,
+// Options, AutomationSecurity and the WordBasic object with FileNameInfo$ (reached by reflection).
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdFindWrap { wdFindStop = 0, wdFindContinue = 1, wdFindAsk = 2 }
+    public enum WdReplace { wdReplaceNone = 0, wdReplaceOne = 1, wdReplaceAll = 2 }
+
+    public partial class Range
+    {
+        Find find;
+        TextRetrievalMode retrieval;
+        /// <summary>The range's Find: a hit redefines the range to the found text.</summary>
+        public Find Find => find ?? (find = new Find(this));
+        public TextRetrievalMode TextRetrievalMode => retrieval ?? (retrieval = new TextRetrievalMode());
+    }
+
+    public partial class TextRetrievalMode
+    {
+        public bool IncludeFieldCodes { get; set; }
+        public bool IncludeHiddenText { get; set; }
+    }
+
+    public partial class Replacement
+    {
+        public string Text { get; set; } = "";
+        public void ClearFormatting() { }
+    }
+
+    /// <summary>Find and replace over the text of the range's story, as Word does it: plain text (case-insensitive
+    /// unless MatchCase; ^p ^t ^# ^$ ^? ^^) or Word wildcards (? * @ [] [!] {n,m} {n;m} &lt; &gt; () \).</summary>
+    public partial class Find
+    {
+        readonly Range r;
+        bool afterHit;
+        internal Find(Range r) { this.r = r; }
+
+        public string Text { get; set; } = "";
+        public Replacement Replacement { get; } = new Replacement();
+        public bool Found { get; private set; }
+        public bool MatchCase { get; set; }
+        public bool MatchWholeWord { get; set; }
+        public bool MatchWildcards { get; set; }
+        public bool Forward { get; set; } = true;
+        public WdFindWrap Wrap { get; set; } = WdFindWrap.wdFindStop;
+        public void ClearFormatting() { }
+
+        public bool Execute([Optional] ref object FindText, [Optional] ref object MatchCase, [Optional] ref object MatchWholeWord,
+            [Optional] ref object MatchWildcards, [Optional] ref object MatchSoundsLike, [Optional] ref object MatchAllWordForms,
+            [Optional] ref object Forward, [Optional] ref object Wrap, [Optional] ref object Format, [Optional] ref object ReplaceWith,
+            [Optional] ref object Replace, [Optional] ref object MatchKashida, [Optional] ref object MatchDiacritics,
+            [Optional] ref object MatchAlefHamza, [Optional] ref object MatchControl)
+        {
+            if (Wd.Given(FindText)) Text = FindText.ToString();
+            if (Wd.Given(MatchCase)) this.MatchCase = Wd.True(MatchCase);
+            if (Wd.Given(MatchWholeWord)) this.MatchWholeWord = Wd.True(MatchWholeWord);
+            if (Wd.Given(MatchWildcards)) this.MatchWildcards = Wd.True(MatchWildcards);
+            if (Wd.Given(Forward)) this.Forward = Wd.True(Forward);
+            if (Wd.Given(Wrap)) this.Wrap = Wd.Arg(Wrap, WdFindWrap.wdFindStop);
+            if (Wd.Given(ReplaceWith)) Replacement.Text = ReplaceWith.ToString();
+            var how = Wd.Arg(Replace, WdReplace.wdReplaceNone);
+
+            var rx = Pattern();
+            var story = r.story;
+            string text = story.Text;
+            if (how == WdReplace.wdReplaceAll)
+            {
+                int a = r.start, b = r.end;
+                if (a == b) { b = story.Length; if (this.Wrap == WdFindWrap.wdFindContinue) a = 0; }
+                var hits = rx.Matches(text.Substring(0, b)).Cast<Match>().Where(m => m.Index >= a && m.Length > 0).ToList();
+                for (int i = hits.Count - 1; i >= 0; i--) Put(hits[i], hits[i].Index);
+                int codes = ReplaceInFieldCodes(rx);
+                Found = hits.Count > 0 || codes > 0;
+                afterHit = false;
+                return Found;
+            }
+
+            Match hit = null;
+            int from = afterHit ? (this.Forward ? r.end : 0) : r.start;
+            int to = afterHit ? (this.Forward ? story.Length : r.start) : (r.start == r.end ? story.Length : r.end);
+            hit = Search(rx, text, from, to);
+            if (hit == null && this.Wrap == WdFindWrap.wdFindContinue && (afterHit || r.start == r.end))
+                hit = this.Forward ? Search(rx, text, 0, from) : Search(rx, text, to, story.Length);
+            Found = hit != null;
+            afterHit = Found;
+            if (!Found) return false;
+            r.start = hit.Index; r.end = hit.Index + hit.Length;
+            if (how == WdReplace.wdReplaceOne)
+            {
+                int n = Put(hit, hit.Index);
+                r.start = hit.Index; r.end = hit.Index + n;
+            }
+            return true;
+        }
+
+        Match Search(Regex rx, string text, int from, int to)
+        {
+            var all = rx.Matches(text.Substring(0, Math.Max(0, to))).Cast<Match>().Where(m => m.Index >= from && m.Length > 0);
+            return this.Forward ? all.FirstOrDefault() : all.LastOrDefault();
+        }
+
+        /// <summary>Replaces the hit at pos with the replacement (formatted as the hit's first character); returns its length.</summary>
+        int Put(Match m, int pos)
+        {
+            string with = Expand(Replacement.Text, m);
+            var story = r.story;
+            var fmt = story.F[pos].Clone();
+            story.Remove(pos, pos + m.Length);
+            story.Insert(pos, with, null, fmt);
+            return Wd.Marks(with).Length;
+        }
+
+        /// <summary>With IncludeFieldCodes set, the codes of the fields of the range are searched and replaced too.</summary>
+        int ReplaceInFieldCodes(Regex rx)
+        {
+            if (!r.TextRetrievalMode.IncludeFieldCodes) return 0;
+            int n = 0;
+            foreach (Field f in r.Fields)
+            {
+                string code = rx.Replace(f.code, m => Expand(Replacement.Text, m));
+                if (code != f.code) { f.code = code; n++; r.Document.Saved = false; }
+            }
+            return n;
+        }
+
+        string Expand(string with, Match m)
+        {
+            var sb = new StringBuilder();
+            for (int i = 0; i < with.Length; i++)
+            {
+                char c = with[i];
+                char n = i + 1 < with.Length ? with[i + 1] : '\0';
+                if (c == '^' && n != '\0')
+                {
+                    i++;
+                    sb.Append(n == 'p' ? "\r" : n == 't' ? "\t" : n == '&' ? m.Value : n == '^' ? "^" : "^" + n);
+                }
+                else if (c == '\\' && MatchWildcards && char.IsDigit(n)) { sb.Append(m.Groups[n - '0'].Value); i++; }
+                else if (c == '\\' && MatchWildcards && n != '\0') { sb.Append(n); i++; }
+                else sb.Append(c);
+            }
+            return sb.ToString();
+        }
+
+        internal Regex Pattern()
+        {
+            string p = MatchWildcards ? Wildcards(Text) : Plain(Text);
+            if (MatchWholeWord && !MatchWildcards) p = @"(?<!\w)" + p + @"(?!\w)";
+            var opt = RegexOptions.CultureInvariant | RegexOptions.Singleline;
+            if (!MatchCase && !MatchWildcards) opt |= RegexOptions.IgnoreCase;
+            return new Regex(p, opt);
+        }
+
+        static string Caret(char n)
+        {
+            switch (n)
+            {
+                case 'p': return "\r(?!\a)";   // not the end-of-cell marks
+                case 't': return "\t";
+                case '#': return "[0-9]";
+                case '$': return @"\p{L}";
+                case '?': return ".";
+                case 'l': return "\v";
+                case 'm': return "\f";
+                default: return Regex.Escape(n.ToString());
+            }
+        }
+
+        static string Plain(string s)
+        {
+            var sb = new StringBuilder();
+            for (int i = 0; i < s.Length; i++)
+            {
+                if (s[i] == '^' && i + 1 < s.Length) sb.Append(Caret(s[++i]));
+                else sb.Append(s[i] == '\r' ? "\r(?!\a)" : Regex.Escape(s[i].ToString()));
+            }
+            return sb.ToString();
+        }
+
+        static string Wildcards(string s)
+        {
+            var sb = new StringBuilder();
+            for (int i = 0; i < s.Length; i++)
+            {
+                char c = s[i];
+                switch (c)
+                {
+                    case '\\': if (i + 1 < s.Length) sb.Append(Regex.Escape(s[++i].ToString())); break;
+                    case '^': if (i + 1 < s.Length) sb.Append(Caret(s[++i])); break;
+                    case '?': sb.Append('.'); break;
+                    case '*': sb.Append(".*?"); break;
+                    case '@': sb.Append('+'); break;
+                    case '<': sb.Append(@"\b(?=\w)"); break;
+                    case '>': sb.Append(@"\b(?<=\w)"); break;
+                    case '(': case ')': sb.Append(c); break;
+                    case '[':
+                        {
+                            int e = s.IndexOf(']', i + 1);
+                            if (e < 0) { sb.Append(@"\["); break; }
+                            string set = s.Substring(i + 1, e - i - 1);
+                            bool not = set.StartsWith("!");
+                            if (not) set = set.Substring(1);
+                            sb.Append('[').Append(not ? "^" : "").Append(set.Replace(@"\", @"\\").Replace("[", @"\[").Replace("^", @"\^")).Append(']');
+                            i = e;
+                            break;
+                        }
+                    case '{':
+                        {
+                            int e = s.IndexOf('}', i + 1);
+                            if (e < 0) { sb.Append(@"\{"); break; }
+                            sb.Append('{').Append(s.Substring(i + 1, e - i - 1).Replace(';', ',')).Append('}');
+                            i = e;
+                            break;
+                        }
+                    default: sb.Append(Regex.Escape(c.ToString())); break;
+                }
+            }
+            return sb.ToString();
+        }
+    }
+
+    // ------------------------------------------------------------------ application: options, security, WordBasic
+
+    public partial class Application
+    {
+        Options options;
+        object basic;
+        bool screenUpdating = true;
+        public Options Options => options ?? (options = new Options());
+        /// <summary>Whether macros of files opened from code may run (this stand-in runs none).</summary>
+        public MsoAutomationSecurity AutomationSecurity { get; set; } = MsoAutomationSecurity.msoAutomationSecurityLow;
+        /// <summary>While false, the Word window is not redrawn.</summary>
+        public bool ScreenUpdating
+        {
+            get { return screenUpdating; }
+            set { screenUpdating = value; if (form != null && !form.IsDisposed) form.Updating(value); }
+        }
+        /// <summary>The WordBasic object: late bound, its commands have names such as "FileNameInfo$".</summary>
+        public object WordBasic => basic ?? (basic = Activator.CreateInstance(WordBasicCommands.Type));
+    }
+
+    internal partial class WordWindow
+    {
+        internal void Updating(bool on) { if (on) { timer.Start(); Sync(); } else timer.Stop(); }
+    }
+
+    public partial class Options
+    {
+        /// <summary>WordPerfect navigation keys (PgUp, PgDn, Home, End, Esc as in WordPerfect).</summary>
+        public bool WPDocNavKeys { get; set; }
+        /// <summary>WordPerfect help: WordPerfect keys show help instead of acting.</summary>
+        public bool WPHelp { get; set; }
+    }
+
+    /// <summary>The WordBasic commands; the type callers see is made at run time, because "FileNameInfo$" is no C# name.</summary>
+    public class WordBasicCommands
+    {
+        static Type type;
+        internal static Type Type
+        {
+            get
+            {
+                if (type != null) return type;
+                var asm = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName("WordBasic"), AssemblyBuilderAccess.Run);
+                var tb = asm.DefineDynamicModule("WordBasic").DefineType("WordBasic", TypeAttributes.Public | TypeAttributes.Class, typeof(WordBasicCommands));
+                tb.DefineDefaultConstructor(MethodAttributes.Public);
+                var m = tb.DefineMethod("FileNameInfo$", MethodAttributes.Public, typeof(string), new[] { typeof(object), typeof(int) });
+                var il = m.GetILGenerator();
+                il.Emit(OpCodes.Ldarg_0); il.Emit(OpCodes.Ldarg_1); il.Emit(OpCodes.Ldarg_2);
+                il.Emit(OpCodes.Call, typeof(WordBasicCommands).GetMethod(nameof(FileNameInfo), BindingFlags.Instance | BindingFlags.NonPublic));
+                il.Emit(OpCodes.Ret);
+                return type = tb.CreateType();
+            }
+        }
+
+        /// <summary>FileNameInfo$(name, type): 1 full path, 2 the name alone when in the current folder (else the full
+        /// path), 3 name with extension, 4 name without extension, 5 the folder with its closing backslash, 6 the UNC
+        /// path (empty for a local drive).</summary>
+        protected string FileNameInfo(object FileName, int InfoType)
+        {
+            string name = Convert.ToString(FileName);
+            bool rooted = name.StartsWith(@"\") || name.StartsWith("/") || (name.Length > 1 && name[1] == ':');
+            string cur = Environment.CurrentDirectory;
+            string full = rooted ? name : cur.TrimEnd('\\', '/') + System.IO.Path.DirectorySeparatorChar + name;
+            int cut = full.LastIndexOfAny(new[] { '\\', '/' }) + 1;
+            string folder = full.Substring(0, cut), file = full.Substring(cut);
+            int dot = file.LastIndexOf('.');
+            switch (InfoType)
+            {
+                case 1: return full;
+                case 2: return string.Equals(folder.TrimEnd('\\', '/'), cur.TrimEnd('\\', '/'), StringComparison.OrdinalIgnoreCase) ? file : full;
+                case 3: return file;
+                case 4: return dot < 0 ? file : file.Substring(0, dot);
+                case 5: return folder;
+                case 6: return full.StartsWith(@"\\") ? full : "";
+                default: throw Wd.Error("Ungültiger Parameter", unchecked((int)0x800A1066));
+            }
+        }
+    }
+
+    // ------------------------------------------------------------------ ranges: MoveStartWhile, Calculate, story ranges
+
+    public partial class Range
+    {
+        /// <summary>Moves Start while the characters are in Cset, at most Count of them (negative or wdBackward:
+        /// backward); returns the characters moved (negative backward).</summary>
+        public int MoveStartWhile(ref object Cset, [Optional] ref object Count)
+        {
+            string set = Convert.ToString(Cset);
+            int n = Wd.Arg(Count, (int)WdConstants.wdForward), moved = 0;
+            if (n < 0) while (moved > n && start > 0 && set.IndexOf(story.T[start - 1]) >= 0) { start--; moved--; }
+            else
+            {
+                while (moved < n && start < story.Length && set.IndexOf(story.T[start]) >= 0) { start++; moved++; }
+                if (end < start) end = start;
+            }
+            return moved;
+        }
+
+        /// <summary>Works out the arithmetic expression the range holds (+ - * / % ^, parentheses, decimal comma or point).</summary>
+        public float Calculate()
+        {
+            string x = Text.Replace("\r", "").Replace("\a", "").Trim();
+            int i = 0;
+            double v = Calc.Sum(x, ref i);
+            Calc.Skip(x, ref i);
+            if (i < x.Length || x.Length == 0) throw Wd.Error("Syntaxfehler", unchecked((int)0x800A13E9));
+            return (float)v;
+        }
+
+        static class Calc
+        {
+            internal static void Skip(string x, ref int i) { while (i < x.Length && char.IsWhiteSpace(x[i])) i++; }
+            static bool Next(string x, ref int i, char c) { Skip(x, ref i); if (i < x.Length && x[i] == c) { i++; return true; } return false; }
+            internal static double Sum(string x, ref int i)
+            {
+                double v = Product(x, ref i);
+                while (true)
+                {
+                    if (Next(x, ref i, '+')) v += Product(x, ref i);
+                    else if (Next(x, ref i, '-')) v -= Product(x, ref i);
+                    else return v;
+                }
+            }
+            static double Product(string x, ref int i)
+            {
+                double v = Power(x, ref i);
+                while (true)
+                {
+                    if (Next(x, ref i, '*')) v *= Power(x, ref i);
+                    else if (Next(x, ref i, '/')) v /= Power(x, ref i);
+                    else return v;
+                }
+            }
+            static double Power(string x, ref int i)
+            {
+                double v = Unit(x, ref i);
+                if (Next(x, ref i, '%')) v /= 100;
+                return Next(x, ref i, '^') ? Math.Pow(v, Power(x, ref i)) : v;
+            }
+            static double Unit(string x, ref int i)
+            {
+                if (Next(x, ref i, '-')) return -Unit(x, ref i);
+                if (Next(x, ref i, '('))
+                {
+                    double v = Sum(x, ref i);
+                    if (!Next(x, ref i, ')')) throw Wd.Error("Syntaxfehler", unchecked((int)0x800A13E9));
+                    return v;
+                }
+                Skip(x, ref i);
+                int a = i;
+                while (i < x.Length && (char.IsDigit(x[i]) || x[i] == ',' || x[i] == '.')) i++;
+                if (!double.TryParse(x.Substring(a, i - a).Replace(',', '.'), NumberStyles.Float, CultureInfo.InvariantCulture, out double d))
+                    throw Wd.Error("Syntaxfehler", unchecked((int)0x800A13E9));
+                return d;
+            }
+        }
+    }
+
+    public partial class Document
+    {
+        internal readonly List<Shape> HeaderShapeList = new List<Shape>();
+        /// <summary>The first story of each kind the document has, the main text first.</summary>
+        public StoryRanges StoryRanges => new StoryRanges(this);
+    }
+
+    public partial class StoryRanges : IEnumerable
+    {
+        readonly List<Story> list;
+        internal StoryRanges(Document doc)
+        {
+            list = doc.Stories.GroupBy(st => st.Type).OrderBy(g => g.Key).Select(g => g.First()).ToList();
+        }
+        public int Count => list.Count;
+        public Range this[WdStoryType Index]
+        {
+            get
+            {
+                var st = list.FirstOrDefault(x => x.Type == Index) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                return new Range(st, 0, st.Length);
+            }
+        }
+        public IEnumerator GetEnumerator() { return list.Select(st => new Range(st, 0, st.Length)).ToList().GetEnumerator(); }
+    }
+
+    // ------------------------------------------------------------------ header shapes with text frames
+
+    public partial class HeaderFooter
+    {
+        /// <summary>As in Word: the shapes of all headers and footers of the document.</summary>
+        public Shapes Shapes => new Shapes(section.doc, section.doc.HeaderShapeList);
+    }
+
+    public partial class Shape
+    {
+        internal TextFrame frame;
+        public TextFrame TextFrame => frame ?? throw Wd.Error("Diese Form hat keinen Textrahmen.");
+    }
+
+    public partial class TextFrame
+    {
+        internal readonly Story story;
+        internal TextFrame(Story story) { this.story = story; }
+        /// <summary>-1 when the frame holds text, else 0.</summary>
+        public int HasText => story.Text.Trim('\r', '\a', ' ').Length > 0 ? -1 : 0;
+        public Range TextRange => new Range(story, 0, Math.Max(0, story.Length - 1));
+    }
+
+    // ------------------------------------------------------------------ fields: update
+
+    public partial class Fields
+    {
+        /// <summary>Works out each field's result again; returns 0, or the number of the first field that failed.</summary>
+        public int Update()
+        {
+            int i = 0, failed = 0;
+            foreach (Field f in this.Cast<Field>().ToList())
+            {
+                i++;
+                if (!f.UpdateResult() && failed == 0) failed = i;
+            }
+            return failed;
+        }
+    }
+
+    public partial class Field
+    {
+        /// <summary>PAGE and NUMPAGES as the document shows them, INCLUDETEXT the text of its file; others stay.</summary>
+        internal bool UpdateResult()
+        {
+            if (InText) return UpdateInText();
+            string result;
+            bool ok = true;
+            var words = Regex.Match(code ?? "", "^\\s*(\\S+)\\s*(\"(?<q>[^\"]*)\"|(?<q>\\S+))?");
+            string kind = words.Groups[1].Value.ToUpperInvariant();
+            if (Type == WdFieldType.wdFieldPage || Type == WdFieldType.wdFieldNumPages) result = Evaluate(range.story, range.start);
+            else if (kind == "INCLUDETEXT")
+            {
+                string path = Wd.Local(words.Groups["q"].Value.Replace(@"\\", @"\"));
+                if (!System.IO.File.Exists(path)) { result = "Fehler! Datei nicht gefunden."; ok = false; }
+                else
+                {
+                    var bytes = System.IO.File.ReadAllBytes(path);
+                    if (bytes.Length > 1 && bytes[0] == 'P' && bytes[1] == 'K')
+                    {
+                        var d = new Document(doc.Application);
+                        DocxIO.Read(d, bytes);
+                        result = d.Main.Text.TrimEnd('\r');
+                    }
+                    else result = System.IO.File.ReadAllText(path).TrimEnd('\r', '\n');
+                }
+            }
+            else return true;
+            var st = range.story;
+            int a = range.start;
+            st.RemoveContent(a, range.end);
+            int p = st.Insert(a, result);
+            range.start = p; range.end = p + Wd.Marks(result).Length;
+            return ok;
+        }
+    }
+
+    // ------------------------------------------------------------------ reading fields, headers, footers, text boxes
+
+    /// <summary>Reads field codes (w:fldChar/w:instrText) of the main text, the headers and footers of the document's
+    /// section with their text boxes; lists the fields and the text boxes in the Word window.</summary>
+    sealed class StoryReader : WordExtension
+    {
+        sealed class Open { internal StringBuilder Code = new StringBuilder(); internal int Result = -1; }
+        readonly Dictionary<Story, Stack<Open>> open = new Dictionary<Story, Stack<Open>>();
+
+        static WdFieldType TypeOf(string code)
+        {
+            switch (code.Trim().Split(' ')[0].ToUpperInvariant())
+            {
+                case "PAGE": return WdFieldType.wdFieldPage;
+                case "NUMPAGES": return WdFieldType.wdFieldNumPages;
+                case "INCLUDETEXT": return (WdFieldType)68;
+                case "INCLUDEPICTURE": return (WdFieldType)67;
+                case "HYPERLINK": return (WdFieldType)88;
+                default: return WdFieldType.wdFieldEmpty;
+            }
+        }
+
+        /// <summary>Only watches (returns false): other parts read form and merge fields from the same elements.</summary>
+        public override bool ReadElement(Document doc, Story story, OpenXmlElement e)
+        {
+            if (!open.TryGetValue(story, out var stack)) open[story] = stack = new Stack<Open>();
+            if (e is W.FieldChar fc)
+            {
+                var t = fc.FieldCharType?.Value;
+                if (t == W.FieldCharValues.Begin) stack.Push(new Open());
+                else if (t == W.FieldCharValues.Separate && stack.Count > 0) stack.Peek().Result = story.Length;
+                else if (t == W.FieldCharValues.End && stack.Count > 0)
+                {
+                    var f = stack.Pop();
+                    string code = f.Code.ToString().Trim();
+                    string kind = code.Split(' ')[0].ToUpperInvariant();
+                    if (!kind.StartsWith("FORM") && kind != "MERGEFIELD")
+                        doc.FieldList.Add(new Field(doc, TypeOf(code), code) { range = new Range(story, f.Result < 0 ? story.Length : f.Result, story.Length) });
+                }
+            }
+            else if (e is W.FieldCode ic && stack.Count > 0) stack.Peek().Code.Append(ic.Text);
+            return false;
+        }
+
+        public override void Opened(Document doc, WordprocessingDocument package)
+        {
+            open.Clear();
+            var main = package.MainDocumentPart;
+            if (!(doc.SectPr is W.SectionProperties sp)) return;
+            foreach (var hr in sp.Elements<W.HeaderReference>())
+                Fill(doc, Part(doc, hr.Type?.Value, false), (main.GetPartById(hr.Id) as HeaderPart)?.Header);
+            foreach (var fr in sp.Elements<W.FooterReference>())
+                Fill(doc, Part(doc, fr.Type?.Value, true), (main.GetPartById(fr.Id) as FooterPart)?.Footer);
+            open.Clear();
+        }
+
+        static HeaderFooter Part(Document doc, W.HeaderFooterValues? type, bool footer)
+        {
+            var i = type == W.HeaderFooterValues.First ? WdHeaderFooterIndex.wdHeaderFooterFirstPage
+                  : type == W.HeaderFooterValues.Even ? WdHeaderFooterIndex.wdHeaderFooterEvenPages : WdHeaderFooterIndex.wdHeaderFooterPrimary;
+            return doc.LastSection.Part(i, footer);
+        }
+
+        void Fill(Document doc, HeaderFooter hf, OpenXmlElement root)
+        {
+            if (root == null) return;
+            var st = hf.Story;
+            st.Reset("");
+            Blocks(doc, st, root);
+            if (st.Length == 0) st.Reset("\r");
+        }
+
+        void Blocks(Document doc, Story st, OpenXmlElement root)
+        {
+            foreach (var p in root.Elements<W.Paragraph>())
+            {
+                Walk(doc, st, p);
+                var f = new Fmt();
+                f.P["Style"] = p.ParagraphProperties?.ParagraphStyleId?.Val?.Value ?? "Standard";
+                st.T.Append('\r'); st.F.Add(f);
+            }
+        }
+
+        void Walk(Document doc, Story st, OpenXmlElement e)
+        {
+            ReadElement(doc, st, e);
+            switch (e)
+            {
+                case W.ParagraphProperties _: case W.RunProperties _: return;
+                case W.Text t: Add(st, t.Text); return;
+                case W.TabChar _: Add(st, "\t"); return;
+                case AlternateContent ac: if (ac.FirstChild != null) Walk(doc, st, ac.FirstChild); return;
+                case W.TextBoxContent box:
+                    {
+                        var frame = new Story(doc, WdStoryType.wdTextFrameStory);
+                        Blocks(doc, frame, box);
+                        doc.HeaderShapeList.Add(new Shape(doc, new Range(st, st.Length, st.Length) { Sticky = true }) { frame = new TextFrame(frame) });
+                        return;
+                    }
+            }
+            foreach (var c in e.ChildElements) Walk(doc, st, c);
+        }
+
+        static void Add(Story st, string text) { foreach (char ch in text) { st.T.Append(ch); st.F.Add(new Fmt()); } }
+
+        public override void Describe(Document doc, List<string> lines)
+        {
+            foreach (var f in doc.FieldList.Where(x => x.range.story == doc.Main && !x.InText && x.Type != WdFieldType.wdFieldPage && x.Type != WdFieldType.wdFieldNumPages))
+                lines.Add("[Feld { " + f.code + " }: " + f.range.Text.Replace("\r", " / ") + "]");
+            foreach (var s in doc.HeaderShapeList.Where(x => x.frame != null))
+                lines.Add("[Textfeld in " + (s.Anchor.story.Type == WdStoryType.wdPrimaryFooterStory || s.Anchor.story.Type == WdStoryType.wdEvenPagesFooterStory
+                    || s.Anchor.story.Type == WdStoryType.wdFirstPageFooterStory ? "Fußzeile" : "Kopfzeile") + ": " + s.frame.story.Text.TrimEnd('\r').Replace("\r", " / ") + "]");
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 014_Kap06CS calls:
+// styles (the built-in ones a new document has, new ones, locking), document protection, the task panes,
+// list templates, sections with page setup, headers/footers and page numbering, section breaks, PAGE
+// fields, pictures (inline and floating) and the window's view options.
+// A style's and a list level's formatting is kept like text formatting: on the one paragraph mark of a
+// small story of its own, so Font and ParagraphFormat work on it as on text. A section break is the
+// character "\f" of the main story carrying its Section (as in Word, the break holds the properties of
+// the section before it); the last section's belong to the document. The Word window lists all of it.
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdStyleType { wdStyleTypeParagraph = 1, wdStyleTypeCharacter = 2, wdStyleTypeTable = 3, wdStyleTypeList = 4 }
+    public enum WdProtectionType { wdNoProtection = -1, wdAllowOnlyRevisions = 0, wdAllowOnlyComments = 1, wdAllowOnlyFormFields = 2, wdAllowOnlyReading = 3 }
+    public enum WdTaskPanes { wdTaskPaneFormatting = 0, wdTaskPaneRevealFormatting = 1, wdTaskPaneMailMerge = 2, wdTaskPaneDocumentProtection = 6, wdTaskPaneDocumentActions = 7, wdTaskPaneApplyStyles = 17 }
+    public enum WdListLevelAlignment { wdListLevelAlignLeft = 0, wdListLevelAlignCenter = 1, wdListLevelAlignRight = 2 }
+    public enum WdListNumberStyle
+    {
+        wdListNumberStyleArabic = 0, wdListNumberStyleUppercaseRoman = 1, wdListNumberStyleLowercaseRoman = 2,
+        wdListNumberStyleUppercaseLetter = 3, wdListNumberStyleLowercaseLetter = 4, wdListNumberStyleBullet = 23, wdListNumberStyleNone = 255
+    }
+    public enum WdTrailingCharacter { wdTrailingTab = 0, wdTrailingSpace = 1, wdTrailingNone = 2 }
+    public enum WdBreakType
+    {
+        wdSectionBreakNextPage = 2, wdSectionBreakContinuous = 3, wdSectionBreakEvenPage = 4, wdSectionBreakOddPage = 5,
+        wdLineBreak = 6, wdPageBreak = 7, wdColumnBreak = 8
+    }
+    public enum WdHeaderFooterIndex { wdHeaderFooterPrimary = 1, wdHeaderFooterFirstPage = 2, wdHeaderFooterEvenPages = 3 }
+    public enum WdPaperSize { wdPaperLetter = 2, wdPaperLegal = 4, wdPaperA3 = 6, wdPaperA4 = 7, wdPaperA5 = 9, wdPaperCustom = 41 }
+    public enum WdOrientation { wdOrientPortrait = 0, wdOrientLandscape = 1 }
+    public enum WdFieldType
+    {
+        wdFieldEmpty = -1, wdFieldSet = 6, wdFieldIf = 7, wdFieldAsk = 38, wdFieldFillIn = 39, wdFieldNext = 41, wdFieldMergeRec = 44,
+        wdFieldMergeSeq = 75, wdFieldDatabase = 78, wdFieldIndex = 8, wdFieldNumPages = 26, wdFieldPage = 33, wdFieldMergeField = 59,
+        wdFieldFormTextInput = 70, wdFieldFormCheckBox = 71, wdFieldFormDropDown = 83
+    }
+    public enum WdWrapType { wdWrapSquare = 0, wdWrapTight = 1, wdWrapThrough = 2, wdWrapNone = 3, wdWrapFront = 3, wdWrapTopBottom = 4, wdWrapBehind = 5, wdWrapInline = 7 }
+    public enum WdRelativeHorizontalPosition { wdRelativeHorizontalPositionMargin = 0, wdRelativeHorizontalPositionPage = 1, wdRelativeHorizontalPositionColumn = 2, wdRelativeHorizontalPositionCharacter = 3 }
+    public enum WdRelativeVerticalPosition { wdRelativeVerticalPositionMargin = 0, wdRelativeVerticalPositionPage = 1, wdRelativeVerticalPositionParagraph = 2, wdRelativeVerticalPositionLine = 3 }
+
+    public partial class Application
+    {
+        readonly Dictionary<WdTaskPanes, TaskPane> panes = new Dictionary<WdTaskPanes, TaskPane>();
+        public float CentimetersToPoints(float Centimeters) { return Centimeters * 72f / 2.54f; }
+        public float PointsToCentimeters(float Points) { return Points * 2.54f / 72f; }
+        public TaskPanes TaskPanes => new TaskPanes(this);
+        internal TaskPane Pane(WdTaskPanes p) { if (!panes.TryGetValue(p, out var t)) panes[p] = t = new TaskPane(p); return t; }
+        internal IEnumerable<TaskPane> PanesShown => panes.Values.Where(p => p.Visible);
+    }
+
+    public partial class TaskPanes
+    {
+        readonly Application app;
+        internal TaskPanes(Application app) { this.app = app; }
+        public TaskPane this[WdTaskPanes Index] => app.Pane(Index);
+    }
+
+    public partial class TaskPane
+    {
+        bool visible;
+        internal TaskPane(WdTaskPanes kind) { Kind = kind; }
+        internal WdTaskPanes Kind;
+        public bool Visible { get { return visible; } set { visible = value; Application.Changes++; } }
+    }
+
+    public partial class Window
+    {
+        View view;
+        public View View => view ?? (view = new View());
+    }
+
+    public partial class View
+    {
+        bool bounds, pages;
+        public bool ShowTextBoundaries { get { return bounds; } set { bounds = value; Application.Changes++; } }
+        public bool DisplayPageBoundaries { get { return pages; } set { pages = value; Application.Changes++; } }
+    }
+
+    // ------------------------------------------------------------------ styles
+
+    public partial class Document
+    {
+        List<Style> styleList;
+        internal List<Style> StyleList
+        {
+            get
+            {
+                if (styleList == null)
+                {
+                    styleList = new List<Style>();
+                    foreach (var b in Style.BuiltIns)
+                        styleList.Add(new Style(this, b.Item1, b.Item2, b.Item3, true));
+                    foreach (var s in styleList.Where(s => s.Type == WdStyleType.wdStyleTypeParagraph))
+                    {
+                        if (s.NameLocal != "Standard") s.baseStyle = styleList[0];
+                        s.next = s.NameLocal.StartsWith("Überschrift") ? styleList[0] : s;
+                    }
+                }
+                return styleList;
+            }
+        }
+        public Styles Styles => new Styles(this);
+
+        /// <summary>The style named (local or English name), a Style, or null.</summary>
+        internal Style FindStyle(object name)
+        {
+            if (name is Style st) return st;
+            string n = name?.ToString() ?? "";
+            return StyleList.FirstOrDefault(s => string.Equals(s.NameLocal, n, StringComparison.OrdinalIgnoreCase) || string.Equals(s.name, n, StringComparison.OrdinalIgnoreCase));
+        }
+
+        // protection
+        public WdProtectionType ProtectionType { get; private set; } = WdProtectionType.wdNoProtection;
+        internal bool StyleLock;
+        internal string ProtectionPassword;
+
+        /// <summary>Protects the document; wdNoProtection with EnforceStyleLock only restricts formatting to the unlocked styles.</summary>
+        public void Protect(WdProtectionType Type, [Optional] ref object NoReset, [Optional] ref object Password,
+            [Optional] ref object UseIRM, [Optional] ref object EnforceStyleLock)
+        {
+            if (ProtectionType != WdProtectionType.wdNoProtection)
+                throw Wd.Error("Diese Methode oder Eigenschaft ist nicht verfügbar, weil das Dokument geschützt ist.", unchecked((int)0x800A11FD));
+            ProtectionType = Type;
+            ProtectionPassword = Wd.Given(Password) ? Password.ToString() : null;
+            StyleLock = Wd.Given(EnforceStyleLock) && Wd.True(EnforceStyleLock);
+            Saved = false;
+        }
+    }
+
+    public partial class Styles : IEnumerable
+    {
+        readonly Document doc;
+        internal Styles(Document doc) { this.doc = doc; }
+        public int Count => doc.StyleList.Count;
+        public Style this[object Index]
+        {
+            get
+            {
+                var s = Index is string || Index is Style ? doc.FindStyle(Index) : doc.StyleList.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
+                return s ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+            }
+        }
+        public IEnumerator GetEnumerator() { return doc.StyleList.ToList().GetEnumerator(); }
+
+        /// <summary>A new user style (based on Standard, followed by itself).</summary>
+        public Style Add(string Name, [Optional] ref object Type)
+        {
+            if (string.IsNullOrEmpty(Name) || doc.FindStyle(Name) != null)
+                throw Wd.Error("Dieser Formatvorlagenname ist bereits vorhanden oder für eine integrierte Formatvorlage reserviert.", unchecked((int)0x800A1435));
+            var s = new Style(doc, Name, Name, Wd.Arg(Type, WdStyleType.wdStyleTypeParagraph), false);
+            if (s.Type == WdStyleType.wdStyleTypeParagraph) { s.baseStyle = doc.FindStyle("Standard"); s.next = s; }
+            doc.StyleList.Add(s);
+            doc.Saved = false;
+            return s;
+        }
+    }
+
+    public partial class Style
+    {
+        /// <summary>Built-in styles a new (German) document has: local name, English name, type.</summary>
+        internal static readonly Tuple<string, string, WdStyleType>[] BuiltIns =
+            new[] { "Standard|Normal", "Überschrift 1|heading 1", "Überschrift 2|heading 2", "Überschrift 3|heading 3",
+                    "Überschrift 4|heading 4", "Überschrift 5|heading 5", "Überschrift 6|heading 6", "Überschrift 7|heading 7",
+                    "Überschrift 8|heading 8", "Überschrift 9|heading 9", "Titel|Title", "Untertitel|Subtitle",
+                    "Kein Leerraum|No Spacing", "Zitat|Quote", "Listenabsatz|List Paragraph", "Kopfzeile|header", "Fußzeile|footer" }
+            .Select(x => Tuple.Create(x.Split('|')[0], x.Split('|')[1], WdStyleType.wdStyleTypeParagraph))
+            .Concat(new[] { "Absatz-Standardschriftart|Default Paragraph Font", "Seitenzahl|page number", "Hyperlink|Hyperlink",
+                             "Fett|Strong", "Hervorhebung|Emphasis" }.Select(x => Tuple.Create(x.Split('|')[0], x.Split('|')[1], WdStyleType.wdStyleTypeCharacter)))
+            .Concat(new[] { Tuple.Create("Normale Tabelle", "Normal Table", WdStyleType.wdStyleTypeTable),
+                            Tuple.Create("Tabellenraster", "Table Grid", WdStyleType.wdStyleTypeTable),
+                            Tuple.Create("Keine Liste", "No List", WdStyleType.wdStyleTypeList) }).ToArray();
+
+        readonly Document doc;
+        internal readonly string name;
+        internal Style baseStyle, next;
+        bool locked;
+        internal readonly Range def;    // the style's formatting, on the paragraph mark of its own story
+
+        internal Style(Document doc, string local, string name, WdStyleType type, bool builtIn)
+        {
+            this.doc = doc; NameLocal = local; this.name = name; Type = type; BuiltIn = builtIn;
+            def = WdLayout.FormatHolder(doc);
+        }
+        public string NameLocal { get; }
+        public WdStyleType Type { get; }
+        public bool BuiltIn { get; }
+        public bool Locked { get { return locked; } set { locked = value; doc.Saved = false; } }
+        public bool AutomaticallyUpdate { get; set; }
+        public Font Font => new Font(def);
+        public ParagraphFormat ParagraphFormat => new ParagraphFormat(def);
+
+        public object get_BaseStyle() { return baseStyle; }
+        public void set_BaseStyle(ref object prop) { baseStyle = Find(prop, true); doc.Saved = false; }
+        public object get_NextParagraphStyle() { return next; }
+        public void set_NextParagraphStyle(ref object prop) { next = Find(prop, false); doc.Saved = false; }
+
+        Style Find(object prop, bool empty)
+        {
+            if (empty && "".Equals(prop)) return null;   // "" = based on no style
+            return doc.FindStyle(prop) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        }
+        public override string ToString() { return NameLocal; }
+    }
+
+    internal static class WdLayout
+    {
+        /// <summary>A one-paragraph story whose mark keeps the formatting of a style or list level.</summary>
+        internal static Range FormatHolder(Document doc)
+        {
+            var s = new Story(doc, WdStoryType.wdTextFrameStory);
+            s.Reset("\r");
+            return new Range(s, 0, 1);
+        }
+        internal static string N(float f) { return Math.Round(f, 2).ToString(CultureInfo.GetCultureInfo("de-DE")); }
+    }
+
+    public partial class Range
+    {
+        /// <summary>The paragraph style (a Style) of the range's first paragraph.</summary>
+        public object get_Style()
+        {
+            var f = ParaMarks().FirstOrDefault();
+            return f != null && f.P.TryGetValue("Style", out var n) ? Document.FindStyle(n) : Document.FindStyle("Standard");
+        }
+        /// <summary>Applies a style (name or Style): a paragraph style to the paragraphs, a character style to the text.
+        /// In a document whose formatting is restricted to unlocked styles, a locked one is refused.</summary>
+        public void set_Style(ref object prop)
+        {
+            var s = Document.FindStyle(prop) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+            if (Document.StyleLock && s.Locked)
+                throw Wd.Error("Diese Formatvorlage ist gesperrt: das Dokument lässt nur die nicht gesperrten Formatvorlagen zu.", unchecked((int)0x800A17EC));
+            if (s.Type == WdStyleType.wdStyleTypeCharacter) SetChar("Style", s.NameLocal);
+            else SetPara("Style", s.NameLocal);
+            Application.Changes++;
+        }
+    }
+
+    public partial class ParagraphFormat
+    {
+        public float SpaceBefore { get { var v = r.GetPara("SpaceBefore", 0f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); } set { r.SetPara("SpaceBefore", value); } }
+        public float SpaceAfter { get { var v = r.GetPara("SpaceAfter", 0f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); } set { r.SetPara("SpaceAfter", value); } }
+        public int KeepWithNext { get { var v = r.GetPara("KeepWithNext", false); return v == null ? (int)WdConstants.wdUndefined : Wd.Tri((bool)v); } set { r.SetPara("KeepWithNext", value != 0); } }
+    }
+
+    /// <summary>Reads the styles of an opened document: those the file marks as custom are not built in.</summary>
+    sealed class StyleReader : WordExtension
+    {
+        public override void Opened(Document doc, WordprocessingDocument package)
+        {
+            foreach (var s in package.MainDocumentPart.StyleDefinitionsPart?.Styles?.Elements<W.Style>() ?? Enumerable.Empty<W.Style>())
+            {
+                string name = s.StyleName?.Val?.Value ?? s.StyleId?.Value;
+                if (name == null || doc.FindStyle(Wd.LocalName(name)) != null) continue;
+                var type = s.Type?.Value == W.StyleValues.Character ? WdStyleType.wdStyleTypeCharacter : s.Type?.Value == W.StyleValues.Table ? WdStyleType.wdStyleTypeTable
+                         : s.Type?.Value == W.StyleValues.Numbering ? WdStyleType.wdStyleTypeList : WdStyleType.wdStyleTypeParagraph;
+                doc.StyleList.Add(new Style(doc, Wd.LocalName(name), name, type, s.CustomStyle?.Value != true));
+            }
+        }
+    }
+
+    // ------------------------------------------------------------------ list templates
+
+    public partial class Document
+    {
+        internal readonly List<ListTemplate> ListTemplateList = new List<ListTemplate>();
+        public ListTemplates ListTemplates => new ListTemplates(this);
+    }
+
+    public partial class ListTemplates : IEnumerable
+    {
+        readonly Document doc;
+        internal ListTemplates(Document doc) { this.doc = doc; }
+        public int Count => doc.ListTemplateList.Count;
+        public ListTemplate this[object Index] => doc.ListTemplateList.ElementAtOrDefault(Convert.ToInt32(Index) - 1) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public IEnumerator GetEnumerator() { return doc.ListTemplateList.ToList().GetEnumerator(); }
+        public ListTemplate Add([Optional] ref object OutlineNumbered, [Optional] ref object Name)
+        {
+            var t = new ListTemplate(doc) { OutlineNumbered = Wd.Given(OutlineNumbered) && Wd.True(OutlineNumbered), Name = Wd.Given(Name) ? Name.ToString() : "" };
+            doc.ListTemplateList.Add(t);
+            doc.Saved = false;
+            return t;
+        }
+    }
+
+    public partial class ListTemplate
+    {
+        readonly List<ListLevel> levels = new List<ListLevel>();
+        internal ListTemplate(Document doc) { for (int i = 1; i <= 9; i++) levels.Add(new ListLevel(doc, i)); }
+        public string Name { get; set; }
+        public bool OutlineNumbered { get; set; }
+        public ListLevels ListLevels => new ListLevels(levels);
+    }
+
+    public partial class ListLevels : IEnumerable
+    {
+        readonly List<ListLevel> list;
+        internal ListLevels(List<ListLevel> list) { this.list = list; }
+        public int Count => list.Count;
+        public ListLevel this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
+    }
+
+    /// <summary>One level of a list template: a number "%n." at 18 pt steps unless set otherwise.</summary>
+    public partial class ListLevel
+    {
+        readonly Document doc;
+        readonly Range def;
+        string linked = "";
+        internal ListLevel(Document doc, int index)
+        {
+            this.doc = doc; Index = index; def = WdLayout.FormatHolder(doc);
+            NumberFormat = "%" + index + "."; StartAt = 1; ResetOnHigher = index - 1;
+            NumberPosition = (index - 1) * 18f; TextPosition = TabPosition = index * 18f;
+        }
+        public int Index { get; }
+        public WdListLevelAlignment Alignment { get; set; }
+        public Font Font => new Font(def);
+        public WdListNumberStyle NumberStyle { get; set; }
+        public string NumberFormat { get; set; }
+        public float NumberPosition { get; set; }
+        public int ResetOnHigher { get; set; }
+        public int StartAt { get; set; }
+        public float TabPosition { get; set; }
+        public float TextPosition { get; set; }
+        public WdTrailingCharacter TrailingCharacter { get; set; }
+        /// <summary>The style linked to the level; it must exist in the document.</summary>
+        public string LinkedStyle
+        {
+            get { return linked; }
+            set
+            {
+                if (!string.IsNullOrEmpty(value) && doc.FindStyle(value) == null)
+                    throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                linked = value ?? "";
+                doc.Saved = false;
+            }
+        }
+    }
+
+    // ------------------------------------------------------------------ sections, page setup, headers and footers
+
+    public partial class Document
+    {
+        Section last;
+        internal Section LastSection => last ?? (last = new Section(this));
+        /// <summary>The sections in order: those closed by a section break character, then the last one.</summary>
+        internal List<Section> SectionList()
+        {
+            var list = new List<Section>();
+            for (int i = 0; i < Main.Length; i++)
+                if (Main.T[i] == '\f' && Main.F[i].P.TryGetValue("Section", out var s) && s is Section sec) list.Add(sec);
+            list.Add(LastSection);
+            return list;
+        }
+        public Sections Sections => new Sections(this);
+    }
+
+    public partial class Sections : IEnumerable
+    {
+        readonly Document doc;
+        internal Sections(Document doc) { this.doc = doc; }
+        public int Count => doc.SectionList().Count;
+        public Section this[int Index] => doc.SectionList().ElementAtOrDefault(Index - 1) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Section First => this[1];
+        public Section Last => this[Count];
+        public IEnumerator GetEnumerator() { return doc.SectionList().GetEnumerator(); }
+    }
+
+    public partial class Section
+    {
+        internal readonly Document doc;
+        internal readonly Dictionary<int, HeaderFooter> parts = new Dictionary<int, HeaderFooter>();  // 1..3 headers, 11..13 footers
+        internal WdBreakType Start = WdBreakType.wdSectionBreakNextPage;
+        internal Section(Document doc) { this.doc = doc; PageSetup = new PageSetup(doc); PageNumbers = new PageNumbers(doc); }
+        public Document Document => doc;
+        public int Index => doc.SectionList().IndexOf(this) + 1;
+        public PageSetup PageSetup { get; private set; }
+        public HeadersFooters Headers => new HeadersFooters(this, false);
+        public HeadersFooters Footers => new HeadersFooters(this, true);
+        internal PageNumbers PageNumbers { get; private set; }
+        /// <summary>The story a header (key 1..3) or footer (11..13) shows, without making one; null when none has text yet.</summary>
+        internal Story Shows(int key)
+        {
+            var l = doc.SectionList(); int k = l.IndexOf(this);
+            if (parts.TryGetValue(key, out var hf) && (!hf.link || k == 0)) return hf.own;
+            return k > 0 ? l[k - 1].Shows(key) : null;
+        }
+        internal HeaderFooter Part(WdHeaderFooterIndex i, bool footer)
+        {
+            int key = (int)i + (footer ? 10 : 0);
+            if (!parts.TryGetValue(key, out var hf)) parts[key] = hf = new HeaderFooter(this, i, footer);
+            return hf;
+        }
+        public Range Range
+        {
+            get
+            {
+                var list = doc.SectionList(); int k = list.IndexOf(this), a = 0, n = 0;
+                for (int i = 0; i < doc.Main.Length; i++)
+                    if (doc.Main.T[i] == '\f' && doc.Main.F[i].P.ContainsKey("Section")) { if (n++ == k) return new Range(doc.Main, a, i + 1); a = i + 1; }
+                return new Range(doc.Main, a, doc.Main.Length);
+            }
+        }
+
+        /// <summary>The section break's copy: page setup and numbering as this one; this one's headers and footers go
+        /// with it (it comes first), this one gets new ones that continue the previous.</summary>
+        internal Section Split(WdBreakType type)
+        {
+            var s = new Section(doc) { Start = Start, PageSetup = PageSetup.Copy(), PageNumbers = PageNumbers.Copy() };
+            foreach (var kv in parts) { kv.Value.section = s; s.parts[kv.Key] = kv.Value; }
+            parts.Clear();
+            Start = type;
+            return s;
+        }
+
+        /// <summary>The number of the section's first page (a next-page section starts a page).</summary>
+        internal int FirstPage
+        {
+            get
+            {
+                int page = 0;
+                var list = doc.SectionList();
+                for (int k = 0; k < list.Count; k++)
+                {
+                    var s = list[k];
+                    if (k == 0 || s.Start != WdBreakType.wdSectionBreakContinuous) page++;
+                    if (s.PageNumbers.RestartNumberingAtSection) page = s.PageNumbers.StartingNumber;
+                    if (s == this) return page;
+                    page += s.Range.Text.Count(c => c == '\f') - 1;   // page breaks inside (the last "\f" is the section break)
+                }
+                return page;
+            }
+        }
+    }
+
+    public partial class PageNumbers
+    {
+        readonly Document doc;
+        bool restart; int startAt = 1;
+        internal PageNumbers(Document doc) { this.doc = doc; }
+        public bool RestartNumberingAtSection { get { return restart; } set { restart = value; doc.Saved = false; } }
+        public int StartingNumber { get { return startAt; } set { startAt = value; doc.Saved = false; } }
+        internal PageNumbers Copy() { return new PageNumbers(doc) { restart = restart, startAt = startAt }; }
+    }
+
+    /// <summary>Page size and margins in points; a new document is A4 portrait with Word's German margins.</summary>
+    public partial class PageSetup
+    {
+        readonly Document doc;
+        float width = 595.3f, height = 841.9f;
+        WdPaperSize paper = WdPaperSize.wdPaperA4;
+        WdOrientation orient = WdOrientation.wdOrientPortrait;
+        internal PageSetup(Document doc)
+        {
+            this.doc = doc;
+            TopMargin = LeftMargin = RightMargin = doc.Application.CentimetersToPoints(2.5f);
+            BottomMargin = doc.Application.CentimetersToPoints(2f);
+        }
+        internal PageSetup Copy() { return (PageSetup)MemberwiseClone(); }
+        static readonly Dictionary<WdPaperSize, float[]> sizes = new Dictionary<WdPaperSize, float[]>
+        {
+            { WdPaperSize.wdPaperA4, new[] { 595.3f, 841.9f } }, { WdPaperSize.wdPaperA3, new[] { 841.9f, 1190.55f } },
+            { WdPaperSize.wdPaperA5, new[] { 419.55f, 595.3f } }, { WdPaperSize.wdPaperLetter, new[] { 612f, 792f } },
+            { WdPaperSize.wdPaperLegal, new[] { 612f, 1008f } }
+        };
+        public WdPaperSize PaperSize
+        {
+            get { return paper; }
+            set
+            {
+                paper = value;
+                if (sizes.TryGetValue(value, out var wh)) { width = wh[orient == WdOrientation.wdOrientPortrait ? 0 : 1]; height = wh[orient == WdOrientation.wdOrientPortrait ? 1 : 0]; }
+                doc.Saved = false;
+            }
+        }
+        public WdOrientation Orientation
+        {
+            get { return orient; }
+            set { if (value != orient) { var w = width; width = height; height = w; orient = value; } doc.Saved = false; }
+        }
+        public float PageWidth { get { return width; } set { width = value; paper = WdPaperSize.wdPaperCustom; doc.Saved = false; } }
+        public float PageHeight { get { return height; } set { height = value; paper = WdPaperSize.wdPaperCustom; doc.Saved = false; } }
+        public float TopMargin { get; set; }
+        public float BottomMargin { get; set; }
+        public float LeftMargin { get; set; }
+        public float RightMargin { get; set; }
+        public float Gutter { get; set; }
+    }
+
+    public partial class HeadersFooters : IEnumerable
+    {
+        readonly Section s; readonly bool footers;
+        internal HeadersFooters(Section s, bool footers) { this.s = s; this.footers = footers; }
+        public int Count => 3;
+        public HeaderFooter this[WdHeaderFooterIndex Index] => s.Part(Index, footers);
+        public IEnumerator GetEnumerator() { for (int i = 1; i <= 3; i++) yield return s.Part((WdHeaderFooterIndex)i, footers); }
+    }
+
+    /// <summary>A header or footer: its own story, or (linked to the previous) the previous section's.</summary>
+    public partial class HeaderFooter
+    {
+        internal Section section;
+        internal readonly bool footer;
+        internal Story own;
+        internal bool link = true;
+        static readonly WdStoryType[] types = { WdStoryType.wdPrimaryHeaderStory, WdStoryType.wdFirstPageHeaderStory, WdStoryType.wdEvenPagesHeaderStory,
+                                                WdStoryType.wdPrimaryFooterStory, WdStoryType.wdFirstPageFooterStory, WdStoryType.wdEvenPagesFooterStory };
+        internal HeaderFooter(Section s, WdHeaderFooterIndex index, bool footer) { section = s; Index = index; this.footer = footer; }
+        public WdHeaderFooterIndex Index { get; }
+        public bool IsHeader => !footer;
+        public PageNumbers PageNumbers => section.PageNumbers;
+
+        HeaderFooter Previous
+        {
+            get { var l = section.doc.SectionList(); int k = l.IndexOf(section); return k > 0 ? l[k - 1].Part(Index, footer) : null; }
+        }
+        internal Story Story
+        {
+            get
+            {
+                var p = Previous;
+                if (link && p != null) return p.Story;
+                if (own == null)
+                {
+                    own = new Story(section.doc, types[(int)Index - 1 + (footer ? 3 : 0)]);
+                    own.Reset("\r");
+                    section.doc.Stories.Add(own);
+                }
+                return own;
+            }
+        }
+        public Range Range => new Range(Story, 0, Story.Length);
+        /// <summary>Unlinking gives the header a copy of what it showed.</summary>
+        public bool LinkToPrevious
+        {
+            get { return link && Previous != null; }
+            set
+            {
+                if (link && !value && Previous != null)
+                {
+                    var from = Previous.Story;
+                    if (own == null) { own = new Story(section.doc, from.Type); section.doc.Stories.Add(own); }
+                    own.Reset(from.Text);
+                    for (int i = 0; i < from.Length; i++) own.F[i] = from.F[i].Clone();
+                }
+                link = value;
+                section.doc.Saved = false;
+            }
+        }
+    }
+
+    public partial class Range
+    {
+        /// <summary>Section breaks go in right before the range; a page, column or line break replaces it.</summary>
+        public void InsertBreak([Optional] ref object Type)
+        {
+            var t = Wd.Arg(Type, WdBreakType.wdPageBreak);
+            if (t >= WdBreakType.wdSectionBreakNextPage && t <= WdBreakType.wdSectionBreakOddPage)
+            {
+                if (story != Document.Main) throw Wd.Error("Ein Abschnittswechsel ist hier nicht möglich.");
+                var doc = Document;
+                var at = doc.SectionList().First(s => s == doc.LastSection || s.Range.End > start);
+                int p = story.Insert(start, "\f");
+                story.F[p].P["Section"] = at.Split(t);
+            }
+            else Text = t == WdBreakType.wdLineBreak ? "\v" : t == WdBreakType.wdColumnBreak ? "\u000e" : "\f";
+            Application.Changes++;
+        }
+
+        /// <summary>For a header or footer: the next section's of the same kind that is not the same story; else null.</summary>
+        public Range NextStoryRange
+        {
+            get
+            {
+                if (story.Doc == null || story.Type < WdStoryType.wdEvenPagesHeaderStory) return null;
+                var secs = story.Doc.SectionList();
+                int key = secs.SelectMany(s => s.parts).Where(kv => kv.Value.own == story).Select(kv => kv.Key).FirstOrDefault();
+                bool seen = false;
+                foreach (var s in secs)
+                {
+                    var st = key == 0 ? null : s.Shows(key);
+                    if (st == story) seen = true;
+                    else if (seen && st != null) return new Range(st, 0, st.Length);
+                }
+                return null;
+            }
+        }
+
+        public Fields Fields => new Fields(this);
+    }
+
+    // ------------------------------------------------------------------ fields
+
+    public partial class Document
+    {
+        internal readonly List<Field> FieldList = new List<Field>();
+    }
+
+    public partial class Fields : IEnumerable
+    {
+        readonly Range owner;
+        internal Fields(Range owner) { this.owner = owner; }
+        List<Field> List
+        {
+            get
+            {
+                var all = owner.Document.FieldList;
+                all.RemoveAll(f => f.range.end <= f.range.start);
+                return all.Where(f => f.range.story == owner.story && f.range.start >= owner.start && f.range.end <= Math.Max(owner.end, owner.start + 1))
+                          .OrderBy(f => f.range.start).ToList();
+            }
+        }
+        public int Count => List.Count;
+        public Field this[int Index] => Index >= 1 && Index <= Count ? List[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public IEnumerator GetEnumerator() { return List.GetEnumerator(); }
+
+        /// <summary>A field in place of Range; its result is worked out now (PAGE: the page number there).</summary>
+        public Field Add(Range Range, [Optional] ref object Type, [Optional] ref object Text, [Optional] ref object PreserveFormatting)
+        {
+            var inText = AddInText(Range, Type, Text);
+            if (inText != null) return inText;
+            var type = Wd.Arg(Type, WdFieldType.wdFieldEmpty);
+            string code = (type == WdFieldType.wdFieldPage ? "PAGE" : type == WdFieldType.wdFieldNumPages ? "NUMPAGES" : Field.CodeName(type)) + (Wd.Given(Text) ? " " + Text : "");
+            if (type == WdFieldType.wdFieldEmpty) type = Field.TypeOf(code);
+            var f = new Field(Range.Document, type, code.Trim());
+            string result = f.Evaluate(Range.story, Range.start);
+            Range.story.RemoveContent(Range.start, Range.end);
+            int p = Range.story.Insert(Range.start, result, Range);
+            f.range = new Range(Range.story, p, p + result.Length);
+            Range.Document.FieldList.Add(f);
+            return f;
+        }
+    }
+
+    public partial class Field
+    {
+        readonly Document doc;
+        internal Range range;
+        internal string code;
+        internal Field(Document doc, WdFieldType type, string code) { this.doc = doc; this.type = type; this.code = code; }
+        readonly WdFieldType type;
+        public WdFieldType Type => InText ? TextType() : type;
+        public Range Result => InText ? TextResult() : new Range(range.story, range.start, range.end);
+
+        /// <summary>The field's result at pos of story (a header shows the page of the first section using it).</summary>
+        internal string Evaluate(Story story, int pos, Section shownIn = null)
+        {
+            var sections = doc.SectionList();
+            if (Type == WdFieldType.wdFieldNumPages) return (sections.Last().FirstPage + sections.Last().Range.Text.Count(c => c == '\f')).ToString();
+            if (Type != WdFieldType.wdFieldPage) return OtherResult();
+            var s = shownIn ?? (story == doc.Main ? sections.First(x => x == doc.LastSection || x.Range.End > pos)
+                               : sections.FirstOrDefault(x => new[] { 1, 2, 3, 11, 12, 13 }.Any(k => x.Shows(k) == story)) ?? sections[0]);
+            int page = s.FirstPage;
+            if (story == doc.Main) page += doc.Main.Text.Substring(s.Range.Start, Math.Max(0, pos - s.Range.Start)).Count(c => c == '\f');
+            return page.ToString();
+        }
+    }
+
+    // ------------------------------------------------------------------ pictures
+
+    public partial class InlineShapes
+    {
+        /// <summary>A picture from FileName in place of Range (default: the start of this collection's range),
+        /// sized as the picture is (pixels at 96 dpi).</summary>
+        public InlineShape AddPicture(string FileName, [Optional] ref object LinkToFile, [Optional] ref object SaveWithDocument, [Optional] ref object Range)
+        {
+            var pic = Picture.Load(FileName, LinkToFile, SaveWithDocument);
+            var at = Range as Range ?? new Range(owner.story, owner.start, owner.start);
+            at.story.RemoveContent(at.start, at.end);
+            int p = at.story.Insert(at.start, "\u0001", at);
+            var shape = new InlineShape(new Range(at.story, p, p + 1), null) { picture = pic };
+            owner.Document.InlineShapeList.Add(shape);
+            return shape;
+        }
+    }
+
+    /// <summary>A picture's file and size (points); with the aspect ratio locked, setting one side scales the other.</summary>
+    internal sealed class Picture
+    {
+        internal string File; internal bool Linked; internal byte[] Data;
+        internal float Width, Height; internal MsoTriState Lock = MsoTriState.msoFalse;
+        internal static Picture Load(string file, object link, object save)
+        {
+            string local = Wd.Local(file);
+            if (!System.IO.File.Exists(local)) throw Wd.Error("Die Datei wurde nicht gefunden. (" + file + ")", unchecked((int)0x800A1436));
+            var p = new Picture { File = file, Linked = Wd.Given(link) && Wd.True(link) };
+            if (!p.Linked || (Wd.Given(save) && Wd.True(save))) p.Data = System.IO.File.ReadAllBytes(local);
+            using (var img = System.Drawing.Image.FromFile(local)) { p.Width = img.Width * 0.75f; p.Height = img.Height * 0.75f; }
+            return p;
+        }
+        internal void SetWidth(float w) { if (Lock != MsoTriState.msoFalse && Width > 0) Height = Height * w / Width; Width = w; Application.Changes++; }
+        internal void SetHeight(float h) { if (Lock != MsoTriState.msoFalse && Height > 0) Width = Width * h / Height; Height = h; Application.Changes++; }
+        internal string Describe() { return Wd.FileName(File) + (Linked ? ", verknüpft" : "") + (Data != null ? ", eingebettet" : "") + ", " + WdLayout.N(Width) + " x " + WdLayout.N(Height) + " pt" + (Lock != MsoTriState.msoFalse ? ", Seitenverhältnis gesperrt" : ""); }
+    }
+
+    public partial class InlineShape
+    {
+        internal Picture picture;
+        Picture Pic => picture ?? throw Wd.Error("Diese Eigenschaft ist nur für Grafiken verfügbar.");
+        public MsoTriState LockAspectRatio { get { return Pic.Lock; } set { Pic.Lock = value; } }
+        public float Width { get { return Pic.Width; } set { Pic.SetWidth(value); } }
+        public float Height { get { return Pic.Height; } set { Pic.SetHeight(value); } }
+    }
+
+    public partial class Shapes
+    {
+        /// <summary>A floating picture anchored in the paragraph of Anchor (default: the first paragraph); in front of the text.</summary>
+        public Shape AddPicture(string FileName, [Optional] ref object LinkToFile, [Optional] ref object SaveWithDocument,
+            [Optional] ref object Left, [Optional] ref object Top, [Optional] ref object Width, [Optional] ref object Height, [Optional] ref object Anchor)
+        {
+            var pic = Picture.Load(FileName, LinkToFile, SaveWithDocument);
+            var a = Anchor as Range ?? doc.Content;
+            var shape = new Shape(doc, new Range(a.story, a.start, a.start) { Sticky = true }) { picture = pic };
+            shape.Left = Wd.Arg(Left, 0f); shape.Top = Wd.Arg(Top, 0f);
+            if (Wd.Given(Width)) pic.Width = Wd.Arg(Width, 0f);
+            if (Wd.Given(Height)) pic.Height = Wd.Arg(Height, 0f);
+            list.Add(shape);
+            doc.Saved = false;
+            return shape;
+        }
+    }
+
+    public partial class Shape
+    {
+        internal Picture picture;
+        WrapFormat wrap;
+        Picture Pic => picture ?? throw Wd.Error("Diese Eigenschaft ist nur für Grafiken verfügbar.");
+        public MsoTriState LockAspectRatio { get { return Pic.Lock; } set { Pic.Lock = value; } }
+        public float Width { get { return Pic.Width; } set { Pic.SetWidth(value); } }
+        public float Height { get { return Pic.Height; } set { Pic.SetHeight(value); } }
+        public WrapFormat WrapFormat => wrap ?? (wrap = new WrapFormat());
+        public WdRelativeHorizontalPosition RelativeHorizontalPosition { get; set; } = WdRelativeHorizontalPosition.wdRelativeHorizontalPositionColumn;
+        public WdRelativeVerticalPosition RelativeVerticalPosition { get; set; } = WdRelativeVerticalPosition.wdRelativeVerticalPositionParagraph;
+    }
+
+    public partial class WrapFormat
+    {
+        public WdWrapType Type { get; set; } = WdWrapType.wdWrapFront;
+    }
+
+    // ------------------------------------------------------------------ the Word window
+
+    /// <summary>The Word window lists pictures, custom and locked styles, protection, task panes, list templates,
+    /// sections with their page setup and headers/footers (PAGE fields as each section shows them) and view options.</summary>
+    sealed class LayoutLister : WordExtension
+    {
+        static string Cm(float pt) { return WdLayout.N(pt * 2.54f / 72f); }
+        static string E(Enum e) { return System.Text.RegularExpressions.Regex.Replace(e.ToString(), "^wd(WrapType|Wrap|RelativeHorizontalPosition|RelativeVerticalPosition|AlignParagraph|LineSpace|ListNumberStyle|ListLevelAlign|Trailing|Paper|Orient|TaskPane)", ""); }
+
+        public override void Describe(Document doc, List<string> lines)
+        {
+            var paras = doc.Main.ParagraphSpans();
+            int Para(Range r) => paras.FindIndex(p => r.start < p[1]) + 1;
+            int n = 0;
+            foreach (InlineShape s in doc.InlineShapes)
+                if (s.picture != null) lines.Add($"[Bild {++n} in Absatz {Para(s.range)}: {s.picture.Describe()}]");
+            n = 0;
+            foreach (var s in doc.ShapeList.Where(x => x.picture != null))
+                lines.Add($"[Grafik {++n} in Absatz {Para(s.Anchor)}: {s.picture.Describe()},\r\n    Umbruch {E(s.WrapFormat.Type)}, links {Cm(s.Left)} cm von {E(s.RelativeHorizontalPosition)}, oben {Cm(s.Top)} cm von {E(s.RelativeVerticalPosition)}]");
+
+            var custom = doc.StyleList.Where(s => !s.BuiltIn).ToList();
+            int locked = doc.StyleList.Count(s => s.Locked);
+            if (locked > 0 || doc.StyleLock || doc.ProtectionType != WdProtectionType.wdNoProtection)
+                lines.Add($"[Formatvorlagen gesperrt: {locked} von {doc.StyleList.Count}; Schutz: {doc.ProtectionType}{(doc.StyleLock ? ", nur nicht gesperrte Formatvorlagen" : "")}]");
+            foreach (var s in custom)
+            {
+                var f = s.Font; var pf = s.ParagraphFormat;
+                lines.Add($"[Formatvorlage \"{s.NameLocal}\" ({(s.Locked ? "gesperrt, " : "")}basiert auf {s.get_BaseStyle()?.ToString() ?? "-"}, nächste {s.get_NextParagraphStyle()}): " +
+                    $"{f.Name} {WdLayout.N(f.Size)} pt{(f.Bold != 0 ? " fett" : "")}{(f.Italic != 0 ? " kursiv" : "")},\r\n    {E(pf.Alignment)}, vor {WdLayout.N(pf.SpaceBefore)} pt, nach {WdLayout.N(pf.SpaceAfter)} pt, " +
+                    $"Zeilenabstand {E(pf.LineSpacingRule)} {WdLayout.N(pf.LineSpacing)} pt{(pf.KeepWithNext != 0 ? ", nicht vom nächsten trennen" : "")}]");
+            }
+            if (doc.Application.active == doc)
+                foreach (var p in doc.Application.PanesShown) lines.Add($"[Aufgabenbereich: {E(p.Kind)}]");
+
+            foreach (var t in doc.ListTemplateList)
+            {
+                var l = t.ListLevels[1];
+                lines.Add($"[Listvorlage \"{t.Name}\"{(t.OutlineNumbered ? " (Gliederung)" : "")}, Ebene 1: \"{l.NumberFormat}\" {l.Font.Name}{(l.Font.Bold == -1 ? " fett" : "")}, {E(l.NumberStyle)}, {E(l.Alignment)},\r\n    " +
+                    $"Nummer {Cm(l.NumberPosition)} cm, Tab {Cm(l.TabPosition)} cm, Text {Cm(l.TextPosition)} cm, {E(l.TrailingCharacter)}, Beginn {l.StartAt}, neu nach Ebene {l.ResetOnHigher}, Formatvorlage \"{l.LinkedStyle}\"]");
+            }
+
+            var secs = doc.SectionList();
+            var view = doc.ActiveWindow.View;
+            bool plain = secs.Count == 1 && secs[0].parts.Count == 0 && secs[0].PageSetup.TopMargin == doc.Application.CentimetersToPoints(2.5f)
+                && secs[0].PageSetup.PaperSize == WdPaperSize.wdPaperA4 && secs[0].PageSetup.Orientation == WdOrientation.wdOrientPortrait
+                && !view.ShowTextBoundaries && !view.DisplayPageBoundaries;
+            if (plain) return;
+            foreach (var s in secs)
+            {
+                var ps = s.PageSetup;
+                lines.Add($"[Abschnitt {s.Index}, Seite {s.FirstPage}: {E(ps.PaperSize)} {E(ps.Orientation)} {Cm(ps.PageWidth)} x {Cm(ps.PageHeight)} cm,\r\n    Ränder oben {Cm(ps.TopMargin)}, unten {Cm(ps.BottomMargin)}, " +
+                    $"links {Cm(ps.LeftMargin)}, rechts {Cm(ps.RightMargin)}, Bundsteg {Cm(ps.Gutter)} cm{(s.PageNumbers.RestartNumberingAtSection ? ", Seitenzahlen ab " + s.PageNumbers.StartingNumber : "")}]");
+                foreach (int key in new[] { 1, 2, 3, 11, 12, 13 })
+                {
+                    var st = s.Shows(key);
+                    if (st == null || st.Text.Trim('\r') == "") continue;
+                    var hf = s.Part((WdHeaderFooterIndex)(key % 10), key > 10);
+                    var text = st.Text;
+                    foreach (var f in doc.FieldList.Where(x => x.range.story == st).OrderByDescending(x => x.range.start))
+                        text = text.Substring(0, f.range.start) + f.Evaluate(st, f.range.start, s) + text.Substring(f.range.end);
+                    string where = hf.Index == WdHeaderFooterIndex.wdHeaderFooterFirstPage ? " erste Seite" : hf.Index == WdHeaderFooterIndex.wdHeaderFooterEvenPages ? " gerade Seiten" : "";
+                    lines.Add($"    {(hf.footer ? "Fußzeile" : "Kopfzeile")}{where}{(hf.LinkToPrevious ? " (wie vorher)" : "")}: {text.TrimEnd('\r').Replace("\r", " / ")}");
+                }
+            }
+            if (view.ShowTextBoundaries || view.DisplayPageBoundaries)
+                lines.Add($"[Ansicht:{(view.ShowTextBoundaries ? " Textbegrenzungen" : "")}{(view.DisplayPageBoundaries ? " Seitenränder" : "")}]");
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 015_Kap07CS calls:
+// bookmarks (valid names, the predefined ones such as \Para and \EndOfDoc), tables (Tables.Add, rows added,
+// rows of a range, borders, shading, row and cell text flow, ConvertToText, Range.ConvertToTable), the
+// selection type, INDEX fields, legacy form fields and document protection read from a .docx/.docm, mail
+// merge (main document type, the data source a main document names: a delimited text file, with its field
+// names, RecordCount and ActiveRecord; merge fields show the active record), and Undo.
+// Row and cell formatting is kept on the row's and cell's end marks ("\a"), so it moves with the text.
+// Undo: before a story changes, the story (text, formatting, tables, live ranges, bookmarks, fields) is
+// copied; the changes made from one place of the calling program form one step.
+namespace Microsoft.Office.Interop.Word
+{
+    public enum WdSelectionType { wdNoSelection = 0, wdSelectionIP = 1, wdSelectionNormal = 2, wdSelectionFrame = 3, wdSelectionColumn = 4, wdSelectionRow = 5, wdSelectionBlock = 6, wdSelectionInlineShape = 7, wdSelectionShape = 8 }
+    public enum WdDefaultTableBehavior { wdWord8TableBehavior = 0, wdWord9TableBehavior = 1 }
+    public enum WdAutoFitBehavior { wdAutoFitFixed = 0, wdAutoFitContent = 1, wdAutoFitWindow = 2 }
+    public enum WdCellVerticalAlignment { wdCellAlignVerticalTop = 0, wdCellAlignVerticalCenter = 1, wdCellAlignVerticalBottom = 3 }
+    public enum WdRowAlignment { wdAlignRowLeft = 0, wdAlignRowCenter = 1, wdAlignRowRight = 2 }
+    public enum WdLineStyle { wdLineStyleNone = 0, wdLineStyleSingle = 1, wdLineStyleDot = 2, wdLineStyleDashSmallGap = 3, wdLineStyleDashLargeGap = 4, wdLineStyleDashDot = 5, wdLineStyleDouble = 7, wdLineStyleTriple = 8, wdLineStyleThickThinSmallGap = 10 }
+    public enum WdColor { wdColorAutomatic = -16777216, wdColorBlack = 0, wdColorWhite = 16777215, wdColorRed = 255, wdColorYellow = 65535, wdColorBlue = 16711680, wdColorGray05 = 15987699, wdColorGray10 = 15132390, wdColorGray15 = 14277081, wdColorGray25 = 12632256, wdColorGray50 = 8421504 }
+    public enum WdTableFieldSeparator { wdSeparateByParagraphs = 0, wdSeparateByTabs = 1, wdSeparateByCommas = 2, wdSeparateByDefaultListSeparator = 3 }
+    public enum WdAlertLevel { wdAlertsNone = 0, wdAlertsMessageBox = -2, wdAlertsAll = -1 }
+    public enum WdMailMergeMainDocType { wdNotAMergeDocument = -1, wdFormLetters = 0, wdMailingLabels = 1, wdEnvelopes = 2, wdCatalog = 3, wdEMail = 4, wdFax = 5, wdDirectory = 3 }
+    public enum WdMailMergeActiveRecord { wdNoActiveRecord = -1, wdNextRecord = -2, wdPreviousRecord = -3, wdFirstRecord = -4, wdLastRecord = -5 }
+
+    public partial class Application
+    {
+        public WdAlertLevel DisplayAlerts { get; set; } = WdAlertLevel.wdAlertsAll;
+    }
+
+    // ------------------------------------------------------------------ selection, range
+
+    public partial class Selection
+    {
+        /// <summary>An insertion point, text, or (spanning cells) table rows.</summary>
+        public WdSelectionType Type
+        {
+            get
+            {
+                if (start == end) return WdSelectionType.wdSelectionIP;
+                var t = story.TableAt(start);
+                if (t != null && t.CellAt(start)?.range.start != t.CellAt(end - 1)?.range.start) return WdSelectionType.wdSelectionRow;
+                return WdSelectionType.wdSelectionNormal;
+            }
+        }
+    }
+
+    public partial class Range
+    {
+        /// <summary>The document (Word's Range.Parent).</summary>
+        public object Parent => Document;
+
+        /// <summary>The rows of the range's table that the range touches.</summary>
+        public Rows Rows
+        {
+            get
+            {
+                var t = story.TableAt(start) ?? throw Wd.Error("Die Markierung befindet sich nicht in einer Tabelle.");
+                var l = t.Layout();
+                int a = l.FindIndex(r => r[r.Count - 1][1] > start), b = l.FindLastIndex(r => r[0][0] < Math.Max(end, start + 1));
+                return new Rows(t) { first = a + 1, count = Math.Max(1, b - a + 1) };
+            }
+        }
+
+        /// <summary>The paragraphs of the range become rows, their text split at Separator (default tab) the cells.</summary>
+        public Table ConvertToTable([Optional] ref object Separator, [Optional] ref object NumRows, [Optional] ref object NumColumns,
+            [Optional] ref object InitialColumnWidth, [Optional] ref object Format, [Optional] ref object ApplyBorders,
+            [Optional] ref object ApplyShading, [Optional] ref object ApplyFont, [Optional] ref object ApplyColor,
+            [Optional] ref object ApplyHeadingRows, [Optional] ref object ApplyLastRow, [Optional] ref object ApplyFirstColumn,
+            [Optional] ref object ApplyLastColumn, [Optional] ref object AutoFit, [Optional] ref object AutoFitBehavior,
+            [Optional] ref object DefaultTableBehavior)
+        {
+            string sep = Table.Sep(Separator);
+            var paras = story.ParagraphSpans().Where(p => p[1] > start && p[0] < Math.Max(end, start + 1)).ToList();
+            if (paras.Count == 0 || story.TableAt(start) != null) throw Wd.Error("Der Bereich kann nicht in eine Tabelle umgewandelt werden.");
+            int a = paras[0][0], b = paras[paras.Count - 1][1];
+            var rows = story.Text.Substring(a, b - a).TrimEnd('\r').Split('\r').Select(l => l.Split(new[] { sep }, StringSplitOptions.None)).ToList();
+            int cols = Math.Max(Wd.Arg(NumColumns, 0), rows.Max(r => r.Length));
+            story.RemoveContent(a, b);
+            var t = story.InsertTable(a, rows.Count, cols);
+            for (int r = 0; r < rows.Count; r++)
+                for (int c = 0; c < rows[r].Length; c++) t.Cell(r + 1, c + 1).Range.Text = rows[r][c];
+            t.Props["Borders"] = WdLineStyle.wdLineStyleSingle;
+            return t;
+        }
+
+        /// <summary>The form fields the range touches.</summary>
+        public FormFields FormFields => new FormFields(Document, this);
+    }
+
+    // ------------------------------------------------------------------ bookmarks
+
+    public partial class Bookmarks
+    {
+        /// <summary>Word's rule: a letter first (an underscore for hidden ones), then letters, digits and underscores, at most 40.</summary>
+        internal static bool ValidName(string name)
+        {
+            return !string.IsNullOrEmpty(name) && name.Length <= 40 && (char.IsLetter(name[0]) || name[0] == '_') && name.All(c => char.IsLetterOrDigit(c) || c == '_');
+        }
+
+        /// <summary>Word's predefined bookmarks, worked out from the selection of the document's window; null for other names.</summary>
+        internal Bookmark Predefined(string name)
+        {
+            var sel = doc.ActiveWindow.Selection;
+            var st = sel.story;
+            int s = sel.start, e = sel.end;
+            int[] span;
+            switch (name.ToLowerInvariant())
+            {
+                case "\\sel": span = new[] { s, e }; break;
+                case "\\startofsel": span = new[] { s, s }; break;
+                case "\\endofsel": span = new[] { e, e }; break;
+                case "\\char": span = sel.UnitSpan(WdUnits.wdCharacter, s); break;
+                case "\\line": case "\\para": span = sel.UnitSpan(WdUnits.wdParagraph, s); break;
+                case "\\doc": span = new[] { 0, st.Length }; break;
+                case "\\startofdoc": span = new[] { 0, 0 }; break;
+                case "\\endofdoc": span = new[] { st.Length, st.Length }; break;
+                case "\\cell": case "\\table":
+                    if (st.TableAt(s) == null) return null;
+                    span = sel.UnitSpan(name.Length == 5 ? WdUnits.wdCell : WdUnits.wdTable, s); break;
+                default: return null;
+            }
+            return new Bookmark(doc, name, new Range(st, span[0], span[1]));
+        }
+    }
+
+    // ------------------------------------------------------------------ tables
+
+    public partial class Tables
+    {
+        /// <summary>A table of NumRows x NumColumns in place of Range, starting a paragraph.</summary>
+        public Table Add(Range Range, int NumRows, int NumColumns, [Optional] ref object DefaultTableBehavior, [Optional] ref object AutoFitBehavior)
+        {
+            var st = Range.story;
+            int a = Range.start;
+            if (Range.end > a) st.RemoveContent(a, Range.end);
+            if (a > 0 && a < st.Length && st.T[a - 1] != '\r' && st.T[a - 1] != '\a') a = st.Insert(a, "\r") + 1;
+            var t = st.InsertTable(a, NumRows, NumColumns);
+            t.Props["Borders"] = WdLineStyle.wdLineStyleSingle;   // Word 8 and 9 tables have grid lines
+            if (Wd.Given(AutoFitBehavior)) t.Props["AutoFit"] = Wd.Arg(AutoFitBehavior, WdAutoFitBehavior.wdAutoFitFixed);
+            return t;
+        }
+    }
+
+    public partial class Table
+    {
+        internal readonly Dictionary<string, object> Props = new Dictionary<string, object>();
+        internal T Get<T>(string key, T fallback) { return Props.TryGetValue(key, out var v) ? (T)v : fallback; }
+
+        public Borders Borders => new Borders(this);
+        public float LeftPadding { get { return Get("LeftPadding", 5.4f); } set { Props["LeftPadding"] = value; range.story.Doc.Saved = false; } }
+        public float RightPadding { get { return Get("RightPadding", 5.4f); } set { Props["RightPadding"] = value; range.story.Doc.Saved = false; } }
+
+        internal static string Sep(object separator)
+        {
+            if (!Wd.Given(separator)) return "\t";
+            if (separator is string s) return s == "" ? "\t" : s;
+            if (separator is char c) return c.ToString();
+            switch ((WdTableFieldSeparator)Convert.ToInt32(separator))
+            {
+                case WdTableFieldSeparator.wdSeparateByParagraphs: return "\r";
+                case WdTableFieldSeparator.wdSeparateByCommas: return ",";
+                case WdTableFieldSeparator.wdSeparateByDefaultListSeparator: return ";";
+                default: return "\t";
+            }
+        }
+
+        /// <summary>Replaces the table by its text: the cells of a row joined by Separator (default tab), each row a
+        /// paragraph. Returns the range of that text.</summary>
+        public Range ConvertToText([Optional] ref object Separator, [Optional] ref object NestedTables)
+        {
+            string sep = Sep(Separator);
+            var st = range.story;
+            var text = string.Concat(Layout().Select(row =>
+                string.Join(sep, row.Take(row.Count - 1).Select(c => st.Text.Substring(c[0], c[1] - c[0] - 2))) + "\r"));
+            int a = range.start;
+            st.Remove(a, range.end);
+            int p = st.Insert(a, text);
+            return new Range(st, p, p + text.Length);
+        }
+    }
+
+    /// <summary>Table borders: the outside and the inside lines.</summary>
+    public partial class Borders
+    {
+        readonly Table t;
+        internal Borders(Table t) { this.t = t; }
+        public WdLineStyle OutsideLineStyle { get { return t.Get("Outside", t.Get("Borders", WdLineStyle.wdLineStyleNone)); } set { t.Props["Outside"] = value; Application.Changes++; } }
+        public WdLineStyle InsideLineStyle { get { return t.Get("Inside", t.Get("Borders", WdLineStyle.wdLineStyleNone)); } set { t.Props["Inside"] = value; Application.Changes++; } }
+    }
+
+    /// <summary>Shading of a row's cells.</summary>
+    public partial class Shading
+    {
+        readonly IEnumerable<Fmt> marks;
+        internal Shading(IEnumerable<Fmt> marks) { this.marks = marks; }
+        public WdColor BackgroundPatternColor
+        {
+            get { return (WdColor)Marks.Get(marks, "Shading", WdColor.wdColorAutomatic); }
+            set { Marks.Set(marks, "Shading", value); }
+        }
+    }
+
+    /// <summary>Row and cell properties on the end marks of rows and cells: one value, or wdUndefined when they differ.</summary>
+    internal static class Marks
+    {
+        internal static object Get(IEnumerable<Fmt> marks, string key, object fallback)
+        {
+            var v = marks.Select(f => f.P.TryGetValue(key, out var x) ? x : fallback).Distinct().ToList();
+            return v.Count == 1 ? v[0] : (object)(int)WdConstants.wdUndefined;
+        }
+        internal static void Set(IEnumerable<Fmt> marks, string key, object value)
+        {
+            foreach (var f in marks) f.P[key] = value;
+            Application.Changes++;
+        }
+        internal static Fmt Of(Range r) { return r.story.F[r.end - 1]; }
+    }
+
+    public partial class Rows
+    {
+        internal int first = 1, count = -1;
+        IEnumerable<Fmt> RowMarks => Enumerable.Range(first, Count).Select(i => Marks.Of(new Row(t, i).range)).ToList();
+
+        public float LeftIndent { get { return Convert.ToSingle(Marks.Get(RowMarks, "LeftIndent", 0f)); } set { Marks.Set(RowMarks, "LeftIndent", value); } }
+        /// <summary>-1 (true) when rows may break across pages.</summary>
+        public int AllowBreakAcrossPages { get { return Convert.ToInt32(Marks.Get(RowMarks, "AllowBreak", -1)); } set { Marks.Set(RowMarks, "AllowBreak", value != 0 ? -1 : 0); } }
+        /// <summary>-1 (true) for heading rows repeated on each page.</summary>
+        public int HeadingFormat { get { return Convert.ToInt32(Marks.Get(RowMarks, "Heading", 0)); } set { Marks.Set(RowMarks, "Heading", value != 0 ? -1 : 0); } }
+        public WdRowAlignment Alignment { get { return (WdRowAlignment)Convert.ToInt32(Marks.Get(RowMarks, "RowAlignment", WdRowAlignment.wdAlignRowLeft)); } set { Marks.Set(RowMarks, "RowAlignment", value); } }
+
+        /// <summary>A new row before BeforeRow (default: after the last row), with as many cells as its neighbour.</summary>
+        public Row Add([Optional] ref object BeforeRow)
+        {
+            var before = BeforeRow as Row;
+            int index = before != null ? before.Index : t.RowCells.Count + 1;
+            int cells = t.RowCells[Math.Max(0, Math.Min(index, t.RowCells.Count) - 1)];
+            var st = t.range.story;
+            int pos = before != null ? before.range.start : t.range.end;
+            string text = string.Concat(Enumerable.Repeat("\r\a", cells + 1));
+            var fmt = new Fmt { C = new Dictionary<string, object>(st.F[Math.Max(0, pos - 1)].C) };
+            st.Insert(pos, text, null, fmt);
+            if (before == null) t.range.end += text.Length;
+            t.RowCells.Insert(index - 1, cells);
+            return new Row(t, index);
+        }
+    }
+
+    public partial class Row
+    {
+        public Shading Shading => new Shading(new[] { Marks.Of(range) });
+    }
+
+    public partial class Cells
+    {
+        public WdCellVerticalAlignment VerticalAlignment
+        {
+            get { return (WdCellVerticalAlignment)Convert.ToInt32(Marks.Get(list.Select(c => Marks.Of(c.range)), "VAlign", WdCellVerticalAlignment.wdCellAlignVerticalTop)); }
+            set { Marks.Set(list.Select(c => Marks.Of(c.range)), "VAlign", value); }
+        }
+    }
+
+    public partial class Cell
+    {
+        Fmt Mark => Marks.Of(range);
+        public float LeftPadding { get { return Mark.P.TryGetValue("LeftPadding", out var v) ? (float)v : table.LeftPadding; } set { Marks.Set(new[] { Mark }, "LeftPadding", value); } }
+        public float RightPadding { get { return Mark.P.TryGetValue("RightPadding", out var v) ? (float)v : table.RightPadding; } set { Marks.Set(new[] { Mark }, "RightPadding", value); } }
+        /// <summary>Text shrunk to the cell's width.</summary>
+        public bool FitText { get { return Mark.P.TryGetValue("FitText", out var v) && (bool)v; } set { Marks.Set(new[] { Mark }, "FitText", value); } }
+        public bool WordWrap { get { return !Mark.P.TryGetValue("WordWrap", out var v) || (bool)v; } set { Marks.Set(new[] { Mark }, "WordWrap", value); } }
+    }
+
+    // ------------------------------------------------------------------ fields: INDEX, view
+
+    public partial class Field
+    {
+        static readonly Dictionary<string, WdFieldType> names = new Dictionary<string, WdFieldType>(StringComparer.OrdinalIgnoreCase)
+        {
+            { "PAGE", WdFieldType.wdFieldPage }, { "NUMPAGES", WdFieldType.wdFieldNumPages }, { "INDEX", WdFieldType.wdFieldIndex },
+            { "MERGEFIELD", WdFieldType.wdFieldMergeField }, { "FORMTEXT", WdFieldType.wdFieldFormTextInput },
+            { "FORMCHECKBOX", WdFieldType.wdFieldFormCheckBox }, { "FORMDROPDOWN", WdFieldType.wdFieldFormDropDown }
+        };
+        /// <summary>The field name a field type puts before the code's switches ("" when unknown).</summary>
+        internal static string CodeName(WdFieldType type) { return names.FirstOrDefault(kv => kv.Value == type).Key ?? ""; }
+        /// <summary>The type the code's first word names (Word reads it so for Fields.Add without a type).</summary>
+        internal static WdFieldType TypeOf(string code)
+        {
+            string word = (code ?? "").Trim().Split(' ')[0];
+            return names.TryGetValue(word, out var t) ? t : WdFieldType.wdFieldEmpty;
+        }
+        /// <summary>Results of the field types this part adds; INDEX lists the document's XE entries, which the stand-in never holds.</summary>
+        internal string OtherResult()
+        {
+            if (Type == WdFieldType.wdFieldIndex) return "Keine Indexeinträge gefunden.";
+            return "";
+        }
+    }
+
+    public partial class View
+    {
+        bool codes;
+        public bool ShowFieldCodes { get { return codes; } set { codes = value; Application.Changes++; } }
+    }
+
+    // ------------------------------------------------------------------ form fields, protection
+
+    public partial class Document
+    {
+        internal readonly List<FormField> FormFieldList = new List<FormField>();
+        public FormFields FormFields => new FormFields(this, null);
+
+        /// <summary>Lifts the protection; a password set with Protect must be given again.</summary>
+        public void Unprotect([Optional] ref object Password)
+        {
+            if (ProtectionType == WdProtectionType.wdNoProtection) return;
+            string given = Wd.Given(Password) ? Password.ToString() : "";
+            if (!string.IsNullOrEmpty(ProtectionPassword) && given != ProtectionPassword)
+                throw Wd.Error("Das Kennwort ist falsch.", unchecked((int)0x800A1520));
+            ProtectionType = WdProtectionType.wdNoProtection;
+            ProtectionPassword = null;
+            StyleLock = false;
+            Saved = false;
+        }
+    }
+
+    public partial class FormFields : IEnumerable
+    {
+        readonly List<FormField> list;
+        internal FormFields(Document doc, Range r)
+        {
+            doc.FormFieldList.RemoveAll(f => f.range.end <= f.range.start);
+            list = doc.FormFieldList.Where(f => r == null || (f.range.story == r.story && f.range.start < Math.Max(r.end, r.start + 1) && f.range.end > r.start))
+                                    .OrderBy(f => f.range.start).ToList();
+        }
+        public int Count => list.Count;
+        /// <summary>1-based number or the field's name.</summary>
+        public FormField this[object Index]
+        {
+            get
+            {
+                var f = Index is string s ? list.FirstOrDefault(x => string.Equals(x.Name, s, StringComparison.OrdinalIgnoreCase))
+                                          : list.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
+                return f ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+            }
+        }
+        public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
+    }
+
+    /// <summary>A legacy form field (text, check box, drop-down): its result is the live range.</summary>
+    public partial class FormField
+    {
+        internal Range range;
+        internal bool check;
+        internal FormField(string name, WdFieldType type, Range r) { Name = name; Type = type; range = r; }
+        public string Name { get; }
+        public WdFieldType Type { get; }
+        public Range Range => new Range(range.story, range.start, range.end);
+        public string Result => Type == WdFieldType.wdFieldFormCheckBox ? (check ? "1" : "0") : range.Text;
+    }
+
+    // ------------------------------------------------------------------ mail merge
+
+    public partial class Document
+    {
+        MailMerge mailMerge;
+        public MailMerge MailMerge => mailMerge ?? (mailMerge = new MailMerge(this));
+    }
+
+    public partial class MailMerge
+    {
+        readonly Document doc;
+        internal MailMerge(Document doc) { this.doc = doc; DataSource = new MailMergeDataSource(doc); }
+        public WdMailMergeMainDocType MainDocumentType { get; set; } = WdMailMergeMainDocType.wdNotAMergeDocument;
+        public MailMergeDataSource DataSource { get; }
+        /// <summary>true: merge fields show the active record's data; false: their names.</summary>
+        public bool ViewMailMergeFieldCodes { get; set; }
+        internal readonly List<Tuple<string, Range>> Fields = new List<Tuple<string, Range>>();
+
+        /// <summary>Puts the active record's values (or «name») into the merge fields.</summary>
+        internal void Show()
+        {
+            var rec = DataSource.Record();
+            foreach (var f in Fields)
+            {
+                int i = DataSource.names.FindIndex(n => string.Equals(n, f.Item1, StringComparison.OrdinalIgnoreCase));
+                string v = rec != null && i >= 0 && i < rec.Length && !ViewMailMergeFieldCodes ? rec[i] : "«" + f.Item1 + "»";
+                var r = f.Item2;
+                if (r.Text == v) continue;
+                int a = r.start;
+                r.story.Remove(a, r.end);
+                r.story.Insert(a, v, r);
+                r.start = a; r.end = a + v.Length;
+            }
+            Application.Changes++;
+        }
+    }
+
+    /// <summary>The data source of a main document: a delimited text file, first line the field names.</summary>
+    public partial class MailMergeDataSource
+    {
+        readonly Document doc;
+        internal readonly List<string> names = new List<string>();
+        internal readonly List<string[]> records = new List<string[]>();
+        int active;
+        internal MailMergeDataSource(Document doc) { this.doc = doc; }
+
+        public string Name { get; internal set; } = "";
+        public int RecordCount => Name == "" ? -1 : records.Count;
+
+        /// <summary>A record number (1-based) or a WdMailMergeActiveRecord move.</summary>
+        public WdMailMergeActiveRecord ActiveRecord
+        {
+            get { return Name == "" ? WdMailMergeActiveRecord.wdNoActiveRecord : (WdMailMergeActiveRecord)active; }
+            set
+            {
+                if (Name == "") throw Wd.Error("Diese Methode oder Eigenschaft ist nicht verfügbar, weil das Dokument kein Seriendruck-Hauptdokument mit Datenquelle ist.", unchecked((int)0x800A1775));
+                int n = (int)value;
+                switch (value)
+                {
+                    case WdMailMergeActiveRecord.wdFirstRecord: n = 1; break;
+                    case WdMailMergeActiveRecord.wdLastRecord: n = records.Count; break;
+                    case WdMailMergeActiveRecord.wdNextRecord: n = Math.Min(active + 1, records.Count); break;
+                    case WdMailMergeActiveRecord.wdPreviousRecord: n = Math.Max(active - 1, 1); break;
+                }
+                if (n < 1 || n > records.Count) throw Wd.Error("Der angeforderte Datensatz ist nicht vorhanden.", unchecked((int)0x800A1776));
+                active = n;
+                doc.MailMerge.Show();
+            }
+        }
+        internal string[] Record() { return active >= 1 && active <= records.Count ? records[active - 1] : null; }
+
+        internal void Load(string path, int activeRecord)
+        {
+            var lines = File.ReadAllLines(path).Where(l => l.Trim() != "").ToList();
+            if (lines.Count == 0) return;
+            char sep = new[] { '\t', ';', ',' }.OrderByDescending(c => lines[0].Count(x => x == c)).First();
+            names.AddRange(lines[0].Split(sep).Select(s => s.Trim().Trim('"')));
+            records.AddRange(lines.Skip(1).Select(l => l.Split(sep).Select(s => s.Trim().Trim('"')).ToArray()));
+            Name = Path.GetFullPath(path);
+            active = Math.Max(1, Math.Min(activeRecord, records.Count));
+        }
+    }
+
+    // ------------------------------------------------------------------ undo
+
+    public partial class Story
+    {
+        internal List<Range> LiveRanges() { return Live().ToList(); }
+    }
+
+    public partial class Document
+    {
+        sealed class Snapshot
+        {
+            internal Story story; internal string text; internal List<Fmt> fmt; internal List<Tuple<Range, int, int>> ranges;
+            internal List<Tuple<Table, List<int>>> tables; internal List<Bookmark> bookmarks; internal List<Field> fields; internal List<FormField> formFields;
+        }
+        readonly List<List<Snapshot>> undo = new List<List<Snapshot>>();
+        string undoKey;
+        DateTime undoTime;
+
+        /// <summary>Called before a story of this document changes: the first change from a new place of the calling program
+        /// starts an undo step, which keeps the story as it was.</summary>
+        internal void Undoable(Story st)
+        {
+            if (!Stories.Contains(st) || !Application.docs.Contains(this)) return;   // not while a file is read
+            var own = typeof(Document).Assembly;
+            string key = null;
+            for (int i = 2; i < 200; i++)
+            {
+                var f = new StackFrame(i, false);
+                var m = f.GetMethod();
+                if (m == null) break;
+                if (m.DeclaringType?.Assembly != own) { key = m.MetadataToken + "/" + f.GetILOffset() + "/" + i; break; }
+            }
+            if (key == null) return;
+            var now = DateTime.UtcNow;
+            if (key != undoKey || undo.Count == 0 || (now - undoTime).TotalSeconds > 1) { undo.Add(new List<Snapshot>()); if (undo.Count > 30) undo.RemoveAt(0); }
+            undoKey = key; undoTime = now;
+            var step = undo[undo.Count - 1];
+            if (step.Any(s => s.story == st)) return;
+            step.Add(new Snapshot
+            {
+                story = st, text = st.Text, fmt = st.F.Select(f => f.Clone()).ToList(),
+                ranges = st.LiveRanges().Select(r => Tuple.Create(r, r.start, r.end)).ToList(),
+                tables = st.TableList.Select(t => Tuple.Create(t, t.RowCells.ToList())).ToList(),
+                bookmarks = BookmarkList.ToList(), fields = FieldList.ToList(), formFields = FormFieldList.ToList()
+            });
+        }
+
+        /// <summary>Takes back the last Times steps (default 1); false when there was nothing to take back.</summary>
+        public bool Undo([Optional] ref object Times)
+        {
+            int n = Math.Max(1, Wd.Arg(Times, 1)), done = 0;
+            for (; done < n && undo.Count > 0; done++)
+            {
+                var step = undo[undo.Count - 1];
+                undo.RemoveAt(undo.Count - 1);
+                foreach (var s in step)
+                {
+                    var st = s.story;
+                    st.T.Clear(); st.T.Append(s.text);
+                    st.F.Clear(); st.F.AddRange(s.fmt);
+                    foreach (var r in s.ranges) { r.Item1.start = r.Item2; r.Item1.end = r.Item3; }
+                    st.TableList.Clear();
+                    foreach (var t in s.tables) { t.Item1.RowCells.Clear(); t.Item1.RowCells.AddRange(t.Item2); st.TableList.Add(t.Item1); }
+                    BookmarkList.Clear(); BookmarkList.AddRange(s.bookmarks);
+                    FieldList.Clear(); FieldList.AddRange(s.fields);
+                    FormFieldList.Clear(); FormFieldList.AddRange(s.formFields);
+                    foreach (var r in st.LiveRanges()) { r.start = Math.Min(r.start, st.Length); r.end = Math.Min(r.end, st.Length); }
+                }
+            }
+            undoKey = null;
+            if (done > 0) Saved = false;
+            return done > 0;
+        }
+    }
+
+    // ------------------------------------------------------------------ reading and the window
+
+    /// <summary>Reads legacy form fields, merge fields, protection and the mail-merge settings of an opened document, and
+    /// lists them, the tables' formatting and the bookmarks in the Word window.</summary>
+    sealed class FormsMergeReader : WordExtension
+    {
+        sealed class Open { internal int start, sep = -1; internal W.FormFieldData ff; internal string code = ""; }
+        readonly Dictionary<Story, Stack<Open>> open = new Dictionary<Story, Stack<Open>>();
+
+        public override bool ReadElement(Document doc, Story story, OpenXmlElement e)
+        {
+            if (!open.TryGetValue(story, out var stack)) open[story] = stack = new Stack<Open>();
+            if (e is W.FieldCode fc && stack.Count > 0) stack.Peek().code += fc.Text;
+            if (!(e is W.FieldChar ch) || ch.FieldCharType == null) return false;
+            var kind = ch.FieldCharType.Value;
+            if (kind == W.FieldCharValues.Begin) stack.Push(new Open { start = story.Length, ff = ch.FormFieldData });
+            else if (kind == W.FieldCharValues.Separate && stack.Count > 0) stack.Peek().sep = story.Length;
+            else if (kind == W.FieldCharValues.End && stack.Count > 0) Close(doc, story, stack.Pop());
+            return false;
+        }
+
+        static void Close(Document doc, Story st, Open f)
+        {
+            var type = Field.TypeOf(f.code);
+            int a = f.sep >= 0 ? f.sep : st.Length;
+            if (type == WdFieldType.wdFieldMergeField)
+            {
+                string name = f.code.Trim().Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).ElementAtOrDefault(1)?.Trim('"') ?? "";
+                doc.MailMerge.Fields.Add(Tuple.Create(name, new Range(st, a, st.Length)));
+                return;
+            }
+            if (f.ff == null || type == WdFieldType.wdFieldEmpty) return;
+            string ffName = f.ff.GetFirstChild<W.FormFieldName>()?.Val?.Value ?? "";
+            bool check = false;
+            if (type == WdFieldType.wdFieldFormCheckBox)
+            {
+                var cb = f.ff.GetFirstChild<W.CheckBox>();
+                var on = (OpenXmlElement)cb?.GetFirstChild<W.Checked>() ?? cb?.GetFirstChild<W.DefaultCheckBoxFormFieldState>();
+                check = on != null && (on.GetAttributes().FirstOrDefault(x => x.LocalName == "val").Value ?? "1") is string v && (v == "1" || v == "true" || v == "on");
+                a = st.Length;
+                var fmt = new Fmt { C = st.F.Count > 0 ? new Dictionary<string, object>(st.F[st.F.Count - 1].C) : new Dictionary<string, object>() };
+                st.T.Append(check ? '☒' : '☐'); st.F.Add(fmt);
+            }
+            else if (type == WdFieldType.wdFieldFormDropDown && a == st.Length)
+            {
+                string first = f.ff.Descendants<W.ListEntryFormField>().FirstOrDefault()?.Val?.Value ?? "";
+                foreach (char c in first) { st.T.Append(c); st.F.Add(new Fmt()); }
+            }
+            doc.FormFieldList.Add(new FormField(ffName, type, new Range(st, a, st.Length)) { check = check });
+        }
+
+        public override void Opened(Document doc, WordprocessingDocument package)
+        {
+            open.Clear();
+            var tables = doc.Main.TableList.OrderBy(t => t.range.start).ToList();
+            var read = package.MainDocumentPart.Document.Body.Elements<W.Table>().ToList();
+            for (int i = 0; i < Math.Min(tables.Count, read.Count); i++)
+            {
+                var b = read[i].GetFirstChild<W.TableProperties>()?.TableBorders;
+                if (b?.TopBorder != null) tables[i].Props["Outside"] = Line(b.TopBorder.Val?.Value);
+                if (b?.InsideHorizontalBorder != null) tables[i].Props["Inside"] = Line(b.InsideHorizontalBorder.Val?.Value);
+            }
+            var settingsPart = package.MainDocumentPart.DocumentSettingsPart;
+            var settings = settingsPart?.Settings;
+            var prot = settings?.GetFirstChild<W.DocumentProtection>();
+            if (prot?.Enforcement != null && prot.Enforcement.Value && prot.Edit != null)
+            {
+                var edit = prot.Edit.Value;
+                object none = System.Reflection.Missing.Value;
+                doc.Protect(edit == W.DocumentProtectionValues.Forms ? WdProtectionType.wdAllowOnlyFormFields
+                          : edit == W.DocumentProtectionValues.Comments ? WdProtectionType.wdAllowOnlyComments
+                          : edit == W.DocumentProtectionValues.TrackedChanges ? WdProtectionType.wdAllowOnlyRevisions : WdProtectionType.wdAllowOnlyReading,
+                          ref none, ref none, ref none, ref none);
+                doc.Saved = true;
+            }
+            var mm = settings?.GetFirstChild<W.MailMerge>();
+            if (mm == null) return;
+            var type = mm.MainDocumentType?.Val?.Value;
+            doc.MailMerge.MainDocumentType = type == W.MailMergeDocumentValues.MailingLabel ? WdMailMergeMainDocType.wdMailingLabels
+                : type == W.MailMergeDocumentValues.Envelope ? WdMailMergeMainDocType.wdEnvelopes
+                : type == W.MailMergeDocumentValues.Catalog ? WdMailMergeMainDocType.wdCatalog
+                : type == W.MailMergeDocumentValues.Email ? WdMailMergeMainDocType.wdEMail
+                : type == W.MailMergeDocumentValues.Fax ? WdMailMergeMainDocType.wdFax : WdMailMergeMainDocType.wdFormLetters;
+            string id = mm.DataSourceReference?.Id?.Value;
+            var rel = id == null ? null : settingsPart.ExternalRelationships.FirstOrDefault(r => r.Id == id);
+            if (rel != null)
+            {
+                string target = Uri.UnescapeDataString(rel.Uri.IsAbsoluteUri ? rel.Uri.LocalPath : rel.Uri.OriginalString);
+                string path = Wd.Local(target.StartsWith("file:///") ? target.Substring(8) : target);
+                if (!Path.IsPathRooted(path) && doc.FullName != null) path = Path.Combine(doc.Path, path);
+                if (!File.Exists(path) && doc.FullName != null) path = Path.Combine(doc.Path, Wd.FileName(target));   // Word looks beside the document too
+                if (File.Exists(path)) doc.MailMerge.DataSource.Load(path, mm.ActiveRecord?.Val?.Value ?? 1);
+            }
+            doc.MailMerge.ViewMailMergeFieldCodes = mm.ViewMergedData == null;
+            doc.MailMerge.Show();
+            doc.Saved = true;
+        }
+
+        static WdLineStyle Line(W.BorderValues? v)
+        {
+            return v == null || v == W.BorderValues.None || v == W.BorderValues.Nil ? WdLineStyle.wdLineStyleNone
+                 : v == W.BorderValues.Double ? WdLineStyle.wdLineStyleDouble : v == W.BorderValues.Dotted ? WdLineStyle.wdLineStyleDot : WdLineStyle.wdLineStyleSingle;
+        }
+
+        static readonly Dictionary<string, string> german = new Dictionary<string, string>
+        {
+            { "LeftIndent", "Einzug" }, { "AllowBreak", "Seitenwechsel in der Zeile" }, { "Heading", "Überschrift" }, { "RowAlignment", "Ausrichtung" },
+            { "Shading", "Schattierung" }, { "VAlign", "vertikal" }, { "LeftPadding", "Abstand links" }, { "RightPadding", "Abstand rechts" },
+            { "FitText", "Text einpassen" }, { "WordWrap", "Zeilenumbruch" }
+        };
+        static string V(object v)
+        {
+            if (v is Enum) return System.Text.RegularExpressions.Regex.Replace(v.ToString(), "^wd(LineStyle|Color|CellAlignVertical|AlignRow|FieldForm)?", "");
+            if (v is bool b) return b ? "ja" : "nein";
+            if (v is int i && (i == -1 || i == 0)) return i == -1 ? "ja" : "nein";
+            return v is float f ? Math.Round(f, 2) + " pt" : v?.ToString();
+        }
+        static string Props(Dictionary<string, object> p) { return string.Join(", ", p.Select(kv => (german.TryGetValue(kv.Key, out var g) ? g : kv.Key) + " " + V(kv.Value))); }
+
+        public override void Describe(Document doc, List<string> lines)
+        {
+            int n = 0;
+            foreach (var t in doc.Main.TableList.OrderBy(x => x.range.start).ToList())
+            {
+                var b = t.Borders;
+                lines.Add($"[Tabelle {++n}: Rahmen außen {V(b.OutsideLineStyle)}, innen {V(b.InsideLineStyle)}" +
+                          (t.Props.ContainsKey("LeftPadding") || t.Props.ContainsKey("RightPadding") ? $", Zellenabstand links {V(t.LeftPadding)}, rechts {V(t.RightPadding)}" : "") + "]");
+                int r = 0;
+                foreach (Row row in t.Rows)
+                {
+                    var p = Marks.Of(row.range).P;
+                    if (p.Count > 0) lines.Add($"    Zeile {++r}: " + Props(p)); else r++;
+                }
+                foreach (var c in t.AllCells())
+                {
+                    var p = Marks.Of(c.range).P;
+                    if (p.Count > 0) lines.Add($"    Zelle ({c.RowIndex},{c.ColumnIndex}): " + Props(p));
+                }
+            }
+            foreach (Bookmark m in doc.Bookmarks)
+                if (!doc.FormFieldList.Any(f => f.Name == m.Name)) lines.Add($"[Textmarke \"{m.Name}\": {m.Range.Text.Replace("\r", " / ")}]");
+            foreach (var f in doc.FormFieldList.Where(x => x.range.end > x.range.start))
+                lines.Add($"[Formularfeld \"{f.Name}\" ({V(f.Type)}): {f.Result}]");
+            var mm = doc.MailMerge;
+            if (mm.MainDocumentType != WdMailMergeMainDocType.wdNotAMergeDocument)
+                lines.Add($"[Seriendruck: {V(mm.MainDocumentType)}, Datenquelle {Wd.FileName(mm.DataSource.Name)}, Felder {string.Join(", ", mm.DataSource.names)},\r\n" +
+                          $"    Datensatz {(int)mm.DataSource.ActiveRecord} von {mm.DataSource.RecordCount}]");
+        }
+    }
+}
+
+// Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 017_Kap13 calls:
+// document variables (Document.Variables) and the custom document properties (CustomDocumentProperties,
+// the Office core's DocumentProperties). Both are read from a .docx (settings part w:docVars, custom
+// properties part) and saved with it; the Word window lists them.
+namespace Microsoft.Office.Interop.Word
+{
+    public partial class Document
+    {
+        internal readonly List<Variable> VariableList = new List<Variable>();
+        DocumentProperties customProps;
+        internal DocumentProperties CustomProps => customProps ?? (customProps = new DocumentProperties { Changed = () => Saved = false });
+        /// <summary>Late bound in Word: callers reach Add, Count, Item, Name, Value and Delete by reflection.</summary>
+        public object CustomDocumentProperties => CustomProps;
+        public Variables Variables => new Variables(this);
+    }
+
+    public partial class Variables : IEnumerable
+    {
+        readonly Document doc;
+        internal Variables(Document doc) { this.doc = doc; }
+        public int Count => doc.VariableList.Count;
+        /// <summary>1-based number or the variable's name (case-insensitive).</summary>
+        public Variable this[object Index]
+        {
+            get
+            {
+                var v = Index is string s ? doc.VariableList.FirstOrDefault(x => string.Equals(x.Name, s, StringComparison.OrdinalIgnoreCase))
+                                          : doc.VariableList.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
+                return v ?? throw Wd.Error("Das Objekt wurde gelöscht.", unchecked((int)0x800A1745));
+            }
+        }
+        public Variable Add(string Name, [Optional] ref object Value)
+        {
+            if (doc.VariableList.Any(x => string.Equals(x.Name, Name, StringComparison.OrdinalIgnoreCase)))
+                throw Wd.Error("Dieser Variablenname ist bereits vorhanden.", unchecked((int)0x800A170F));
+            var v = new Variable(doc, Name, Wd.Given(Value) ? Convert.ToString(Value) : "");
+            doc.VariableList.Add(v);
+            doc.Saved = false;
+            return v;
+        }
+        public IEnumerator GetEnumerator() { return doc.VariableList.ToList().GetEnumerator(); }
+    }
+
+    public partial class Variable
+    {
+        readonly Document doc;
+        string value;
+        internal Variable(Document doc, string name, string value) { this.doc = doc; Name = name; this.value = value; }
+        public string Name { get; }
+        public int Index => doc.VariableList.IndexOf(this) + 1;
+        public string Value { get { return value; } set { this.value = value; doc.Saved = false; } }
+        public void Delete() { doc.VariableList.Remove(this); doc.Saved = false; }
+    }
+
+    /// <summary>Reads and writes document variables and custom properties; lists them in the Word window.</summary>
+    sealed class DocumentDataIO : WordExtension
+    {
+        const string FormatId = "{D5CDD505-2E9C-101B-9397-08002B2CF9AE}";
+
+        public override void Opened(Document doc, WordprocessingDocument package)
+        {
+            var vars = package.MainDocumentPart?.DocumentSettingsPart?.Settings?.GetFirstChild<W.DocumentVariables>();
+            foreach (var v in vars?.Elements<W.DocumentVariable>() ?? Enumerable.Empty<W.DocumentVariable>())
+                doc.VariableList.Add(new Variable(doc, v.Name?.Value, v.Val?.Value ?? ""));
+            foreach (var p in package.CustomFilePropertiesPart?.Properties?.Elements<CP.CustomDocumentProperty>() ?? Enumerable.Empty<CP.CustomDocumentProperty>())
+            {
+                var x = p.FirstChild;
+                MsoDocProperties type = x is VT.VTInt32 || x is VT.VTInteger ? MsoDocProperties.msoPropertyTypeNumber
+                    : x is VT.VTDouble || x is VT.VTFloat ? MsoDocProperties.msoPropertyTypeFloat
+                    : x is VT.VTBool ? MsoDocProperties.msoPropertyTypeBoolean
+                    : x is VT.VTFileTime ? MsoDocProperties.msoPropertyTypeDate : MsoDocProperties.msoPropertyTypeString;
+                object value = type == MsoDocProperties.msoPropertyTypeBoolean ? (object)(x.InnerText == "true" || x.InnerText == "1")
+                    : type == MsoDocProperties.msoPropertyTypeFloat ? double.Parse(x.InnerText, System.Globalization.CultureInfo.InvariantCulture)
+                    : type == MsoDocProperties.msoPropertyTypeDate ? DateTime.Parse(x.InnerText, System.Globalization.CultureInfo.InvariantCulture)
+                    : (object)x?.InnerText;
+                doc.CustomProps.Add(p.Name?.Value, false, type, value);
+            }
+        }
+
+        public override void Saving(Document doc, WordprocessingDocument package)
+        {
+            var main = package.MainDocumentPart;
+            var settingsPart = main.DocumentSettingsPart ?? main.AddNewPart<DocumentSettingsPart>();
+            if (settingsPart.Settings == null) settingsPart.Settings = new W.Settings();
+            var settings = settingsPart.Settings;
+            settings.GetFirstChild<W.DocumentVariables>()?.Remove();
+            if (doc.VariableList.Count > 0)
+            {
+                var vars = new W.DocumentVariables(doc.VariableList.Select(v => new W.DocumentVariable { Name = v.Name, Val = v.Value }));
+                // schema order: docVars comes before these
+                var after = new[] { "rsids", "mathPr", "attachedSchema", "themeFontLang", "clrSchemeMapping", "doNotIncludeSubdocsInStats",
+                    "doNotAutoCompressPictures", "forceUpgrade", "captions", "readModeInkLockDown", "smartTagType", "schemaLibrary",
+                    "shapeDefaults", "doNotEmbedSmartTags", "decimalSymbol", "listSeparator" };
+                var next = settings.ChildElements.FirstOrDefault(e => after.Contains(e.LocalName));
+                if (next != null) settings.InsertBefore(vars, next); else settings.Append(vars);
+            }
+            settings.Save();
+
+            if (doc.CustomProps.Count == 0 && package.CustomFilePropertiesPart == null) return;
+            var part = package.CustomFilePropertiesPart ?? package.AddCustomFilePropertiesPart();
+            var props = new CP.Properties();
+            int id = 2;
+            foreach (DocumentProperty p in doc.CustomProps)
+            {
+                var e = new CP.CustomDocumentProperty { FormatId = FormatId, PropertyId = id++, Name = p.Name };
+                switch (p.Type)
+                {
+                    case MsoDocProperties.msoPropertyTypeNumber: e.Append(new VT.VTInt32(p.Value.ToString())); break;
+                    case MsoDocProperties.msoPropertyTypeFloat: e.Append(new VT.VTDouble(((double)p.Value).ToString(System.Globalization.CultureInfo.InvariantCulture))); break;
+                    case MsoDocProperties.msoPropertyTypeBoolean: e.Append(new VT.VTBool((bool)p.Value ? "true" : "false")); break;
+                    case MsoDocProperties.msoPropertyTypeDate: e.Append(new VT.VTFileTime(((DateTime)p.Value).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ"))); break;
+                    default: e.Append(new VT.VTLPWSTR(p.Value?.ToString() ?? "")); break;
+                }
+                props.Append(e);
+            }
+            part.Properties = props;
+            props.Save();
+        }
+
+        public override void Describe(Document doc, List<string> lines)
+        {
+            foreach (DocumentProperty p in doc.CustomProps) lines.Add($"[Dokumenteigenschaft {p.Name} = {p.Value}]");
+            foreach (var v in doc.VariableList) lines.Add($"[Dokumentvariable {v.Name} = {v.Value}]");
         }
     }
 }
