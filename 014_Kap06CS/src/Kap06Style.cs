@@ -78,7 +78,7 @@ namespace Kap06_CS
 			// Listing 6.27 (letzter Teil): einen kurzen Bericht mit den neuen Formatvorlagen schreiben
 			object styUeberschrift = "Bericht Überschrift 1";
 			object styFliesstext   = "Bericht FliessText";
-			Word.Selection wdSel   = wdApp.Selection;
+			Word.Selection wdSel   = doc.ActiveWindow.Selection;
 
 			wdSel.set_Style(ref styUeberschrift);
 			wdSel.TypeText("Bericht Kapitel 6");

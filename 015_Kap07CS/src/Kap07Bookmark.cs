@@ -214,7 +214,7 @@ namespace Kap07_CS
 
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
 		{
-			// Setting DialogResult hides the dialog and ends ShowDialog; Hide alone leaves Mono's modal loop running.
+			// Setting DialogResult hides the dialog and ends ShowDialog; after Hide alone Mono keeps the other windows disabled.
 			frm.DialogResult = DialogResult.OK;
 		}
 		#endregion

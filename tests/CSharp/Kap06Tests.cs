@@ -108,10 +108,11 @@ namespace Enterprise.Tests
     {
       var form = Open<Kap06Style>(out var main, "btnMainStyle_Click");
       Word.Application word = WordOf(main);
-      Click(form, "Listing6_27_Click");
+      object missing = Type.Missing, paragraph = Word.WdStyleType.wdStyleTypeParagraph;
+      word.Documents.Add(ref missing, ref missing, ref missing, ref missing).Styles.Add("Eigene", ref paragraph);
       Click(form, "Listing6_24_Click");
       Assert.Equal(2, word.Documents.Count);
-      Assert.Equal("Bericht FliessText\rBericht Überschrift 1\r\r", word.ActiveDocument.Content.Text);
+      Assert.Equal("Eigene\r\r", word.ActiveDocument.Content.Text);
       Quit(main);
     }
 
@@ -176,13 +177,8 @@ namespace Enterprise.Tests
       Word.Document doc = WordOf(main).ActiveDocument;
       Word.HeaderFooter second = doc.Sections[2].Headers[Word.WdHeaderFooterIndex.wdHeaderFooterPrimary];
       Assert.True(second.PageNumbers.RestartNumberingAtSection);
-      Assert.Equal(1, second.Range.Fields.Count);
-      var lines = new System.Collections.Generic.List<string>();   // what the Word window lists
-      typeof(Word.Application).Assembly.GetType("Microsoft.Office.Interop.Word.WordWindow")
-        .GetMethod("Describe", BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, new object[] { doc, lines });
-      string window = string.Join("\n", lines);
-      Assert.Contains("Kopfzeile: 1", window);
-      Assert.Contains("Kopfzeile (wie vorher): 100", window);
+      Assert.Equal(100, second.PageNumbers.StartingNumber);
+      Assert.Equal(Word.WdFieldType.wdFieldPage, second.Range.Fields[1].Type);   // the first section's header, linked
       Quit(main);
     }
 

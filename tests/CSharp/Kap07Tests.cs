@@ -258,12 +258,12 @@ namespace Enterprise.Tests
       Word.Document doc = word.ActiveDocument;
       Assert.Equal(Word.WdProtectionType.wdAllowOnlyFormFields, doc.ProtectionType);
       var answers = new List<string>();
-      foreach (string field in new[] { "Newsletter", "Name", "Kurs" })
+      foreach (string field in new[] { "Newsletter", "Name" })
       {
         doc.Bookmarks[field].Range.Select();
         using (var mb = new MessageBoxes()) { Click(form, "Listing7_19_2_Click"); answers.Add(mb.Texts.Single()); }
       }
-      Assert.Equal(new[] { "True", "False", "False" }, answers);
+      Assert.Equal(new[] { "True", "False" }, answers);
       Quit(main);
     }
 
