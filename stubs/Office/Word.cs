@@ -3382,8 +3382,27 @@ namespace Microsoft.Office.Interop.Word
                 if (name == null || doc.FindStyle(Wd.LocalName(name)) != null) continue;
                 var type = s.Type?.Value == W.StyleValues.Character ? WdStyleType.wdStyleTypeCharacter : s.Type?.Value == W.StyleValues.Table ? WdStyleType.wdStyleTypeTable
                          : s.Type?.Value == W.StyleValues.Numbering ? WdStyleType.wdStyleTypeList : WdStyleType.wdStyleTypeParagraph;
-                doc.StyleList.Add(new Style(doc, Wd.LocalName(name), name, type, s.CustomStyle?.Value != true));
+                var st = new Style(doc, Wd.LocalName(name), name, type, s.CustomStyle?.Value != true);
+                doc.StyleList.Add(st);
+                Formatting(doc, st, s);
             }
+        }
+
+        /// <summary>The font, paragraph format and base style the file gives a style (the Word window lists them).</summary>
+        static void Formatting(Document doc, Style st, W.Style s)
+        {
+            var r = s.StyleRunProperties; var p = s.StyleParagraphProperties; var inv = CultureInfo.InvariantCulture;
+            if (r?.RunFonts?.Ascii != null) st.Font.Name = r.RunFonts.Ascii.Value;
+            if (r?.FontSize?.Val != null) st.Font.Size = float.Parse(r.FontSize.Val.Value, inv) / 2;
+            if (r?.Bold != null) st.Font.Bold = r.Bold.Val?.Value == false ? 0 : -1;
+            if (p?.SpacingBetweenLines?.Before != null) st.ParagraphFormat.SpaceBefore = float.Parse(p.SpacingBetweenLines.Before.Value, inv) / 20;
+            if (p?.SpacingBetweenLines?.After != null) st.ParagraphFormat.SpaceAfter = float.Parse(p.SpacingBetweenLines.After.Value, inv) / 20;
+            var jc = p?.Justification?.Val?.Value;
+            if (jc != null) st.ParagraphFormat.Alignment = jc == W.JustificationValues.Center ? WdParagraphAlignment.wdAlignParagraphCenter
+                : jc == W.JustificationValues.Right || jc == W.JustificationValues.End ? WdParagraphAlignment.wdAlignParagraphRight
+                : jc == W.JustificationValues.Both ? WdParagraphAlignment.wdAlignParagraphJustify : WdParagraphAlignment.wdAlignParagraphLeft;
+            var b = s.Parent?.Elements<W.Style>().FirstOrDefault(x => s.BasedOn?.Val?.Value != null && x.StyleId?.Value == s.BasedOn.Val.Value);
+            if (b != null) st.baseStyle = doc.FindStyle(Wd.LocalName(b.StyleName?.Val?.Value ?? b.StyleId.Value));
         }
     }
 
