@@ -37,10 +37,9 @@ Public Class FieldTools
         Dim blnIstFeldCode As Boolean = False
         Dim i As Long
         Dim strText As String = ""
-        Dim lngZielBereichStart As Integer
-        ' Keeps the original start, because rngZielBereich is collapsed and moved below. A number: a range
-        ' there would move along with the text inserted at it.
-        lngZielBereichStart = rngZielBereich.Start
+        Dim rngZielBereichStart As Range
+        ' Keeps the original start, because rngZielBereich is collapsed and moved below.
+        rngZielBereichStart = rngZielBereich.Duplicate
 
         Dim strZeichen As String
         ' Makes the range text count field codes rather than field results.
@@ -111,7 +110,7 @@ Public Class FieldTools
         rngZielBereich.InsertAfter(strText)
 
         ' Widens the result back to the original start so it spans everything inserted.
-        rngZielBereich.Start = lngZielBereichStart
+        rngZielBereich.Start = rngZielBereichStart.Start
 
         Return rngZielBereich
 

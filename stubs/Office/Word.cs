@@ -604,7 +604,8 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
-        public Range Duplicate => new Range(story, start, end);
+        /// <summary>As in Word, text inserted right at its start goes inside: the duplicate keeps its start.</summary>
+        public Range Duplicate => new Range(story, start, end) { Sticky = true };
         public void SetRange(int Start, int End) { this.Start = Start; this.End = End; if (start > end) end = start; }
 
         public void InsertAfter(string Text)
