@@ -164,7 +164,7 @@ namespace Kap01
 						wdRow.Cells[i].Range.Text = "Spalte "+i ;
 					}
 
-					wdCurrentTable.Cell( 2 , 0 ).Range.Select() ;
+					wdCurrentTable.Cell( 2 , 1 ).Range.Select() ;
 					wdCurrentSelection.Collapse( ref oDirection ) ;
 
 					wdCurrentSelection = null ;
