@@ -209,9 +209,9 @@ namespace Kap05_CS
 
             // Leerzeichen bis zum Zeichenanfang durchlaufen
             object oEtw = " ";
-            // A count of -1 moves the start backward over any run of spaces directly before the
+            // wdBackward moves the start backward over any run of spaces directly before the
             // range.
-            object cnt = -1;
+            object cnt = Word.WdConstants.wdBackward;
             rng.MoveStartWhile(ref oEtw, ref cnt);
             
             // (Dezimal)Ziffern übernehmen

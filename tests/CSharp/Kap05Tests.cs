@@ -63,11 +63,27 @@ namespace Enterprise.Tests
         Assert.Equal("Microsoft Word - Dev Handbuch", app.Caption);
         Assert.True(app.Visible);
         Click(form, "btnFindMain_Click");
-        Assert.Single(Application.OpenForms.OfType<Kap05Find>(), f => f.Visible);
-        foreach (var f in Application.OpenForms.OfType<Kap05Find>().ToList()) f.Close();
+        Kap05Find find = Application.OpenForms.OfType<Kap05Find>().Single(f => f.Visible);
+        Click(find, "btnFindSchliessen_Click");
+        Assert.False(find.Visible);
+        find.Close();
         object save = Word.WdSaveOptions.wdDoNotSaveChanges, missing = Type.Missing;
         app.Quit(ref save, ref missing, ref missing);
       }
+    }
+
+    [Fact]
+    public void MainFormSchliessenEndsTheProgramsMessageLoop()
+    {
+      var thread = new System.Threading.Thread(() =>
+      {
+        var form = new Kap05Main();
+        form.Shown += (s, e) => Click(form, "btnMainSchliessen_Click");
+        Application.Run(form);
+      });
+      thread.SetApartmentState(System.Threading.ApartmentState.STA);
+      thread.Start();
+      Assert.True(thread.Join(20000));
     }
 
     [Fact]
@@ -158,15 +174,16 @@ namespace Enterprise.Tests
     }
 
     [Fact]
-    public void Listing5_27TakesTheNumberAndSpacesBeforeTheInsertionPoint()
+    public void Listing5_27TakesTheNumberAndAllSpacesBeforeTheInsertionPoint()
     {
       var doc = OpenSample();
       int at = doc.Content.Text.IndexOf("45,00 EUR") + 6;
-      Rng(doc, at, at).Select();
+      Rng(doc, at, at).Text = " ";
+      Rng(doc, at + 1, at + 1).Select();
       using (var mb = new MessageBoxes())
       {
         using (var form = new Kap05Range(word)) Click(form, "Listing5_27_Click");
-        Assert.Equal("45,00 ", Assert.Single(mb.Texts));
+        Assert.Equal("45,00  ", Assert.Single(mb.Texts));
       }
     }
 
