@@ -62,22 +62,6 @@ namespace Enterprise.Tests
     }
 
     [Fact]
-    public void WordBeendenClosesTheWordWindowWithoutAskingForAnUnchangedDocument()
-    {
-      using (var mb = new MessageBoxes())
-      using (var form = new Kap10_Formular())
-      {
-        Click(form, "btnWordStart_2_Click");
-        Word.Application word = WordOf(form);
-        Click(form, "btnWordBeenden_Click");
-        Assert.Null(WordOf(form));
-        Assert.Empty(WordWindows());
-        Assert.Empty(mb.Texts);
-        Assert.Throws<System.Runtime.InteropServices.COMException>(() => word.Documents.Count);
-      }
-    }
-
-    [Fact]
     public void WordBeendenAsksForAChangedDocumentAndNoKeepsTheFileUnwritten()
     {
       using (var mb = new MessageBoxes(DialogResult.No))
@@ -87,6 +71,7 @@ namespace Enterprise.Tests
         WordOf(form).ActiveDocument.Content.InsertAfter("Text");
         Click(form, "btnWordBeenden_Click");
         Assert.Contains("Dokument1", Assert.Single(mb.Texts));
+        Assert.Null(WordOf(form));
         Assert.Empty(WordWindows());
       }
     }

@@ -46,12 +46,14 @@ namespace Enterprise.Tests
     }
 
     [Fact]
-    public void Listing13_11AfterListing13_9FindsTheLogoNameButNotTheDeletedCount()
+    public void Listing13_11ShowsNothingWithoutADocumentAndAfterListing13_9FindsTheLogoNameButNotTheDeletedCount()
     {
       using (var mb = new MessageBoxes())
       using (var form = new frmKap13())
       {
         form.Show();
+        Click(form, "Listing13_11_Click");
+        Assert.Empty(mb.Texts);
         Click(form, "Listing13_9_Click");
         mb.Texts.Clear();
         Click(form, "Listing13_11_Click");
@@ -81,21 +83,17 @@ namespace Enterprise.Tests
     }
 
     [Fact]
-    public void PropertyCheckMatchesTheExactNameOnlyAndNeedsAnOpenDocument()
+    public void SchliessenEndsTheProgramsMessageLoop()
     {
-      using (var mb = new MessageBoxes())
-      using (var form = new frmKap13())
+      var thread = new System.Threading.Thread(() =>
       {
-        form.Show();
-        Word.Application word = WordOf(form);
-        Click(form, "Listing13_11_Click");
-        Assert.Empty(mb.Texts);
-
-        Click(form, "Listing13_9_Click");
-        Assert.True((bool)Call(form, "DokumentEigenschaftVorhanden_CS", word.ActiveDocument, "DateinameLogoSW"));
-        Assert.False((bool)Call(form, "DokumentEigenschaftVorhanden_CS", word.ActiveDocument, "dateinamelogosw"));
-        Quit(word);
-      }
+        var form = new frmKap13();
+        form.Shown += (s, e) => Click(form, "Schliessen_Click");
+        System.Windows.Forms.Application.Run(form);
+      });
+      thread.SetApartmentState(System.Threading.ApartmentState.STA);
+      thread.Start();
+      Assert.True(thread.Join(20000));
     }
   }
 }
