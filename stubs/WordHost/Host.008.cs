@@ -63,7 +63,8 @@ namespace WordHost
         {
             var box = new FlowLayoutPanel { Name = "cursor", AutoSize = true, BorderStyle = BorderStyle.FixedSingle };
             var paragraphs = new ComboBox { Name = "paragraphs", DropDownStyle = ComboBoxStyle.DropDownList, Width = 220 };
-            paragraphs.DropDown += (s, e) =>
+            // filled before the first drop-down too: Mono sizes the list before DropDown runs
+            EventHandler fill = (s, e) =>
             {
                 paragraphs.Items.Clear();
                 int n = 0;
@@ -74,6 +75,8 @@ namespace WordHost
                     paragraphs.Items.Add(++n + ": " + t);
                 }
             };
+            fill(null, EventArgs.Empty);
+            paragraphs.DropDown += fill;
             paragraphs.SelectionChangeCommitted += (s, e) =>
             {
                 int end = Document.Paragraphs[paragraphs.SelectedIndex + 1].Range.End - 1;

@@ -206,6 +206,17 @@ Public Class BspAddinVBTests
     End Sub
 
     <Fact>
+    Public Sub Umschlaege_und_Etiketten_menu_offers_the_two_built_in_dialogs()
+        Dim host = StartHost()
+        Try
+            Dim menu = CStr(host.Ribbon.Call("menu_GetContent", New Object() {Nothing}))
+            Assert.Equal({"EnvelopesAndLabelsDialog", "LabelsDialog"}, Regex.Matches(menu, "idMso=""(\w+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
+        Finally
+            Quit(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Merge_field_chosen_for_Dann_goes_in_at_the_caret_and_is_merged()
         Dim host = StartHost()
         Try

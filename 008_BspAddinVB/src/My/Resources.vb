@@ -20,18 +20,6 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend ReadOnly Property Datenbank() As Global.System.Drawing.Bitmap
-            Get
-                Return CType(ResourceManager.GetObject("Datenbank"), Global.System.Drawing.Bitmap)
-            End Get
-        End Property
-
-        Friend ReadOnly Property WennDannSonst() As Global.System.Drawing.Bitmap
-            Get
-                Return CType(ResourceManager.GetObject("WennDannSonst"), Global.System.Drawing.Bitmap)
-            End Get
-        End Property
-
         Private Class PictureResourceManager
             Inherits Global.System.Resources.ResourceManager
 
