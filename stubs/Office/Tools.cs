@@ -33,6 +33,16 @@ namespace Microsoft.Office.Tools
         public void BeginInit() { }
         public void EndInit() { }
     }
+
+    internal static class HostItems
+    {
+        /// <summary>The host's object of type (default: T) that the cookie names.</summary>
+        internal static T Get<T>(IHostItemProvider provider, string cookie, Type type = null)
+        {
+            provider.GetHostObject((type ?? typeof(T)).FullName, cookie, out object item);
+            return (T)item;
+        }
+    }
 }
 
 namespace Microsoft.Office.Tools.Word
@@ -43,8 +53,7 @@ namespace Microsoft.Office.Tools.Word
         public Document(IHostItemProvider hostItemProvider, IRuntimeServiceProvider runtimeCallback,
             string primaryCookie, object container, string identifier)
         {
-            hostItemProvider.GetHostObject(typeof(WordInterop.Document).FullName, primaryCookie, out object doc);
-            InnerObject = (WordInterop.Document)doc;
+            InnerObject = HostItems.Get<WordInterop.Document>(hostItemProvider, primaryCookie);
             VstoSmartTags = new SmartTagCollection(this);
         }
 
@@ -67,12 +76,7 @@ namespace Microsoft.Office.Tools.Word
         public SmartTagCollection VstoSmartTags { get; }
 
         /// <summary>Word saving the document: BeforeSave first, then the save unless a handler cancels it.</summary>
-        internal bool RaiseBeforeSave(bool showSaveAsDialog)
-        {
-            var e = new SaveEventArgs(showSaveAsDialog, false);
-            BeforeSave?.Invoke(this, e);
-            return !e.Cancel;
-        }
+        internal bool RaiseBeforeSave(bool showSaveAsDialog) => SaveEventArgs.Raise(BeforeSave, this, showSaveAsDialog);
     }
 
     public delegate void SaveEventHandler(object sender, SaveEventArgs e);
@@ -80,6 +84,14 @@ namespace Microsoft.Office.Tools.Word
     public class SaveEventArgs : CancelEventArgs
     {
         public SaveEventArgs(bool showSaveAsDialog, bool cancel) : base(cancel) { }
+
+        /// <summary>Raises BeforeSave; false when a handler cancels the save.</summary>
+        internal static bool Raise(SaveEventHandler handler, object sender, bool showSaveAsDialog)
+        {
+            var e = new SaveEventArgs(showSaveAsDialog, false);
+            handler?.Invoke(sender, e);
+            return !e.Cancel;
+        }
     }
 
     /// <summary>A smart tag type: what it recognizes (Expressions, Terms) and the actions it offers.</summary>
@@ -166,8 +178,7 @@ namespace Microsoft.Office.Tools
         /// <summary>The actions pane lives in Word's Document Actions task pane.</summary>
         void Attach(IHostItemProvider hostItemProvider)
         {
-            hostItemProvider.GetHostObject(typeof(WordInterop.Application).FullName, "Application", out object app);
-            pane = ((WordInterop.Application)app).TaskPanes[WordInterop.WdTaskPanes.wdTaskPaneDocumentActions];
+            pane = HostItems.Get<WordInterop.Application>(hostItemProvider, "Application").TaskPanes[WordInterop.WdTaskPanes.wdTaskPaneDocumentActions];
             pane.Content = this;
         }
 
@@ -210,8 +221,7 @@ namespace Microsoft.Office.Tools.Word
             this.identifier = identifier;
             HostContext = serviceProvider;
             ItemProvider = (IHostItemProvider)serviceProvider.GetService(typeof(IHostItemProvider));
-            ItemProvider.GetHostObject(typeof(WordInterop.Document).FullName, primaryCookie, out object doc);
-            InnerObject = (WordInterop.Document)doc;
+            InnerObject = HostItems.Get<WordInterop.Document>(ItemProvider, primaryCookie);
         }
 
         protected IHostItemProvider ItemProvider { get; }
@@ -238,11 +248,7 @@ namespace Microsoft.Office.Tools.Word
         public void BeginInit() { }
         public void EndInit() { }
 
-        protected T GetHostItem<T>(Type primaryType, string primaryCookie)
-        {
-            ItemProvider.GetHostObject(primaryType.FullName, primaryCookie, out object item);
-            return (T)item;
-        }
+        protected T GetHostItem<T>(Type primaryType, string primaryCookie) => HostItems.Get<T>(ItemProvider, primaryCookie, primaryType);
 
         /// <summary>The runtime's start sequence, then the ribbons of the customization's assembly.</summary>
         internal void Start(Factory factory)
@@ -255,12 +261,7 @@ namespace Microsoft.Office.Tools.Word
             foreach (var r in factory.GetRibbonFactory().Ribbons) r.OnLoad();
         }
 
-        internal bool RaiseBeforeSave(bool showSaveAsDialog)
-        {
-            var e = new SaveEventArgs(showSaveAsDialog, false);
-            BeforeSave?.Invoke(this, e);
-            return !e.Cancel;
-        }
+        internal bool RaiseBeforeSave(bool showSaveAsDialog) => SaveEventArgs.Raise(BeforeSave, this, showSaveAsDialog);
 
         internal void Stop() => OnShutdown();
     }
@@ -542,11 +543,7 @@ namespace Microsoft.Office.Tools
         protected virtual void OnStartup() => Startup?.Invoke(this, EventArgs.Empty);
         protected virtual void OnShutdown() => Shutdown?.Invoke(this, EventArgs.Empty);
 
-        protected T GetHostItem<T>(Type primaryType, string primaryCookie)
-        {
-            ItemProvider.GetHostObject(primaryType.FullName, primaryCookie, out object item);
-            return (T)item;
-        }
+        protected T GetHostItem<T>(Type primaryType, string primaryCookie) => HostItems.Get<T>(ItemProvider, primaryCookie, primaryType);
 
         protected virtual IRibbonExtensibility CreateRibbonExtensibilityObject() => null;
         protected virtual object RequestComAddInAutomationService() => null;
@@ -568,8 +565,7 @@ namespace Microsoft.Office.Tools
         public CustomTaskPaneCollection(IHostItemProvider hostItemProvider, IRuntimeServiceProvider runtimeCallback,
             string primaryCookie, string identifier, object container)
         {
-            hostItemProvider.GetHostObject(typeof(WordInterop.Application).FullName, "Application", out object a);
-            app = (WordInterop.Application)a;
+            app = HostItems.Get<WordInterop.Application>(hostItemProvider, "Application");
         }
 
         public int Count => list.Count;

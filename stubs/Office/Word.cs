@@ -86,6 +86,10 @@ namespace Microsoft.Office.Interop.Word
             return (T)Convert.ChangeType(o, typeof(T));
         }
         internal static COMException Error(string message, int hr = unchecked((int)0x800A16E6)) { return new COMException(message, hr); }
+        /// <summary>Word's error for a collection member that does not exist.</summary>
+        internal static COMException NoMember(int hr = unchecked((int)0x800A16E6)) { return Error("Der angeforderte Member der Auflistung existiert nicht.", hr); }
+        /// <summary>The Index-th (from 1) item of a collection's list.</summary>
+        internal static T Item<T>(IList<T> list, int index) { return index >= 1 && index <= list.Count ? list[index - 1] : throw NoMember(); }
         /// <summary>Word takes "\n" and "\r\n" as paragraph marks.</summary>
         internal static string Marks(string s) { return (s ?? "").Replace("\r\n", "\r").Replace('\n', '\r'); }
         internal static int Tri(bool b) { return b ? -1 : 0; }
@@ -214,10 +218,8 @@ namespace Microsoft.Office.Interop.Word
                 app.Alive();
                 if (Index is string s)
                     return app.docs.FirstOrDefault(d => string.Equals(d.Name, s, StringComparison.OrdinalIgnoreCase) || string.Equals(d.FullName, s, StringComparison.OrdinalIgnoreCase))
-                        ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
-                int i = Convert.ToInt32(Index);
-                if (i < 1 || i > app.docs.Count) throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
-                return app.docs[i - 1];
+                        ?? throw Wd.NoMember();
+                return Wd.Item(app.docs, Convert.ToInt32(Index));
             }
         }
         public IEnumerator GetEnumerator() { return app.docs.ToList().GetEnumerator(); }
@@ -235,6 +237,12 @@ namespace Microsoft.Office.Interop.Word
                 d.TemplatePath = path;
             }
             else d.Main.Reset("\r");
+            return Added(d);
+        }
+
+        /// <summary>The document made or read joins the open ones, unchanged and active.</summary>
+        Document Added(Document d)
+        {
             d.Saved = true;
             app.docs.Add(d);
             app.Activate(d);
@@ -263,10 +271,7 @@ namespace Microsoft.Office.Interop.Word
                 throw Wd.Error("Word hat beim Öffnen der Datei einen Fehler festgestellt. (" + path + ": " + ex.Message + ")", unchecked((int)0x800A175D));
             }
             d.ReadOnly = Wd.True(Wd.Given(ReadOnly) ? ReadOnly : false);
-            d.Saved = true;
-            app.docs.Add(d);
-            app.Activate(d);
-            return d;
+            return Added(d);
         }
     }
 
@@ -431,6 +436,12 @@ namespace Microsoft.Office.Interop.Word
             T.Clear(); F.Clear(); TableList.Clear();
             T.Append(text);
             for (int i = 0; i < text.Length; i++) F.Add(new Fmt());
+        }
+
+        /// <summary>Appends text as a file is read (no live range moves), each character formatted as f's are (default: plain).</summary>
+        internal void Append(string text, Fmt f = null)
+        {
+            foreach (char ch in text) { T.Append(ch); F.Add(f == null ? new Fmt() : new Fmt { C = new Dictionary<string, object>(f.C) }); }
         }
 
         internal void Register(Range r) { anchors.Add(new WeakReference(r)); }
@@ -814,14 +825,26 @@ namespace Microsoft.Office.Interop.Word
         public Paragraphs Paragraphs => new Paragraphs(this);
         public Characters Characters => new Characters(this);
         public Words Words => new Words(this);
-        public Tables Tables => new Tables(story.TableList.Where(t => t.range.start < Math.Max(end, start + 1) && t.range.end > start).ToList());
+        public Tables Tables => new Tables(story.TableList.Where(t => Touches(t.range.start, t.range.end)).ToList());
         public Cells Cells
         {
             get
             {
                 var t = story.TableAt(start) ?? throw Wd.Error("Die Markierung befindet sich nicht in einer Tabelle.");
-                return new Cells(t.AllCells().Where(c => c.range.end > start && c.range.start < Math.Max(end, start + 1)).ToList());
+                return new Cells(t.AllCells().Where(c => Touches(c.range.start, c.range.end)).ToList());
             }
+        }
+
+        /// <summary>Whether [a, b) of the range's story overlaps the range (a collapsed range counts as the character after it).</summary>
+        internal bool Touches(int a, int b) { return b > start && a < Math.Max(end, start + 1); }
+
+        /// <summary>The items of a document's list whose range lies inside this range, in text order; deleted ones
+        /// (their range empty) leave the list.</summary>
+        internal List<T> Inside<T>(List<T> all, Func<T, Range> of)
+        {
+            all.RemoveAll(x => of(x).end <= of(x).start);
+            return all.Where(x => of(x).story == story && of(x).start >= start && of(x).end <= Math.Max(end, start + 1))
+                      .OrderBy(x => of(x).start).ToList();
         }
 
         public IEnumerator GetEnumerator() { return Characters.GetEnumerator(); }
@@ -868,6 +891,8 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly Range r;
         internal ParagraphFormat(Range r) { this.r = r; }
+        /// <summary>A measure in points over the paragraphs: one value, or wdUndefined when they differ.</summary>
+        float Points(string key, float fallback) { var v = r.GetPara(key, fallback); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); }
         public WdParagraphAlignment Alignment
         {
             get { var v = r.GetPara("Alignment", WdParagraphAlignment.wdAlignParagraphLeft); return v == null ? (WdParagraphAlignment)WdConstants.wdUndefined : (WdParagraphAlignment)v; }
@@ -875,7 +900,7 @@ namespace Microsoft.Office.Interop.Word
         }
         public float LeftIndent
         {
-            get { var v = r.GetPara("LeftIndent", 0f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); }
+            get { return Points("LeftIndent", 0f); }
             set { r.SetPara("LeftIndent", value); }
         }
     }
@@ -894,7 +919,7 @@ namespace Microsoft.Office.Interop.Word
                 .Select(p => new Paragraph(new Range(r.story, p[0], p[1]))).ToList();
         }
         public int Count => list.Count;
-        public Paragraph this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Paragraph this[int Index] => Wd.Item(list, Index);
         public Paragraph First => this[1];
         public Paragraph Last => this[list.Count];
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
@@ -916,7 +941,7 @@ namespace Microsoft.Office.Interop.Word
         readonly Range r;
         internal Characters(Range r) { this.r = r; }
         public int Count => r.end - r.start;
-        public Range this[int Index] => Index >= 1 && Index <= Count ? new Range(r.story, r.start + Index - 1, r.start + Index) : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Range this[int Index] => Index >= 1 && Index <= Count ? new Range(r.story, r.start + Index - 1, r.start + Index) : throw Wd.NoMember();
         public Range First => this[1];
         public Range Last => this[Count];
         public IEnumerator GetEnumerator() { for (int i = 1; i <= Count; i++) yield return this[i]; }
@@ -949,7 +974,7 @@ namespace Microsoft.Office.Interop.Word
         internal readonly List<Table> list;
         internal Tables(List<Table> list) { this.list = list; }
         public int Count => list.Count;
-        public Table this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Table this[int Index] => Wd.Item(list, Index);
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
@@ -995,7 +1020,7 @@ namespace Microsoft.Office.Interop.Word
         {
             var l = Layout();
             if (Row < 1 || Row > l.Count || Column < 1 || Column > l[Row - 1].Count - 1)
-                throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.", unchecked((int)0x800A1735));
+                throw Wd.NoMember(unchecked((int)0x800A1735));
             return new Cell(this, Row, Column, l[Row - 1][Column - 1]);
         }
     }
@@ -1005,7 +1030,7 @@ namespace Microsoft.Office.Interop.Word
         readonly Table t;
         internal Rows(Table t) { this.t = t; }
         public int Count => count >= 0 ? count : t.RowCells.Count;   // a range's rows: count from first
-        public Row this[int Index] => Index >= 1 && Index <= Count ? new Row(t, first + Index - 1) : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Row this[int Index] => Index >= 1 && Index <= Count ? new Row(t, first + Index - 1) : throw Wd.NoMember();
         public Row First => this[1];
         public Row Last => this[Count];
         public IEnumerator GetEnumerator() { for (int i = 1; i <= Count; i++) yield return this[i]; }
@@ -1031,7 +1056,7 @@ namespace Microsoft.Office.Interop.Word
         readonly Table t;
         internal Columns(Table t) { this.t = t; }
         public int Count => t.RowCells.Count == 0 ? 0 : t.RowCells.Max();
-        public Column this[int Index] => Index >= 1 && Index <= Count ? new Column(t, Index) : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Column this[int Index] => Index >= 1 && Index <= Count ? new Column(t, Index) : throw Wd.NoMember();
         public IEnumerator GetEnumerator() { for (int i = 1; i <= Count; i++) yield return this[i]; }
     }
 
@@ -1048,7 +1073,7 @@ namespace Microsoft.Office.Interop.Word
         readonly List<Cell> list;
         internal Cells(List<Cell> list) { this.list = list; }
         public int Count => list.Count;
-        public Cell this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Cell this[int Index] => Wd.Item(list, Index);
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
@@ -1078,7 +1103,7 @@ namespace Microsoft.Office.Interop.Word
             {
                 var b = Index is string s ? doc.BookmarkList.FirstOrDefault(x => string.Equals(x.Name, s, StringComparison.OrdinalIgnoreCase))
                                           : Visible.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
-                return b ?? (Index is string p ? Predefined(p) : null) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                return b ?? (Index is string p ? Predefined(p) : null) ?? throw Wd.NoMember();
             }
         }
         public bool Exists(string Name) { return doc.BookmarkList.Any(x => string.Equals(x.Name, Name, StringComparison.OrdinalIgnoreCase)); }
@@ -1156,11 +1181,6 @@ namespace Microsoft.Office.Interop.Word
                 else Inline(e, null);
             }
 
-            void Add(string text, Fmt f)
-            {
-                foreach (char ch in text) { st.T.Append(ch); st.F.Add(new Fmt { C = new Dictionary<string, object>(f.C) }); }
-            }
-
             internal void Mark(W.Paragraph p)
             {
                 var f = new Fmt();
@@ -1212,9 +1232,9 @@ namespace Microsoft.Office.Interop.Word
                         var rf = RunFmt(r.RunProperties);
                         foreach (var c in r.ChildElements)
                         {
-                            if (c is W.Text t) Add(t.Text, rf);
-                            else if (c is W.TabChar) Add("\t", rf);
-                            else if (c is W.Break || c is W.CarriageReturn) Add("\v", rf);
+                            if (c is W.Text t) st.Append(t.Text, rf);
+                            else if (c is W.TabChar) st.Append("\t", rf);
+                            else if (c is W.Break || c is W.CarriageReturn) st.Append("\v", rf);
                             else if (!(c is W.RunProperties)) Inline(c, rf);
                         }
                         break;
@@ -1517,7 +1537,7 @@ namespace Microsoft.Office.Interop.Word
         }
         public float LineSpacing
         {
-            get { var v = r.GetPara("LineSpacing", 12f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); }
+            get { return Points("LineSpacing", 12f); }
             set { r.SetPara("LineSpacing", value); }
         }
     }
@@ -1543,18 +1563,9 @@ namespace Microsoft.Office.Interop.Word
         internal InlineShapes(Range owner) { this.owner = owner; }
 
         // The inline shapes whose character lies in the range, in text order (deleted ones drop out).
-        List<InlineShape> List
-        {
-            get
-            {
-                var all = owner.Document.InlineShapeList;
-                all.RemoveAll(s => s.range.end <= s.range.start);
-                return all.Where(s => s.range.story == owner.story && s.range.start >= owner.start && s.range.end <= Math.Max(owner.end, owner.start + 1))
-                          .OrderBy(s => s.range.start).ToList();
-            }
-        }
+        List<InlineShape> List => owner.Inside(owner.Document.InlineShapeList, s => s.range);
         public int Count => List.Count;
-        public InlineShape this[int Index] => Index >= 1 && Index <= Count ? List[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public InlineShape this[int Index] => Wd.Item(List, Index);
         public IEnumerator GetEnumerator() { return List.GetEnumerator(); }
 
         /// <summary>An OLE object of ClassType, or made from FileName (embedded, or linked when LinkToFile),
@@ -1575,11 +1586,16 @@ namespace Microsoft.Office.Interop.Word
             if (Wd.Given(ClassType)) ole.ClassType = ClassType.ToString();
             else if (ole.ClassType == null) throw Wd.Error("Der Klassentyp oder der Dateiname muss angegeben werden.");
             if (ole.ClassType.StartsWith("MSGraph.Chart", StringComparison.OrdinalIgnoreCase)) ole.Object = new Graph.Chart();
+            return Insert(Range, ole, null);
+        }
 
+        /// <summary>A new inline shape: its character in place of Range (default: the start of this collection's range).</summary>
+        InlineShape Insert(object Range, OLEFormat ole, Picture picture)
+        {
             var at = Range as Range ?? new Range(owner.story, owner.start, owner.start);
             at.story.RemoveContent(at.start, at.end);
             int p = at.story.Insert(at.start, "\u0001", at);
-            var shape = new InlineShape(new Range(at.story, p, p + 1), ole);
+            var shape = new InlineShape(new Range(at.story, p, p + 1), ole) { picture = picture };
             owner.Document.InlineShapeList.Add(shape);
             return shape;
         }
@@ -1688,7 +1704,6 @@ namespace Microsoft.Office.Interop.Word
             foreach (InlineShape s in doc.InlineShapes)
             {
                 var ole = s.OLEFormat;
-                if (ole == null) continue;
                 if (ole == null) continue;   // a picture
                 lines.Add($"[Objekt {++n} in Absatz {Para(s.range)}: {ole.ClassType}" +
                     (ole.SourceFullName == null ? "" : (ole.Linked ? ", verknüpft mit " : ", aus ") + ole.SourceFullName) + "]");
@@ -1696,10 +1711,9 @@ namespace Microsoft.Office.Interop.Word
                 lines.AddRange(data.Split(new[] { '\r' }, StringSplitOptions.RemoveEmptyEntries).Select(l => "    " + l));
             }
             n = 0;
-            foreach (var s in doc.ShapeList.Where(x => x.TextEffect != null))
+            foreach (var s in doc.ShapeList.Where(x => x.TextEffect != null))   // not the pictures
             {
                 var t = s.TextEffect;
-                if (t == null) continue;   // a picture
                 lines.Add($"[WordArt {++n} in Absatz {Para(s.Anchor)}: \"{t.Text}\" {t.PresetTextEffect}, {t.PresetShape}, " +
                     $"{t.FontName} {t.FontSize}{(t.FontBold != MsoTriState.msoFalse ? " fett" : "")}{(t.FontItalic != MsoTriState.msoFalse ? " kursiv" : "")}, " +
                     $"links {s.Left}, oben {s.Top}]");
@@ -1760,15 +1774,7 @@ namespace Microsoft.Office.Interop.Word
             .OrderBy(t => t.Range.start).ToList();
 
         public int Count => Items.Count;
-        public SmartTag this[object Index]
-        {
-            get
-            {
-                var list = Items;
-                int i = Convert.ToInt32(Index);
-                return i >= 1 && i <= list.Count ? list[i - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
-            }
-        }
+        public SmartTag this[object Index] => Wd.Item(Items, Convert.ToInt32(Index));
         public IEnumerator GetEnumerator() { return Items.GetEnumerator(); }
 
         /// <summary>Marks Range (default: the selection) with the smart tag type Name ("namespace#tag").</summary>
@@ -1896,8 +1902,7 @@ namespace Microsoft.Office.Interop.Word
         readonly Document doc;
         internal XMLSchemaReferences(Document doc) { this.doc = doc; }
         public int Count => doc.SchemaList.Count;
-        public XMLSchemaReference this[object Index] => doc.SchemaList.ElementAtOrDefault(Convert.ToInt32(Index) - 1)
-            ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public XMLSchemaReference this[object Index] => Wd.Item(doc.SchemaList, Convert.ToInt32(Index));
         public IEnumerator GetEnumerator() { return doc.SchemaList.ToList().GetEnumerator(); }
     }
 
@@ -1946,9 +1951,8 @@ namespace Microsoft.Office.Interop.Word
                 doc.SchemaList.Add(new XMLSchemaReference(doc, s.Val?.Value ?? ""));
             foreach (var part in package.MainDocumentPart?.CustomXmlParts ?? Enumerable.Empty<CustomXmlPart>())
             {
-                XElement root;
-                using (var s = part.GetStream()) root = XDocument.Load(s).Root;
-                if (root?.Name != XName.Get("cachedData", CacheNs)) continue;
+                var root = Cache(part);
+                if (root == null) continue;
                 doc.CachedData = root.Elements(XName.Get("member", CacheNs)).ToDictionary(m => (string)m.Attribute("name"), m => m.Value);
             }
         }
@@ -1985,11 +1989,7 @@ namespace Microsoft.Office.Interop.Word
             // the data cache
             doc.OnWriting();
             foreach (var part in main.CustomXmlParts.ToList())
-            {
-                XElement root;
-                using (var s = part.GetStream()) root = XDocument.Load(s).Root;
-                if (root?.Name == XName.Get("cachedData", CacheNs)) main.DeletePart(part);
-            }
+                if (Cache(part) != null) main.DeletePart(part);
             if (doc.CachedData == null) return;
             var xml = new XElement(XName.Get("cachedData", CacheNs),
                 doc.CachedData.Select(kv => new XElement(XName.Get("member", CacheNs), new XAttribute("name", kv.Key), kv.Value)));
@@ -2000,6 +2000,14 @@ namespace Microsoft.Office.Interop.Word
                 ms.Position = 0;
                 cache.FeedData(ms);
             }
+        }
+
+        /// <summary>The part's root element when the part is the data cache, else null.</summary>
+        static XElement Cache(CustomXmlPart part)
+        {
+            XElement root;
+            using (var s = part.GetStream()) root = XDocument.Load(s).Root;
+            return root?.Name == XName.Get("cachedData", CacheNs) ? root : null;
         }
 
         public override void Describe(Document doc, List<string> lines)
@@ -2101,6 +2109,15 @@ namespace Microsoft.Office.Interop.Word
             return new[] { a, sep, Math.Max(a, range.end - 1) };
         }
 
+        /// <summary>Follows the field marks in order: per open field, whether still in its code. True when ch was a mark taken.</summary>
+        internal static bool Track(Stack<bool> open, char ch)
+        {
+            if (ch == Begin) open.Push(true);
+            else if ((ch == Separator || ch == End) && open.Count > 0) { open.Pop(); if (ch == Separator) open.Push(false); }
+            else return false;
+            return true;
+        }
+
         string CodeText() { var m = Marks(); return range.story.T.ToString(m[0] + 1, (m[1] >= 0 ? m[1] : m[2]) - m[0] - 1); }
 
         /// <summary>The field code: in the text for a field kept there, else the code as read.</summary>
@@ -2168,9 +2185,7 @@ namespace Microsoft.Office.Interop.Word
             for (int i = a; i < b; i++)
             {
                 char ch = st.T[i];
-                if (ch == Begin) { inCode.Push(true); continue; }
-                if (ch == Separator && inCode.Count > 0) { inCode.Pop(); inCode.Push(false); continue; }
-                if (ch == End && inCode.Count > 0) { inCode.Pop(); continue; }
+                if (Track(inCode, ch)) continue;
                 if (!inCode.Contains(true) && ch != '\a') sb.Append(ch);
             }
             return sb.ToString();
@@ -2321,7 +2336,7 @@ namespace Microsoft.Office.Interop.Word
         readonly List<MailMergeFieldName> list;
         internal MailMergeFieldNames(IEnumerable<string> names) { list = names.Select(n => new MailMergeFieldName(n)).ToList(); }
         public int Count => list.Count;
-        public MailMergeFieldName this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public MailMergeFieldName this[int Index] => Wd.Item(list, Index);
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
@@ -2387,9 +2402,7 @@ namespace Microsoft.Office.Interop.Word
                     if (kind == null) { sb.Append(ch); continue; }
                     flush();
                     parts.Add(new W.Run(new W.FieldChar { FieldCharType = kind.Value }));
-                    if (ch == Field.Begin) open.Push(true);
-                    else if (ch == Field.Separator && open.Count > 0) { open.Pop(); open.Push(false); }
-                    else if (open.Count > 0) open.Pop();
+                    Field.Track(open, ch);
                 }
                 flush();
                 foreach (var r in parts) run.InsertBeforeSelf(r);
@@ -2417,13 +2430,7 @@ namespace Microsoft.Office.Interop.Word
         internal static bool FieldCodeAt(Story st, int i)
         {
             if (st != seen || i < seenAt || st.Length != seenLength) { seen = st; seenAt = 0; seenLength = st.Length; open.Clear(); }
-            for (; seenAt < i; seenAt++)
-            {
-                char c = st.T[seenAt];
-                if (c == Field.Begin) open.Push(true);
-                else if (c == Field.Separator && open.Count > 0) { open.Pop(); open.Push(false); }
-                else if (c == Field.End && open.Count > 0) open.Pop();
-            }
+            for (; seenAt < i; seenAt++) Field.Track(open, st.T[seenAt]);
             char ch = st.T[i];
             return ch == Field.Begin || ch == Field.Separator || ch == Field.End || open.Contains(true);
         }
@@ -2519,7 +2526,7 @@ namespace Microsoft.Office.Interop.Word
                 using (var pkg = WordprocessingDocument.Open(ms, false))
                     foreach (var p in pkg.MainDocumentPart.Document.Body.Descendants<W.Paragraph>())
                     {
-                        foreach (char ch in string.Concat(p.Descendants<W.Text>().Select(t => t.Text))) { story.T.Append(ch); story.F.Add(new Fmt()); }
+                        story.Append(string.Concat(p.Descendants<W.Text>().Select(t => t.Text)));
                         var mark = new Fmt();
                         mark.P["Style"] = "Standard";
                         story.T.Append('\r'); story.F.Add(mark);
@@ -2930,7 +2937,7 @@ namespace Microsoft.Office.Interop.Word
         {
             get
             {
-                var st = list.FirstOrDefault(x => x.Type == Index) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                var st = list.FirstOrDefault(x => x.Type == Index) ?? throw Wd.NoMember();
                 return new Range(st, 0, st.Length);
             }
         }
@@ -3103,8 +3110,8 @@ namespace Microsoft.Office.Interop.Word
             switch (e)
             {
                 case W.ParagraphProperties _: case W.RunProperties _: return;
-                case W.Text t: Add(st, t.Text); return;
-                case W.TabChar _: Add(st, "\t"); return;
+                case W.Text t: st.Append(t.Text); return;
+                case W.TabChar _: st.Append("\t"); return;
                 case AlternateContent ac: if (ac.FirstChild != null) Walk(doc, st, ac.FirstChild); return;
                 case W.TextBoxContent box:
                     {
@@ -3116,8 +3123,6 @@ namespace Microsoft.Office.Interop.Word
             }
             foreach (var c in e.ChildElements) Walk(doc, st, c);
         }
-
-        static void Add(Story st, string text) { foreach (char ch in text) { st.T.Append(ch); st.F.Add(new Fmt()); } }
 
         public override void Describe(Document doc, List<string> lines)
         {
@@ -3267,7 +3272,7 @@ namespace Microsoft.Office.Interop.Word
             get
             {
                 var s = Index is string || Index is Style ? doc.FindStyle(Index) : doc.StyleList.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
-                return s ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                return s ?? throw Wd.NoMember();
             }
         }
         public IEnumerator GetEnumerator() { return doc.StyleList.ToList().GetEnumerator(); }
@@ -3327,7 +3332,7 @@ namespace Microsoft.Office.Interop.Word
         Style Find(object prop, bool empty)
         {
             if (empty && "".Equals(prop)) return null;   // "" = based on no style
-            return doc.FindStyle(prop) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+            return doc.FindStyle(prop) ?? throw Wd.NoMember();
         }
         public override string ToString() { return NameLocal; }
     }
@@ -3356,7 +3361,7 @@ namespace Microsoft.Office.Interop.Word
         /// In a document whose formatting is restricted to unlocked styles, a locked one is refused.</summary>
         public void set_Style(ref object prop)
         {
-            var s = Document.FindStyle(prop) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+            var s = Document.FindStyle(prop) ?? throw Wd.NoMember();
             if (Document.StyleLock && s.Locked)
                 throw Wd.Error("Diese Formatvorlage ist gesperrt: das Dokument lässt nur die nicht gesperrten Formatvorlagen zu.", unchecked((int)0x800A17EC));
             if (s.Type == WdStyleType.wdStyleTypeCharacter) SetChar("Style", s.NameLocal);
@@ -3367,8 +3372,8 @@ namespace Microsoft.Office.Interop.Word
 
     public partial class ParagraphFormat
     {
-        public float SpaceBefore { get { var v = r.GetPara("SpaceBefore", 0f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); } set { r.SetPara("SpaceBefore", value); } }
-        public float SpaceAfter { get { var v = r.GetPara("SpaceAfter", 0f); return v == null ? (float)WdConstants.wdUndefined : Convert.ToSingle(v); } set { r.SetPara("SpaceAfter", value); } }
+        public float SpaceBefore { get { return Points("SpaceBefore", 0f); } set { r.SetPara("SpaceBefore", value); } }
+        public float SpaceAfter { get { return Points("SpaceAfter", 0f); } set { r.SetPara("SpaceAfter", value); } }
         public int KeepWithNext { get { var v = r.GetPara("KeepWithNext", false); return v == null ? (int)WdConstants.wdUndefined : Wd.Tri((bool)v); } set { r.SetPara("KeepWithNext", value != 0); } }
     }
 
@@ -3420,7 +3425,7 @@ namespace Microsoft.Office.Interop.Word
         readonly Document doc;
         internal ListTemplates(Document doc) { this.doc = doc; }
         public int Count => doc.ListTemplateList.Count;
-        public ListTemplate this[object Index] => doc.ListTemplateList.ElementAtOrDefault(Convert.ToInt32(Index) - 1) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public ListTemplate this[object Index] => Wd.Item(doc.ListTemplateList, Convert.ToInt32(Index));
         public IEnumerator GetEnumerator() { return doc.ListTemplateList.ToList().GetEnumerator(); }
         public ListTemplate Add([Optional] ref object OutlineNumbered, [Optional] ref object Name)
         {
@@ -3445,7 +3450,7 @@ namespace Microsoft.Office.Interop.Word
         readonly List<ListLevel> list;
         internal ListLevels(List<ListLevel> list) { this.list = list; }
         public int Count => list.Count;
-        public ListLevel this[int Index] => Index >= 1 && Index <= list.Count ? list[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public ListLevel this[int Index] => Wd.Item(list, Index);
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
@@ -3479,7 +3484,7 @@ namespace Microsoft.Office.Interop.Word
             set
             {
                 if (!string.IsNullOrEmpty(value) && doc.FindStyle(value) == null)
-                    throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                    throw Wd.NoMember();
                 linked = value ?? "";
                 doc.Saved = false;
             }
@@ -3509,7 +3514,7 @@ namespace Microsoft.Office.Interop.Word
         readonly Document doc;
         internal Sections(Document doc) { this.doc = doc; }
         public int Count => doc.SectionList().Count;
-        public Section this[int Index] => doc.SectionList().ElementAtOrDefault(Index - 1) ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Section this[int Index] => Wd.Item(doc.SectionList(), Index);
         public Section First => this[1];
         public Section Last => this[Count];
         public IEnumerator GetEnumerator() { return doc.SectionList().GetEnumerator(); }
@@ -3749,18 +3754,9 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly Range owner;
         internal Fields(Range owner) { this.owner = owner; }
-        List<Field> List
-        {
-            get
-            {
-                var all = owner.Document.FieldList;
-                all.RemoveAll(f => f.range.end <= f.range.start);
-                return all.Where(f => f.range.story == owner.story && f.range.start >= owner.start && f.range.end <= Math.Max(owner.end, owner.start + 1))
-                          .OrderBy(f => f.range.start).ToList();
-            }
-        }
+        List<Field> List => owner.Inside(owner.Document.FieldList, f => f.range);
         public int Count => List.Count;
-        public Field this[int Index] => Index >= 1 && Index <= Count ? List[Index - 1] : throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+        public Field this[int Index] => Wd.Item(List, Index);
         public IEnumerator GetEnumerator() { return List.GetEnumerator(); }
 
         /// <summary>A field in place of Range; its result is worked out now (PAGE: the page number there).</summary>
@@ -3813,13 +3809,7 @@ namespace Microsoft.Office.Interop.Word
         /// sized as the picture is (pixels at 96 dpi).</summary>
         public InlineShape AddPicture(string FileName, [Optional] ref object LinkToFile, [Optional] ref object SaveWithDocument, [Optional] ref object Range)
         {
-            var pic = Picture.Load(FileName, LinkToFile, SaveWithDocument);
-            var at = Range as Range ?? new Range(owner.story, owner.start, owner.start);
-            at.story.RemoveContent(at.start, at.end);
-            int p = at.story.Insert(at.start, "\u0001", at);
-            var shape = new InlineShape(new Range(at.story, p, p + 1), null) { picture = pic };
-            owner.Document.InlineShapeList.Add(shape);
-            return shape;
+            return Insert(Range, null, Picture.Load(FileName, LinkToFile, SaveWithDocument));
         }
     }
 
@@ -4028,7 +4018,7 @@ namespace Microsoft.Office.Interop.Word
             [Optional] ref object DefaultTableBehavior)
         {
             string sep = Table.Sep(Separator);
-            var paras = story.ParagraphSpans().Where(p => p[1] > start && p[0] < Math.Max(end, start + 1)).ToList();
+            var paras = story.ParagraphSpans().Where(p => Touches(p[0], p[1])).ToList();
             if (paras.Count == 0 || story.TableAt(start) != null) throw Wd.Error("Der Bereich kann nicht in eine Tabelle umgewandelt werden.");
             int a = paras[0][0], b = paras[paras.Count - 1][1];
             var rows = story.Text.Substring(a, b - a).TrimEnd('\r').Split('\r').Select(l => l.Split(new[] { sep }, StringSplitOptions.None)).ToList();
@@ -4286,7 +4276,7 @@ namespace Microsoft.Office.Interop.Word
         internal FormFields(Document doc, Range r)
         {
             doc.FormFieldList.RemoveAll(f => f.range.end <= f.range.start);
-            list = doc.FormFieldList.Where(f => r == null || (f.range.story == r.story && f.range.start < Math.Max(r.end, r.start + 1) && f.range.end > r.start))
+            list = doc.FormFieldList.Where(f => r == null || (f.range.story == r.story && r.Touches(f.range.start, f.range.end)))
                                     .OrderBy(f => f.range.start).ToList();
         }
         public int Count => list.Count;
@@ -4297,7 +4287,7 @@ namespace Microsoft.Office.Interop.Word
             {
                 var f = Index is string s ? list.FirstOrDefault(x => string.Equals(x.Name, s, StringComparison.OrdinalIgnoreCase))
                                           : list.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
-                return f ?? throw Wd.Error("Der angeforderte Member der Auflistung existiert nicht.");
+                return f ?? throw Wd.NoMember();
             }
         }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
@@ -4519,7 +4509,7 @@ namespace Microsoft.Office.Interop.Word
             else if (type == WdFieldType.wdFieldFormDropDown && a == st.Length)
             {
                 string first = f.ff.Descendants<W.ListEntryFormField>().FirstOrDefault()?.Val?.Value ?? "";
-                foreach (char c in first) { st.T.Append(c); st.F.Add(new Fmt()); }
+                st.Append(first);
             }
             doc.FormFieldList.Add(new FormField(ffName, type, new Range(st, a, st.Length)) { check = check });
         }
