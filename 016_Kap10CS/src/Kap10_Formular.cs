@@ -52,7 +52,7 @@ namespace Kap10_CS
         {
           // A blank document is added only when the major version is 15 or higher. Lower versions
           // are maximized without adding one.
-          blnBeschaffbar = System.Convert.ToInt32(wdApp.Version) < 15;
+          blnBeschaffbar = System.Convert.ToInt32(wdApp.Version.Split('.')[0]) < 15;
           if (!blnBeschaffbar)
           {
             wdApp.Documents.Add(ref missing, ref missing, ref missing, ref missing);

@@ -77,17 +77,16 @@ namespace Enterprise.Tests
     }
 
     [Fact]
-    public void WordStarten1EndsInTheErrorOfStartingWinword()
+    public void WordStarten1WithAWordHeldAddsADocument()
     {
-      // Attaching to a running Word (GetActiveObject) is not reached: no WinWord process runs here, so the
-      // job starts "winword.exe", which is not found, and shows that error.
       using (var mb = new MessageBoxes())
       using (var form = new Kap10_Formular())
       {
+        Click(form, "btnWordStart_2_Click");
         Click(form, "btnWordStart_1_Click");
-        Assert.Single(mb.Texts);
-        Assert.Null(WordOf(form));
-        Assert.Empty(WordWindows());
+        Assert.Empty(mb.Texts);
+        Assert.Equal(2, WordOf(form).Documents.Count);
+        Click(form, "btnWordBeenden_Click");
       }
     }
 
