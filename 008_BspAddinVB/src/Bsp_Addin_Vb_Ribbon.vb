@@ -175,6 +175,7 @@ selectedID As String, selectedIndex As Integer)
     ''' becomes SELECT * FROM Kunden WHERE [PLZ]='{ Mergefield Ort }'.
     ''' </summary>
     Public Sub ChangeSELECT_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
+        If Not DBVoraussetzungen() Then Return
         Dim fldSelect As String = fldDB.Code.Text
         Dim anfST, endST, farbStr, select_WHERE As String
         Dim posEndST As Integer

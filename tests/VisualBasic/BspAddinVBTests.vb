@@ -189,6 +189,22 @@ Public Class BspAddinVBTests
     End Sub
 
     <Fact>
+    Public Sub SELECT_aendern_without_database_field_and_merge_field_asks_for_both_and_keeps_the_query()
+        Dim host = StartHost()
+        Try
+            Using mb As New MessageBoxes(DialogResult.OK, DialogResult.OK, DialogResult.OK)
+                Click(host, "InsertDatabase")
+                Dim code = Fields(host, Word.WdFieldType.wdFieldDatabase).Single().Code.Text
+                Click(host, "ChangeSELECT")
+                Assert.Equal({"Datenbank einfügen", "Geben Sie bitte einen Feldnamen ein.", "Wählen Sie bitte ein Seriendruckfeld aus."}, mb.Texts)
+                Assert.Equal(code, Fields(host, Word.WdFieldType.wdFieldDatabase).Single().Code.Text)
+            End Using
+        Finally
+            Quit(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Start_buttons_run_the_mail_merge_commands_and_the_rule_buttons_follow()
         Dim host = StartHost()
         Try
