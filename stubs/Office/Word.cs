@@ -367,8 +367,12 @@ namespace Microsoft.Office.Interop.Word
                 how = answer == WinForms.DialogResult.Yes ? WdSaveOptions.wdSaveChanges : WdSaveOptions.wdDoNotSaveChanges;
             }
             if (how == WdSaveOptions.wdSaveChanges && !Saved) Save();
+            Closing?.Invoke();
             app.Remove(this);
         }
+
+        /// <summary>The document closes (after the save question): the host shuts the customization down.</summary>
+        internal event System.Action Closing;
     }
 
     // ------------------------------------------------------------------ Windows

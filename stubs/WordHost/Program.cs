@@ -6,6 +6,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Microsoft.VisualStudio.Tools.Applications.Runtime;
 using Tools = Microsoft.Office.Tools.Word;
@@ -82,7 +83,7 @@ namespace WordHost
             Window = Word.form;
             Window.Width += 240;
             Window.Left = 100;
-            Window.FormClosed += (s, e) => Shutdown();
+            Document.Closing += Shutdown;
             var save = new Button { Name = "save", Text = "Speichern", AutoSize = true };
             var close = new Button { Name = "close", Text = "Schließen", AutoSize = true };
             save.Click += (s, e) => Save();
@@ -146,7 +147,8 @@ namespace WordHost
         {
             if (Customization is Tools.Document doc && !doc.RaiseBeforeSave(false)) return;
             if (Customization is Tools.DocumentBase item && !item.RaiseBeforeSave(false)) return;
-            Document.Save();
+            try { Document.Save(); }
+            catch (COMException) { }   // the save dialog cancelled: Word does not save
         }
 
         bool shutDown;

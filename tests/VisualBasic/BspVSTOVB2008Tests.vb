@@ -157,6 +157,32 @@ Public Class BspVSTOVB2008Tests
     End Sub
 
     <Fact>
+    Public Sub Speichern_cancelled_in_the_save_dialog_leaves_the_new_letter_open_and_unsaved()
+        Dim host = StartHost(V2008)
+        Try
+            Using mb As New MessageBoxes(DialogResult.Cancel)
+                CType(Find(host, "save"), Button).PerformClick()
+                Assert.Single(mb.Texts)
+            End Using
+            Assert.Null(host.Document.FullName)
+            Assert.Equal(1, host.Word.Documents.Count)
+        Finally
+            Quit(host)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Version2005_closing_the_document_shuts_the_customization_down_and_deletes_its_toolbar()
+        Dim host = StartHost(V2005)
+        Try
+            host.Document.Close(Word.WdSaveOptions.wdDoNotSaveChanges)
+            Assert.DoesNotContain("Bsp_VSTO_VB", host.Word.CommandBars.Cast(Of Microsoft.Office.Core.CommandBar)().Select(Function(b) b.Name))
+        Finally
+            Quit(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Version2005_toolbar_button_toggles_the_pane_and_shows_its_state()
         Dim host = StartHost(V2005)
         Try
