@@ -1,19 +1,17 @@
 Imports System.Reflection
+Imports System.Windows.Forms
 Imports System.Xml
-Imports DocumentFormat.OpenXml.Packaging
 Imports DW = DocumentFormat.OpenXml.Wordprocessing
 Imports Form03 = OpenXMLSDK_03.OpenXMLSDK_03
 
 ''' <summary>
-''' 003 reads C:\Beispiele\Kap23\Bsp23_05.docx from its own output folder and writes to %Temp%. The WebBrowser
-''' has no engine under Mono (Document is Nothing), so the jobs that show their result there are followed up to
-''' that point and their computing methods are checked directly.
+''' 003 reads C:\Beispiele\Kap23\Bsp23_05.docx from its own output folder and writes to %Temp%. Each job shows its
+''' result in the WebBrowser, whose engine is the stand-in (MONO_BROWSER_ENGINE=webkit): the tests read its body.
 ''' </summary>
 <Collection("Working folder")>
 Public Class OpenXMLSDK03Tests
     Implements IDisposable
 
-    Private Const Sample As String = "C:/Beispiele/Kap23/Bsp23_05.docx"
     Private ReadOnly temp As String = Path.Combine(Path.GetTempPath(), "OpenXMLSDK03-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly form As Form03
 
@@ -37,6 +35,16 @@ Public Class OpenXMLSDK03Tests
         Return GetType(Form03).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, args)
     End Function
 
+    ''' <summary>The body of the form's browser, after a click on the button if one is named.</summary>
+    Private Function Body(Optional button As String = Nothing) As HtmlElement
+        If button IsNot Nothing Then OpenXmlTestFolder.Click(form, button)
+        Dim browser = GetType(Form03).GetProperty("wbDokumentInhalt", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form)
+        Return DirectCast(browser, WebBrowser).Document.Body
+    End Function
+
+    Private Shared ReadOnly Paragraphs As String() = {"Kapitel 23: Open XML", "Ein Standardabsatz mit einem hervorgehobenen Wort.",
+        "Das Paket", "Ein zentrierter Absatz ohne Formatvorlage.", "Die Teile", "Der letzte Absatz."}
+
     <Fact>
     Public Sub XML_job_writes_the_document_xml_to_Temp_anew_each_time()
         Using mb As New MessageBoxes()
@@ -49,18 +57,51 @@ Public Class OpenXMLSDK03Tests
         Assert.Equal("w:body", xml.DocumentElement.Name)
         Assert.Equal(6, xml.GetElementsByTagName("w:p").Count)
         Assert.StartsWith("Kapitel 23: Open XML", xml.DocumentElement.InnerText)
+        Assert.Equal(File.ReadAllText(Path.Combine(temp, "Bsp23_doc.xml")), Body().InnerText)
     End Sub
 
-    <Theory>
-    <InlineData("btnXmlPerAbsatz_Click")>
-    <InlineData("txtNurText_Click")>
-    <InlineData("btnTextMitParas_Click")>
-    <InlineData("btnTextMitStruktur_Click")>
-    <InlineData("btnFV_Auflisten_Click")>
-    Public Sub Browser_jobs_read_the_whole_document_and_stop_only_at_the_browser_without_engine(handler As String)
-        Dim ex = Assert.Throws(Of TargetInvocationException)(Sub() [Call](handler, Nothing, EventArgs.Empty)).InnerException
-        Assert.IsType(Of NullReferenceException)(ex)
-        Assert.Equal(handler, ex.TargetSite.Name)
+    <Fact>
+    Public Sub XML_Absatzweise_shows_each_paragraphs_xml_a_line_without_the_w_namespace_declaration()
+        Dim lines = Body("txtXmlPerAbsatz").InnerText.Split({vbNewLine}, StringSplitOptions.None)
+        Assert.Equal(7, lines.Length)
+        Assert.Equal("<w:p ><w:pPr><w:pStyle w:val=""berschrift1"" /></w:pPr><w:r><w:t>Kapitel 23: Open XML</w:t></w:r></w:p>", lines(0))
+        Assert.DoesNotContain("xmlns", String.Concat(lines))
+    End Sub
+
+    <Fact>
+    Public Sub Text_eines_Dokuments_shows_all_text_joined()
+        Assert.Equal(String.Concat(Paragraphs), Body("txtNurText").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub Text_Absaetzeweise_shows_one_paragraph_a_line()
+        Assert.Equal(String.Concat(Paragraphs.Select(Function(p) p & Environment.NewLine)), Body("btnTextMitParas").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub Text_als_HTML_makes_the_three_heading_styles_h1_to_h3_and_every_other_paragraph_p()
+        Dim tags = {"h1", "p", "h2", "p", "h3", "p"}
+        Assert.Equal("<html><body>" & String.Concat(tags.Zip(Paragraphs, Function(t, p) $"<{t}>{p}</{t}>" & Environment.NewLine)) &
+                     "</body></html>", Body("btnTextMitStruktur").InnerHtml)
+    End Sub
+
+    <Fact>
+    Public Sub Formatvorlagen_auflisten_shows_the_theme_fonts_then_the_defaults_and_each_used_style_with_its_definition()
+        Dim html = Body("btnFV_Auflisten").InnerHtml
+        Assert.StartsWith("<html><body><p>Standardschriftart für Überschriften: Cambria<br/>Standardschriftart für Text: Calibri</p><table>", html)
+        Dim rows = {"Standardformatierung", "SpacingBetweenLines<br/>&nbsp;&nbsp;after: 10<br/>&nbsp;&nbsp;line: " & CStr(1.15),
+                    "FontSize<br/>&nbsp;&nbsp;val: 11", "Standard<br/>Normal<br/>Art: Paragraph",
+                    "berschrift1<br/>heading 1<br/>Art: Paragraph", "basedOn: Standard<br/>next: Standard<br/>",
+                    "&nbsp;&nbsp;before: 24<br/>&nbsp;&nbsp;after: 0<br/>Justification<br/>&nbsp;&nbsp;val: center",
+                    "Color<br/>&nbsp;&nbsp;val: Color [A=255, R=54, G=95, B=145]<br/>FontSize<br/>&nbsp;&nbsp;val: 14",
+                    "berschrift2<br/>", "berschrift3<br/>", "Color<br/>&nbsp;&nbsp;val: FF0000",
+                    "Hervorhebung<br/>Emphasis<br/>Art: Character", "Color<br/>&nbsp;&nbsp;val: auto", "</table></body></html>"}
+        Dim at = 0
+        For Each row In rows
+            Dim found = html.IndexOf(row, at, StringComparison.Ordinal)
+            Assert.True(found >= 0, row & " missing after " & at & " in " & html)
+            at = found
+        Next
     End Sub
 
     <Fact>
@@ -71,49 +112,11 @@ Public Class OpenXMLSDK03Tests
     End Sub
 
     <Fact>
-    Public Sub Theme_fonts_are_major_for_headings_minor_for_text_and_empty_otherwise()
-        Using doc = WordprocessingDocument.Open(Sample, False)
-            Assert.Equal("Cambria", [Call]("GetThemeFont", "major", doc.MainDocumentPart))
-            Assert.Equal("Calibri", [Call]("GetThemeFont", "minor", doc.MainDocumentPart))
-            Assert.Equal("", [Call]("GetThemeFont", "Major", doc.MainDocumentPart))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub Style_list_has_paragraph_styles_then_run_styles_each_once()
         Dim para = Function(style As String, runStyle As String) New DW.Paragraph(
             New DW.ParagraphProperties(New DW.ParagraphStyleId With {.Val = style}),
             New DW.Run(New DW.RunProperties(New DW.RunStyle With {.Val = runStyle})))
         Dim doc As New DW.Document(New DW.Body(para("B", "X"), para("A", "B"), para("B", "Y"), para("A", "X")))
         Assert.Equal({"B", "A", "X", "Y"}, DirectCast([Call]("GetFormatVorlagenRefs", doc), List(Of String)))
-    End Sub
-
-    <Fact>
-    Public Sub Style_table_shows_the_defaults_then_each_used_style_with_its_definition()
-        Dim html As String
-        Using doc = WordprocessingDocument.Open(Sample, False)
-            Dim used = DirectCast([Call]("GetFormatVorlagenRefs", doc.MainDocumentPart.Document), List(Of String))
-            html = CStr([Call]("GetFV_Info", doc.MainDocumentPart.StyleDefinitionsPart, used))
-        End Using
-        Dim rows = {"Standardformatierung", "SpacingBetweenLines<br/>&nbsp;&nbsp;after: 10<br/>&nbsp;&nbsp;line: " & CStr(1.15),
-                    "FontSize<br/>&nbsp;&nbsp;val: 11", "Standard<br/>Normal<br/>Art: Paragraph",
-                    "berschrift1<br/>heading 1<br/>Art: Paragraph", "basedOn: Standard<br/>next: Standard<br/>",
-                    "&nbsp;&nbsp;before: 24<br/>&nbsp;&nbsp;after: 0<br/>Justification<br/>&nbsp;&nbsp;val: center",
-                    "berschrift2<br/>", "berschrift3<br/>", "Hervorhebung<br/>Emphasis<br/>Art: Character", "</table>"}
-        Dim at = 0
-        For Each row In rows
-            Dim found = html.IndexOf(row, at, StringComparison.Ordinal)
-            Assert.True(found >= 0, row & " missing after " & at & " in " & html)
-            at = found
-        Next
-    End Sub
-
-    <Fact>
-    Public Sub Run_properties_show_hex_colors_as_colors_other_values_as_they_are_and_sizes_in_points()
-        Dim rPr As New DW.RunProperties(New DW.Bold(), New DW.Color With {.Val = "365F91"}, New DW.Color With {.Val = "FF0000"},
-                                        New DW.Color With {.Val = "auto"}, New DW.FontSize With {.Val = "21"})
-        Assert.Equal("Bold<br/>Color<br/>&nbsp;&nbsp;val: Color [A=255, R=54, G=95, B=145]<br/>" &
-                     "Color<br/>&nbsp;&nbsp;val: FF0000<br/>Color<br/>&nbsp;&nbsp;val: auto<br/>" &
-                     "FontSize<br/>&nbsp;&nbsp;val: " & CStr(10.5) & "<br/>", [Call]("TextEigenschaftenErmitteln", rPr))
     End Sub
 End Class
