@@ -663,7 +663,7 @@ namespace Microsoft.Office.Interop.Word
         public void Select()
         {
             var sel = Document.ActiveWindow.Selection;
-            sel.story = story; story.Register(sel);
+            if (sel.story != story) { sel.story = story; story.Register(sel); }
             sel.start = start; sel.end = end;
             Application.Changes++;
         }
@@ -862,9 +862,13 @@ namespace Microsoft.Office.Interop.Word
         public Range Range => new Range(story, start, end);
         public void TypeText(string Text)
         {
+            // typed into a form field: the text becomes (part of) its result
+            var into = Document.FormFieldList.Where(f => f.range.story == story && f.range.start <= start && end <= f.range.end)
+                               .Select(f => new { f.range, s = f.range.start, tail = f.range.end - end }).ToList();
             story.RemoveContent(start, end);
             int p = story.Insert(start, Text, this);
             start = end = p + Wd.Marks(Text).Length;
+            foreach (var x in into) { x.range.start = x.s; x.range.end = end + x.tail; }
         }
         public void TypeParagraph() { TypeText("\r"); }
     }
@@ -1433,6 +1437,7 @@ namespace Microsoft.Office.Interop.Word
             Location = new System.Drawing.Point(420, 40);
             box.Font = new System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 10f);
             Controls.Add(box);
+            Controls.Add(SelectionBar());
             timer.Tick += (s, e) => { if (shown != Application.Changes) Sync(); };
             timer.Start();
             FormClosing += (s, e) =>
@@ -1457,6 +1462,7 @@ namespace Microsoft.Office.Interop.Word
             if (d != null) Describe(d, lines);
             string text = string.Join("\r\n", lines);
             if (box.Text != text) box.Text = text;
+            ShowSelection();
         }
 
         /// <summary>The document as lines: name, then each paragraph ([style] unless Standard, *bold*, /italic/, _{sub}, ^{super}),
@@ -1514,6 +1520,99 @@ namespace Microsoft.Office.Interop.Word
                 if (i < b && !FieldCodeAt(st, i)) { char ch = st.T[i]; sb.Append(ch == '\a' ? "" : ch == '\v' ? " | " : ch.ToString()); }
             }
             return sb.ToString();
+        }
+    }
+
+    /// <summary>What a click and keys do in Word: the user puts the selection (a paragraph of the active document,
+    /// table cells and form fields included, and a span of its shown characters; length 0 is the cursor) and types
+    /// at it. The window shows where the selection is.</summary>
+    internal partial class WordWindow
+    {
+        readonly WinForms.ComboBox paragraphs = new WinForms.ComboBox { Name = "paragraphs", DropDownStyle = WinForms.ComboBoxStyle.DropDownList, Width = 200 };
+        readonly WinForms.TextBox from = new WinForms.TextBox { Name = "from", Width = 50, Text = "0" };
+        readonly WinForms.TextBox length = new WinForms.TextBox { Name = "length", Width = 50, Text = "0" };
+        readonly WinForms.TextBox typing = new WinForms.TextBox { Name = "typing", Width = 160 };
+        readonly WinForms.Label selection = new WinForms.Label { Name = "selection", AutoSize = true };
+
+        WinForms.Control SelectionBar()
+        {
+            var bar = new WinForms.FlowLayoutPanel { Name = "selectionBar", Dock = WinForms.DockStyle.Bottom, AutoSize = true };
+            var select = new WinForms.Button { Name = "select", Text = "Markieren", AutoSize = true };
+            var type = new WinForms.Button { Name = "type", Text = "Tippen", AutoSize = true };
+            // filled before the first drop-down too: Mono sizes the list before DropDown runs
+            paragraphs.DropDown += (s, e) => ListParagraphs();
+            paragraphs.SelectionChangeCommitted += (s, e) => { from.Text = Shown(ParagraphSpan()).Count.ToString(); length.Text = "0"; };
+            select.Click += (s, e) =>
+            {
+                if (paragraphs.SelectedIndex < 0 || app.active == null) return;
+                var span = ParagraphSpan();
+                int k = Number(from), n = Number(length), a = At(span, k);
+                Choose(a, n == 0 ? a : At(span, k + n));
+            };
+            type.Click += (s, e) => { if (app.active == null) return; app.Selection.TypeText(typing.Text); app.OnSelectionChange(); };
+            foreach (var c in new WinForms.Control[] { Caption("Absatz"), paragraphs, Caption("ab Zeichen"), from, Caption("Länge"), length, select, typing, type, selection })
+                bar.Controls.Add(c);
+            bar.SetFlowBreak(type, true);
+            return bar;
+        }
+
+        static int Number(WinForms.TextBox t) => int.TryParse(t.Text, out int n) ? Math.Max(0, n) : 0;
+
+        static WinForms.Label Caption(string text) => new WinForms.Label { Text = text + ":", AutoSize = true, Margin = new WinForms.Padding(3, 6, 0, 0) };
+
+        /// <summary>Puts the selection of the active document on [start, end) of its main text, as a click there does.</summary>
+        internal void Choose(int start, int end)
+        {
+            new Range(app.active.Main, start, end).Select();
+            app.OnSelectionChange();
+        }
+
+        void ListParagraphs()
+        {
+            int keep = paragraphs.SelectedIndex;
+            paragraphs.Items.Clear();
+            if (app.active == null) return;
+            var st = app.active.Main;
+            int n = 0;
+            foreach (var p in st.ParagraphSpans())
+                paragraphs.Items.Add(++n + ": " + new string(Shown(p).Take(40).Select(i => st.T[i]).ToArray()));
+            if (keep < paragraphs.Items.Count) paragraphs.SelectedIndex = keep;
+        }
+
+        int[] ParagraphSpan() { var spans = app.active.Main.ParagraphSpans(); return spans[Math.Min(paragraphs.SelectedIndex, spans.Count - 1)]; }
+
+        /// <summary>The positions of the characters the window shows in [span[0], span[1]): no marks, no field codes.</summary>
+        List<int> Shown(int[] span)
+        {
+            var st = app.active.Main;
+            var list = new List<int>();
+            for (int i = span[0]; i < span[1]; i++)
+                if (st.T[i] != '\r' && st.T[i] != '\a' && !FieldCodeAt(st, i)) list.Add(i);
+            return list;
+        }
+
+        /// <summary>The position after k shown characters of the paragraph (past the ends of fields closing there).</summary>
+        int At(int[] span, int k)
+        {
+            var shown = Shown(span);
+            if (k <= 0 || shown.Count == 0) return span[0];
+            int pos = shown[Math.Min(k, shown.Count) - 1] + 1;
+            while (pos < span[1] && app.active.Main.T[pos] == Field.End) pos++;
+            return pos;
+        }
+
+        void ShowSelection()
+        {
+            if (!paragraphs.DroppedDown) ListParagraphs();
+            var sel = app.active?.ActiveWindow.Selection;
+            if (sel == null || sel.story != app.active.Main) { selection.Text = ""; return; }
+            var spans = sel.story.ParagraphSpans();
+            int n = spans.FindIndex(p => p[1] > sel.start);
+            if (n < 0) n = spans.Count - 1;
+            int k = Shown(new[] { spans[n][0], sel.start }).Count;
+            var marked = Shown(new[] { sel.start, sel.end });
+            selection.Text = sel.start == sel.end ? $"Cursor: Absatz {n + 1}, nach Zeichen {k}"
+                : $"Markierung: Absatz {n + 1}, Zeichen {k} bis {k + marked.Count}: »{new string(marked.Select(i => sel.story.T[i]).ToArray())}«";
         }
     }
 }
@@ -1857,7 +1956,7 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
-        /// <summary>Raised when the selection of the active window moved (the Word host moves it where a person clicks).</summary>
+        /// <summary>Raised when the selection of the active window moved (the Word window moves it where the user puts it).</summary>
         public event ApplicationEvents4_WindowSelectionChangeEventHandler WindowSelectionChange;
         internal void OnSelectionChange() { WindowSelectionChange?.Invoke(ActiveWindow.Selection); }
     }
