@@ -2,8 +2,7 @@
 // made as the runtime makes a DocumentBase (Factory and the host's services, then its start sequence and
 // ribbons), the data cache service, and in the Word window what Word offers such a document: the
 // customization's ribbon groups (buttons, toggle buttons), the toolbars it added (command bar buttons), the
-// Document Actions task pane docked while shown, and the document's bookmarks to put the cursor in (Word
-// raising WindowSelectionChange) with a box to type at the cursor.
+// Document Actions task pane docked while shown.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -33,8 +32,6 @@ namespace WordHost
         readonly FlowLayoutPanel officeBar = new FlowLayoutPanel { Name = "officeBar", Dock = DockStyle.Top, AutoSize = true };
         readonly FlowLayoutPanel toolbars = new FlowLayoutPanel { Name = "toolbars", AutoSize = true };
         readonly Panel documentActions = new Panel { Name = "documentActions", Dock = DockStyle.Right, Width = 400, Visible = false, AutoScroll = true };
-        readonly ListBox bookmarks = new ListBox { Name = "bookmarks", Dock = DockStyle.Fill, IntegralHeight = false };
-        readonly TextBox typing = new TextBox { Name = "typing", Dock = DockStyle.Bottom };
         readonly List<Action> syncs = new List<Action>();
         readonly Timer timer = new Timer { Interval = 300 };
         int toolbarChanges = -1;
@@ -60,16 +57,6 @@ namespace WordHost
                     officeBar.Controls.Add(box);
                 }
             officeBar.Controls.Add(toolbars);
-            var cursor = new Panel { Dock = DockStyle.Bottom, Height = 150 };
-            var type = new Button { Name = "type", Text = "Tippen", Dock = DockStyle.Bottom };
-            cursor.Controls.Add(bookmarks);
-            cursor.Controls.Add(new Label { Text = "Cursor in Textmarke", Dock = DockStyle.Top });
-            cursor.Controls.Add(typing);
-            cursor.Controls.Add(type);
-            bookmarks.SelectedIndexChanged += (s, e) => PutCursor(bookmarks.SelectedItem as string);
-            type.Click += (s, e) => { Word.Selection.TypeText(typing.Text); Word.OnSelectionChange(); };
-            var side = Window.Controls.Find("smartTags", true).FirstOrDefault()?.Parent;
-            side?.Controls.Add(cursor);
             Window.Width += documentActions.Width;
             Window.Height = Math.Max(Window.Height, 700);
             Window.Controls.Add(documentActions);
@@ -80,14 +67,6 @@ namespace WordHost
             timer.Start();
             Window.FormClosed += (s, e) => timer.Dispose();
             SyncOfficeUi();
-        }
-
-        /// <summary>The cursor at the end of the bookmark (or at the start of the text for none), as a click puts it.</summary>
-        void PutCursor(string bookmark)
-        {
-            int pos = bookmark == null || !Document.Bookmarks.Exists(bookmark) ? 0 : Document.Bookmarks[bookmark].End;
-            Word.Selection.SetRange(pos, pos);
-            Word.OnSelectionChange();
         }
 
         /// <summary>Brings the window's Office parts up to date with the model.</summary>
@@ -117,13 +96,6 @@ namespace WordHost
                         toolbars.Controls.Add(b);
                     }
                 }
-            }
-            var names = Document.Bookmarks.Cast<Word.Bookmark>().Select(b => b.Name).ToArray();
-            if (!names.SequenceEqual(bookmarks.Items.Cast<string>().Skip(1)))
-            {
-                bookmarks.Items.Clear();
-                bookmarks.Items.Add("(Textanfang)");
-                bookmarks.Items.AddRange(names);
             }
         }
     }

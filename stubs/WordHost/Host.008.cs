@@ -46,46 +46,12 @@ namespace WordHost
                 }
                 bar.Controls.Add(box);
             }
-            bar.Controls.Add(CursorBox());
             Window.Controls.Add(bar);
             var text = Window.Controls.OfType<TextBox>().FirstOrDefault(t => t.Dock == DockStyle.Fill);
             if (text != null) Window.Controls.SetChildIndex(text, 0);
             Window.Height = Math.Max(Window.Height, 980); Window.Top = 0;
             Window.Width = Math.Max(Window.Width, 1180); Window.Left = 0;
             Ribbon?.Load();
-        }
-    }
-
-    public partial class Host
-    {
-        /// <summary>Where a click in the text would put the cursor: at the end of the paragraph chosen.</summary>
-        Control CursorBox()
-        {
-            var box = new FlowLayoutPanel { Name = "cursor", AutoSize = true, BorderStyle = BorderStyle.FixedSingle };
-            var paragraphs = new ComboBox { Name = "paragraphs", DropDownStyle = ComboBoxStyle.DropDownList, Width = 220 };
-            // filled before the first drop-down too: Mono sizes the list before DropDown runs
-            EventHandler fill = (s, e) =>
-            {
-                paragraphs.Items.Clear();
-                int n = 0;
-                foreach (Word.Paragraph p in Document.Paragraphs)
-                {
-                    var r = p.Range;
-                    string t = new string(r.Text.Where((c, i) => c >= ' ' && !Microsoft.Office.Interop.Word.WordWindow.FieldCodeAt(r.Story, r.Start + i)).Take(30).ToArray());
-                    paragraphs.Items.Add(++n + ": " + t);
-                }
-            };
-            fill(null, EventArgs.Empty);
-            paragraphs.DropDown += fill;
-            paragraphs.SelectionChangeCommitted += (s, e) =>
-            {
-                int end = Document.Paragraphs[paragraphs.SelectedIndex + 1].Range.End - 1;
-                Word.Selection.SetRange(end, end);
-                Word.OnSelectionChange();
-            };
-            box.Controls.Add(new Label { Text = "Cursor ans Ende von Absatz:", AutoSize = true, Margin = new Padding(3, 8, 3, 3) });
-            box.Controls.Add(paragraphs);
-            return box;
         }
     }
 

@@ -67,6 +67,27 @@ Public Class BspAddinVBTests
     End Sub
 
     <Fact>
+    Public Sub Fields_inserted_one_after_another_land_at_the_cursors_put()
+        Dim host = StartHost()
+        Try
+            Click(host, "IfField")
+            Pane(Of ComboBox)(host, "cboFeldname1").SelectedItem = "Ort"
+            Pane(Of ComboBox)(host, "cboVergleich").SelectedItem = "Gleich"
+            Pane(Of Button)(host, "btnOK").PerformClick()
+            Dim pos As Integer = host.Document.Paragraphs(5).Range.End - 1
+            host.Word.Selection.SetRange(pos, pos)
+            Click(host, "MergeRecordField")
+            Click(host, "MergeSeqField")
+            Dim para = Function(f As Word.Field) host.Document.Range(0, f.Code.Start).Paragraphs.Count
+            Assert.Equal(3, para(Fields(host, Word.WdFieldType.wdFieldIf).Single()))
+            Assert.Equal(5, para(Fields(host, Word.WdFieldType.wdFieldMergeRec).Single()))
+            Assert.Equal(5, para(Fields(host, Word.WdFieldType.wdFieldMergeSeq).Single()))
+        Finally
+            Quit(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Naechster_Datensatz_inserts_a_NEXT_field_and_switches_field_codes_off()
         Dim host = StartHost()
         Try

@@ -55,8 +55,10 @@ Public Class BspVSTOVB2008Tests
         Return Find(host, "documentActions").Visible
     End Function
 
+    ''' <summary>The user puts the cursor in the Word window at the end of the bookmark (or at the start of the text).</summary>
     Private Shared Sub PutCursor(host As WordHost.Host, bookmark As String)
-        CType(Find(host, "bookmarks"), ListBox).SelectedItem = bookmark
+        Dim pos = If(host.Document.Bookmarks.Exists(bookmark), host.Document.Bookmarks(bookmark).End, 0)
+        host.Window.GetType().GetMethod("Choose", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(host.Window, {pos, pos})
     End Sub
 
     Private Shared Function BookmarkText(host As WordHost.Host, name As String) As String
