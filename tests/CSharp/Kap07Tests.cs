@@ -227,7 +227,7 @@ namespace Enterprise.Tests
       Word.Fields fields = doc.Content.Fields;
       Assert.Equal(2, fields.Count);
       Assert.All(fields.Cast<Word.Field>(), f => Assert.Equal(Word.WdFieldType.wdFieldIndex, f.Type));
-      Assert.Equal("Keine Indexeinträge gefunden.\rKeine Indexeinträge gefunden.\r", doc.Content.Text);
+      Assert.All(fields.Cast<Word.Field>(), f => Assert.Equal("INDEX \\e \"\t\" \\c \"2\" \\z \"1031\"", f.Code.Text.Trim(), ignoreCase: true));
       Assert.False(doc.ActiveWindow.View.ShowFieldCodes);
       Quit(main);
     }

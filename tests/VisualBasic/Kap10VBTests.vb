@@ -58,12 +58,13 @@ Public Class Kap10VBTests
     End Sub
 
     <Fact>
-    Public Sub WordStarten1_ends_in_the_error_of_starting_winword()
-        ' No WinWord process runs here: the job starts "winword.exe", which is not found, and shows that error.
+    Public Sub WordStarten1_with_a_Word_held_adds_a_document()
         Using mb As New MessageBoxes(), form As New Kap10_Formular
+            Click(form, "btnWordStart_2_Click")
             Click(form, "btnWordStart_1_Click")
-            Assert.Single(mb.Texts)
-            Assert.Null(WordOf(form))
+            Assert.Empty(mb.Texts)
+            Assert.Equal(2, WordOf(form).Documents.Count)
+            Click(form, "btnWordBeenden_Click")
         End Using
     End Sub
 

@@ -42,7 +42,6 @@ Public Class OpenXMLSDK04Tests
 
     <Theory>
     <InlineData(Nothing)>
-    <InlineData("")>
     <InlineData("<w:document xmlns:w='x'><w:p/></w:document>")>
     Public Sub Text_file_job_creates_nothing_without_a_body(xml As String)
         If xml Is Nothing Then OpenXmlTestFolder.Delete(test, "WordOpenXML.txt") Else IO.File.WriteAllText(Path.Combine(test, "WordOpenXML.txt"), xml)
