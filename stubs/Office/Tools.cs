@@ -297,8 +297,6 @@ namespace Microsoft.Office.Tools.Word
     /// <summary>A host control: wraps one object of the Word document, found by its cookie.</summary>
     public abstract class HostControl : Component, ISupportInitialize
     {
-        protected HostControl(string identifier) { Name = identifier; }
-        public string Name { get; }
         public void BeginInit() { }
         public void EndInit() { }
 
@@ -308,7 +306,7 @@ namespace Microsoft.Office.Tools.Word
 
     public abstract class ContentControlBase : HostControl
     {
-        internal ContentControlBase(WordInterop.Document doc, string id, string identifier) : base(identifier)
+        internal ContentControlBase(WordInterop.Document doc, string id, string identifier)
         {
             InnerObject = doc.ContentControlList.FirstOrDefault(c => c.ID == id)
                 ?? throw new System.Runtime.InteropServices.COMException("Das Inhaltssteuerelement " + identifier + " (" + id + ") ist im Dokument nicht vorhanden.");
@@ -332,8 +330,7 @@ namespace Microsoft.Office.Tools.Word
 
     public class SelectionEventArgs : EventArgs
     {
-        internal SelectionEventArgs(WordInterop.Selection selection) { Selection = selection; }
-        public WordInterop.Selection Selection { get; }
+        internal SelectionEventArgs() { }
     }
 
     /// <summary>A bookmark of the document as a host control; Selected and Deselected follow the window's selection.</summary>
@@ -343,7 +340,6 @@ namespace Microsoft.Office.Tools.Word
         bool inside;
 
         public Bookmark(IHostItemProvider hostItemProvider, IRuntimeServiceProvider runtimeCallback, string primaryCookie, object container, string identifier)
-            : base(identifier)
         {
             InnerObject = DocumentOf(container).Bookmarks[primaryCookie];
             app = InnerObject.Range.Application;
@@ -352,10 +348,7 @@ namespace Microsoft.Office.Tools.Word
 
         public WordInterop.Bookmark InnerObject { get; }
         public WordInterop.Range Range => InnerObject.Range;
-        public int Start { get => InnerObject.Start; set => InnerObject.Start = value; }
-        public int End { get => InnerObject.End; set => InnerObject.End = value; }
-        /// <summary>Setting the text keeps the bookmark around the new text.</summary>
-        public string Text { get => Range.Text; set => Range.Text = value; }
+        public string Text => Range.Text;
 
         public event SelectionEventHandler Selected;
         public event SelectionEventHandler Deselected;
@@ -365,7 +358,7 @@ namespace Microsoft.Office.Tools.Word
             bool now = sel.Story == Range.Story && sel.Start >= Range.Start && sel.End <= Range.End;
             if (now == inside) return;
             inside = now;
-            (now ? Selected : Deselected)?.Invoke(this, new SelectionEventArgs(sel));
+            (now ? Selected : Deselected)?.Invoke(this, new SelectionEventArgs());
         }
 
         protected override void Dispose(bool disposing)
@@ -378,7 +371,7 @@ namespace Microsoft.Office.Tools.Word
 
 namespace Microsoft.Office.Tools.Ribbon
 {
-    public enum RibbonControlIdType { Custom = 0, Office = 1 }
+    public enum RibbonControlIdType { Office = 1 }
 
     public class RibbonControlId
     {
@@ -391,8 +384,7 @@ namespace Microsoft.Office.Tools.Ribbon
 
     public class RibbonControlEventArgs : EventArgs
     {
-        internal RibbonControlEventArgs(RibbonControl control) { Control = control; }
-        public RibbonControl Control { get; }
+        internal RibbonControlEventArgs() { }
     }
     public delegate void RibbonControlEventHandler(object sender, RibbonControlEventArgs e);
 
@@ -426,7 +418,7 @@ namespace Microsoft.Office.Tools.Ribbon
     {
         public event RibbonControlEventHandler Click;
         /// <summary>A person clicking the control.</summary>
-        internal virtual void PerformClick() => Click?.Invoke(this, new RibbonControlEventArgs(this));
+        internal virtual void PerformClick() => Click?.Invoke(this, new RibbonControlEventArgs());
     }
 
     public class RibbonToggleButton : RibbonButton
@@ -458,7 +450,6 @@ namespace Microsoft.Office.Tools.Ribbon
         internal void OnLoad() => Load?.Invoke(this, new RibbonUIEventArgs());
         public void SuspendLayout() { }
         public void ResumeLayout(bool performLayout) { }
-        public void PerformLayout() { }
     }
 
     public class RibbonCollectionBase
@@ -527,12 +518,10 @@ namespace Microsoft.Office.Tools
         {
             RuntimeCallback = runtimeCallback;
             ItemProvider = (IHostItemProvider)runtimeCallback.GetService(typeof(IHostItemProvider));
-            Identifier = identifier;
         }
 
         protected IRuntimeServiceProvider RuntimeCallback { get; }
         protected IHostItemProvider ItemProvider { get; }
-        public string Identifier { get; }
 
         public event EventHandler Startup;
         public event EventHandler Shutdown;
@@ -557,9 +546,8 @@ namespace Microsoft.Office.Tools
     }
 
     /// <summary>The add-in's custom task panes in the Word window.</summary>
-    public class CustomTaskPaneCollection : IEnumerable
+    public class CustomTaskPaneCollection
     {
-        readonly List<CustomTaskPane> list = new List<CustomTaskPane>();
         readonly WordInterop.Application app;
 
         public CustomTaskPaneCollection(IHostItemProvider hostItemProvider, IRuntimeServiceProvider runtimeCallback,
@@ -568,20 +556,11 @@ namespace Microsoft.Office.Tools
             app = HostItems.Get<WordInterop.Application>(hostItemProvider, "Application");
         }
 
-        public int Count => list.Count;
-        public CustomTaskPane this[int index] => list[index];
-        public IEnumerator GetEnumerator() => list.GetEnumerator();
-
         /// <summary>A new pane holding the control, not yet visible.</summary>
-        public CustomTaskPane Add(UserControl control, string title)
-        {
-            var pane = new CustomTaskPane(app, control, title);
-            list.Add(pane);
-            return pane;
-        }
+        public CustomTaskPane Add(UserControl control, string title) => new CustomTaskPane(app, control, title);
     }
 
-    /// <summary>A custom task pane: while Visible, a panel with its title and control docked at the Word window's side.</summary>
+    /// <summary>A custom task pane: while Visible, a panel with its title and control docked at the Word window's right side.</summary>
     public class CustomTaskPane
     {
         readonly WordInterop.Application app;
@@ -591,16 +570,11 @@ namespace Microsoft.Office.Tools
         internal CustomTaskPane(WordInterop.Application app, UserControl control, string title)
         {
             this.app = app;
-            Control = control;
-            Title = title;
             control.Dock = DockStyle.Fill;
             panel.Controls.Add(control);
             panel.Controls.Add(new Label { Text = title, Dock = DockStyle.Top, Height = 20, Font = new System.Drawing.Font(Label.DefaultFont, System.Drawing.FontStyle.Bold) });
         }
 
-        public UserControl Control { get; }
-        public string Title { get; }
-        public MsoCTPDockPosition DockPosition { get; set; } = MsoCTPDockPosition.msoCTPDockPositionRight;
         public int Width { get => panel.Width; set => panel.Width = value; }
 
         public bool Visible
@@ -612,7 +586,6 @@ namespace Microsoft.Office.Tools
                 var form = app.form;
                 if (value && form != null && !form.IsDisposed && panel.Parent != form)
                 {
-                    panel.Dock = DockPosition == MsoCTPDockPosition.msoCTPDockPositionLeft ? DockStyle.Left : DockStyle.Right;
                     form.Controls.Add(panel);
                     form.Controls.SetChildIndex(panel, form.Controls.Count - 1);
                 }
@@ -626,10 +599,7 @@ namespace Microsoft.Office.Tools
 namespace Microsoft.Office.Tools.Ribbon
 {
     /// <summary>The designer ribbons of an add-in (none when the ribbon comes from customUI XML).</summary>
-    public class RibbonReadOnlyCollection : IEnumerable
+    public class RibbonReadOnlyCollection
     {
-        readonly List<object> ribbons = new List<object>();
-        public int Count => ribbons.Count;
-        public IEnumerator GetEnumerator() => ribbons.GetEnumerator();
     }
 }
