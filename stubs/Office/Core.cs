@@ -12,10 +12,7 @@ namespace Microsoft.Office.Core
     public enum MsoTriState
     {
         msoTrue = -1,
-        msoFalse = 0,
-        msoCTrue = 1,
-        msoTriStateToggle = -3,
-        msoTriStateMixed = -2
+        msoFalse = 0
     }
 }
 
@@ -24,7 +21,6 @@ namespace Microsoft.Office.Core
 {
     public enum MsoPresetTextEffect
     {
-        msoTextEffectMixed = -2,
         msoTextEffect1 = 0, msoTextEffect2, msoTextEffect3, msoTextEffect4, msoTextEffect5, msoTextEffect6,
         msoTextEffect7, msoTextEffect8, msoTextEffect9, msoTextEffect10, msoTextEffect11, msoTextEffect12,
         msoTextEffect13, msoTextEffect14, msoTextEffect15, msoTextEffect16, msoTextEffect17, msoTextEffect18,
@@ -34,7 +30,6 @@ namespace Microsoft.Office.Core
 
     public enum MsoPresetTextEffectShape
     {
-        msoTextEffectShapeMixed = -2,
         msoTextEffectShapePlainText = 1, msoTextEffectShapeStop, msoTextEffectShapeTriangleUp,
         msoTextEffectShapeTriangleDown, msoTextEffectShapeChevronUp, msoTextEffectShapeChevronDown,
         msoTextEffectShapeRingInside, msoTextEffectShapeRingOutside, msoTextEffectShapeArchUpCurve,
@@ -56,9 +51,9 @@ namespace Microsoft.Office.Core
 // Word hands each bar what its commands do; the Word host shows the bars a customization added.
 namespace Microsoft.Office.Core
 {
-    public enum MsoButtonState { msoButtonUp = 0, msoButtonDown = -1, msoButtonMixed = 2 }
+    public enum MsoButtonState { msoButtonUp = 0, msoButtonDown = -1 }
     public enum MsoControlType { msoControlButton = 1 }
-    public enum MsoBarPosition { msoBarLeft = 0, msoBarTop = 1, msoBarRight = 2, msoBarBottom = 3, msoBarFloating = 4 }
+    public enum MsoBarPosition { msoBarTop = 1 }
 
     public class CommandBars : IEnumerable
     {
@@ -67,7 +62,6 @@ namespace Microsoft.Office.Core
         internal Action<string> Execute = id => throw new COMException("Der Befehl " + id + " ist nicht verfügbar.");
         internal int Changes;
 
-        public int Count => List.Count;
         public CommandBar this[object Index]
         {
             get
@@ -118,7 +112,6 @@ namespace Microsoft.Office.Core
         internal readonly List<CommandBarControl> List = new List<CommandBarControl>();
         readonly CommandBar bar;
         internal CommandBarControls(CommandBar bar) { this.bar = bar; }
-        public int Count => List.Count;
         public CommandBarControl this[object Index]
         {
             get
@@ -142,15 +135,12 @@ namespace Microsoft.Office.Core
     public class CommandBarControl
     {
         internal readonly CommandBar Bar;
-        string caption = "", tag = "";
-        bool enabled = true, visible = true;
+        string caption = "";
         internal CommandBarControl(CommandBar bar) { Bar = bar; }
         /// <summary>What SetFocus does (for a built-in control, set by the application).</summary>
         internal Action Focus = () => { };
         public string Caption { get { return caption; } set { caption = value ?? ""; Bar.Changed(); } }
-        public string Tag { get { return tag; } set { tag = value ?? ""; } }
-        public bool Enabled { get { return enabled; } set { enabled = value; Bar.Changed(); } }
-        public bool Visible { get { return visible; } set { visible = value; Bar.Changed(); } }
+        public string Tag { get; set; }
         public void SetFocus() { Focus(); }
     }
 
@@ -167,14 +157,13 @@ namespace Microsoft.Office.Core
         internal void Execute()
         {
             bool cancel = false;
-            if (Enabled && Bar.Enabled) Click?.Invoke(this, ref cancel);
+            if (Bar.Enabled) Click?.Invoke(this, ref cancel);
         }
     }
 }
 
 // Stand-in for Microsoft.Office.Core (office.dll), the members 008_BspAddinVB calls: the ribbon interfaces an
-// add-in implements or is handed (IRibbonExtensibility, IRibbonUI, IRibbonControl) and the dock positions of a
-// custom task pane. The Word host builds the ribbon from the add-in's customUI XML and implements IRibbonUI.
+// add-in implements or is handed (IRibbonExtensibility, IRibbonUI, IRibbonControl). The Word host builds the ribbon from the add-in's customUI XML and implements IRibbonUI.
 namespace Microsoft.Office.Core
 {
     /// <summary>Implemented by an add-in's ribbon class: Office asks it for its customUI XML.</summary>
@@ -191,18 +180,10 @@ namespace Microsoft.Office.Core
         void InvalidateControl(string ControlID);
     }
 
-    /// <summary>The control a callback is called for: its id and tag from the customUI XML.</summary>
+    /// <summary>The control a callback is called for: its tag from the customUI XML.</summary>
     public interface IRibbonControl
     {
-        string Id { get; }
-        object Context { get; }
         string Tag { get; }
-    }
-
-    public enum MsoCTPDockPosition
-    {
-        msoCTPDockPositionLeft = 0, msoCTPDockPositionTop = 1, msoCTPDockPositionRight = 2,
-        msoCTPDockPositionBottom = 3, msoCTPDockPositionFloating = 4
     }
 }
 
@@ -212,7 +193,6 @@ namespace Microsoft.Office.Core
     public enum MsoAutomationSecurity
     {
         msoAutomationSecurityLow = 1,
-        msoAutomationSecurityByUI = 2,
         msoAutomationSecurityForceDisable = 3
     }
 }

@@ -87,10 +87,9 @@ namespace WordHost
                 foreach (CommandBar bar in Word.CommandBars)
                 {
                     if (bar.BuiltIn || !bar.Visible) continue;
-                    foreach (CommandBarControl c in bar.Controls)
+                    foreach (CommandBarButton button in bar.Controls)
                     {
-                        if (!(c is CommandBarButton button) || !c.Visible) continue;
-                        var b = new CheckBox { Appearance = Appearance.Button, AutoCheck = false, AutoSize = true, Text = c.Caption, Enabled = c.Enabled && bar.Enabled,
+                        var b = new CheckBox { Appearance = Appearance.Button, AutoCheck = false, AutoSize = true, Text = button.Caption, Enabled = bar.Enabled,
                                                Checked = button.State == MsoButtonState.msoButtonDown };
                         b.Click += (s, e) => { button.Execute(); SyncOfficeUi(); };
                         toolbars.Controls.Add(b);

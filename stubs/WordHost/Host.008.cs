@@ -1,7 +1,7 @@
 // Word host example, the parts an application add-in needs (008_BspAddinVB): Office asks the started add-in for
 // its ribbon (IRibbonExtensibility) and its COM automation object. The ribbon's customUI XML is shown as plain
 // controls in the Word window (button, toggleButton, checkBox, editBox, dropDown, dynamicMenu; groups), calling
-// the add-in's callbacks by name with an IRibbonControl carrying the control's id and tag; getEnabled, getVisible,
+// the add-in's callbacks by name with an IRibbonControl carrying the control's tag; getEnabled, getVisible,
 // getPressed and the drop-down's items are asked again when the add-in invalidates the ribbon. A drop-down item
 // has its label as id when the XML names no getItemID. Built-in controls (idMso) run Word's command (ExecuteMso).
 // The automation object's methods are offered as macros, as a key bound to a macro calling them would.
@@ -107,13 +107,11 @@ namespace WordHost
 
         sealed class RibbonControl : IRibbonControl
         {
-            public string Id { get; set; }
-            public object Context => null;
             public string Tag { get; set; }
         }
 
         static string Id(XElement e) => (string)e.Attribute("id") ?? (string)e.Attribute("idMso") ?? (string)e.Attribute("idQ") ?? "";
-        static IRibbonControl Control(XElement e) => new RibbonControl { Id = Id(e), Tag = (string)e.Attribute("tag") ?? "" };
+        static IRibbonControl Control(XElement e) => new RibbonControl { Tag = (string)e.Attribute("tag") ?? "" };
 
         void Add(FlowLayoutPanel box, XElement e)
         {
