@@ -3,7 +3,7 @@
 // controls in the Word window (button, toggleButton, checkBox, editBox, dropDown, dynamicMenu; groups), calling
 // the add-in's callbacks by name with an IRibbonControl carrying the control's tag; getEnabled, getVisible,
 // getPressed and the drop-down's items are asked again when the add-in invalidates the ribbon. A drop-down item
-// has its label as id when the XML names no getItemID. Built-in controls (idMso) run Word's command (ExecuteMso).
+// has its label as id. The dynamic menu's built-in buttons (idMso) run Word's command (ExecuteMso).
 // The automation object's methods are offered as macros, as a key bound to a macro calling them would.
 using System;
 using System.Collections.Generic;
@@ -58,7 +58,6 @@ namespace WordHost
     /// <summary>A ribbon from customUI XML with its callbacks; also the IRibbonUI the add-in gets in onLoad.</summary>
     public class AddInRibbon : IRibbonUI
     {
-        static readonly XNamespace ns2006 = "http://schemas.microsoft.com/office/2006/01/customui", ns2009 = "http://schemas.microsoft.com/office/2009/07/customui";
         readonly object callbacks;
         readonly Word.Application word;
         readonly XElement ui;
@@ -110,22 +109,21 @@ namespace WordHost
             public string Tag { get; set; }
         }
 
-        static string Id(XElement e) => (string)e.Attribute("id") ?? (string)e.Attribute("idMso") ?? (string)e.Attribute("idQ") ?? "";
+        static string Id(XElement e) => (string)e.Attribute("id");
         static IRibbonControl Control(XElement e) => new RibbonControl { Tag = (string)e.Attribute("tag") ?? "" };
 
         void Add(FlowLayoutPanel box, XElement e)
         {
-            string kind = e.Name.LocalName, id = Id(e), label = (string)e.Attribute("label") ?? id;
+            string kind = e.Name.LocalName, id = Id(e), label = (string)e.Attribute("label");
             var ctl = Control(e);
             string action = (string)e.Attribute("onAction");
-            string mso = (string)e.Attribute("idMso");
             Control shown;
             switch (kind)
             {
                 case "button":
                     {
                         var b = new Button { Text = label, AutoSize = true };
-                        b.Click += (s, a) => { if (action != null) Call(action, ctl); else if (mso != null) Run(() => word.CommandBars.ExecuteMso(mso)); };
+                        b.Click += (s, a) => Call(action, ctl);
                         shown = b;
                         break;
                     }
@@ -134,7 +132,7 @@ namespace WordHost
                     {
                         var b = new CheckBox { Text = label, AutoSize = true, AutoCheck = false };
                         if (kind == "toggleButton") b.Appearance = Appearance.Button;
-                        b.Click += (s, a) => { b.Checked = !b.Checked; if (action != null) Call(action, ctl, b.Checked); };
+                        b.Click += (s, a) => { b.Checked = !b.Checked; Call(action, ctl, b.Checked); };
                         refresh[id + "#pressed"] = () => { var v = Ask(e, "getPressed", ctl); if (v != null) b.Checked = (bool)v; };
                         shown = b;
                         break;
@@ -143,7 +141,7 @@ namespace WordHost
                     {
                         var t = new TextBox { Width = 120 };
                         string last = "";
-                        Action changed = () => { if (t.Text != last) { last = t.Text; var onChange = (string)e.Attribute("onChange"); if (onChange != null) Call(onChange, ctl, t.Text); } };
+                        Action changed = () => { if (t.Text != last) { last = t.Text; Call((string)e.Attribute("onChange"), ctl, t.Text); } };
                         t.Leave += (s, a) => changed();
                         t.KeyDown += (s, a) => { if (a.KeyCode == Keys.Enter) changed(); };
                         shown = Labeled(label, t);
@@ -152,45 +150,28 @@ namespace WordHost
                 case "dropDown":
                     {
                         var d = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList, Width = 120 };
-                        d.SelectionChangeCommitted += (s, a) =>
-                        {
-                            var item = (Item)d.SelectedItem;
-                            if (action != null) Call(action, ctl, item.Id, d.SelectedIndex);
-                        };
+                        d.SelectionChangeCommitted += (s, a) => Call(action, ctl, (string)d.SelectedItem, d.SelectedIndex);
                         refresh[id + "#items"] = () =>
                         {
                             d.Items.Clear();
                             var n = Ask(e, "getItemCount", ctl);
                             for (int i = 0; i < (n == null ? 0 : (int)n); i++)
-                            {
-                                string text = (string)Ask(e, "getItemLabel", ctl, i) ?? "";
-                                d.Items.Add(new Item { Id = (string)Ask(e, "getItemID", ctl, i) ?? text, Label = text });
-                            }
-                            foreach (var x in e.Elements().Where(x => x.Name.LocalName == "item"))
-                                d.Items.Add(new Item { Id = Id(x), Label = (string)x.Attribute("label") ?? Id(x) });
+                                d.Items.Add((string)Ask(e, "getItemLabel", ctl, i) ?? "");
                         };
                         shown = Labeled(label, d);
                         break;
                     }
                 case "dynamicMenu":
-                case "menu":
                     {
                         var b = new Button { Text = label + " ▼", AutoSize = true };
                         b.Click += (s, a) =>
                         {
                             var menu = new ContextMenuStrip();
-                            XElement content = e;
-                            var getContent = (string)e.Attribute("getContent");
-                            if (getContent != null) content = XElement.Parse((string)Call(getContent, ctl) ?? "<menu/>");
+                            var content = XElement.Parse((string)Call((string)e.Attribute("getContent"), ctl) ?? "<menu/>");
                             foreach (var item in content.Elements())
                             {
-                                var itemCtl = Control(item);
-                                string itemAction = (string)item.Attribute("onAction"), itemMso = (string)item.Attribute("idMso");
-                                menu.Items.Add((string)item.Attribute("label") ?? Id(item), null, (s2, a2) =>
-                                {
-                                    if (itemAction != null) Call(itemAction, itemCtl);
-                                    else if (itemMso != null) Run(() => word.CommandBars.ExecuteMso(itemMso));
-                                });
+                                string itemMso = (string)item.Attribute("idMso");
+                                menu.Items.Add(itemMso, null, (s2, a2) => Run(() => word.CommandBars.ExecuteMso(itemMso)));
                             }
                             menu.Show(b, 0, b.Height);
                         };
@@ -204,9 +185,9 @@ namespace WordHost
             refresh[id] = () =>
             {
                 var en = Ask(e, "getEnabled", ctl);
-                shown.Enabled = en == null ? (string)e.Attribute("enabled") != "false" : (bool)en;
+                if (en != null) shown.Enabled = (bool)en;
                 var vis = Ask(e, "getVisible", ctl);
-                shown.Visible = vis == null ? (string)e.Attribute("visible") != "false" : (bool)vis;
+                if (vis != null) shown.Visible = (bool)vis;
                 foreach (var k in new[] { "#pressed", "#items" }) if (refresh.TryGetValue(id + k, out var r)) r();
             };
             var image = (string)e.Attribute("image");
@@ -222,12 +203,6 @@ namespace WordHost
             p.Controls.Add(c);
             p.Tag = c;
             return p;
-        }
-
-        sealed class Item
-        {
-            public string Id, Label;
-            public override string ToString() => Label;
         }
 
         /// <summary>A get... callback the XML names (null when it names none).</summary>
