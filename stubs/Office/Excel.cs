@@ -12,8 +12,6 @@ namespace Microsoft.Office.Interop.Excel
 {
     public enum XlHAlign
     {
-        xlHAlignGeneral = 1,
-        xlHAlignLeft = -4131,
         xlHAlignCenter = -4108,
         xlHAlignRight = -4152
     }
@@ -23,7 +21,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         public Application() { Workbooks = new Workbooks(this); }
         public Workbooks Workbooks { get; }
-        public bool DisplayAlerts { get; set; } = true;
+        public bool DisplayAlerts { set { } }
 
         // Quit closes the open workbooks without saving them, as Excel does once alerts are off.
         public void Quit()
@@ -41,7 +39,6 @@ namespace Microsoft.Office.Interop.Excel
         internal readonly List<Workbook> List = new List<Workbook>();
         private readonly Application app;
         internal Workbooks(Application app) { this.app = app; }
-        public int Count => List.Count;
 
         // A new workbook has three empty sheets, named as in a German Excel.
         public Workbook Add(object Template)
@@ -70,18 +67,13 @@ namespace Microsoft.Office.Interop.Excel
         {
             this.app = app; X = x; Sheets = new Sheets(this);
         }
-        public Application Application => app;
         public Sheets Sheets { get; }
         public Sheets Worksheets => Sheets;
-        public string FullName { get; private set; } = "";
 
         public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null)
         {
             if (Application.Given(SaveChanges) && Convert.ToBoolean(SaveChanges))
-            {
-                if (Application.Given(Filename)) FullName = Filename.ToString();
-                X.SaveAs(Word.Wd.Local(FullName));   // a Windows path, found as Word finds it
-            }
+                X.SaveAs(Word.Wd.Local(Filename.ToString()));   // a Windows path, found as Word finds it
             app.Workbooks.List.Remove(this);
         }
 
@@ -99,7 +91,7 @@ namespace Microsoft.Office.Interop.Excel
         }
     }
 
-    public partial class Sheets : System.Collections.IEnumerable
+    public partial class Sheets
     {
         private readonly Workbook book;
         internal readonly List<Worksheet> List = new List<Worksheet>();
@@ -117,11 +109,6 @@ namespace Microsoft.Office.Interop.Excel
                 return sheet;
             }
         }
-
-        public System.Collections.IEnumerator GetEnumerator()
-        {
-            for (int i = 1; i <= Count; i++) yield return this[i];
-        }
     }
 
     public partial class Worksheet
@@ -130,7 +117,7 @@ namespace Microsoft.Office.Interop.Excel
         private readonly Workbook book;
         internal Worksheet(Workbook book, IXLWorksheet x) { this.book = book; X = x; }
 
-        public string Name { get => X.Name; set => X.Name = value; }
+        public string Name { set => X.Name = value; }
 
         public Range get_Range(object Cell1, object Cell2 = null)
         {
@@ -169,22 +156,12 @@ namespace Microsoft.Office.Interop.Excel
 
         public object HorizontalAlignment
         {
-            get => Alignments.Find(a => a.Value == Style.Alignment.Horizontal).Key;
-            set => Style.Alignment.Horizontal = Alignments.Find(a => a.Key == (XlHAlign)Convert.ToInt32(value)).Value;
+            set => Style.Alignment.Horizontal = (XlHAlign)Convert.ToInt32(value) == XlHAlign.xlHAlignCenter
+                ? XLAlignmentHorizontalValues.Center : XLAlignmentHorizontalValues.Right;
         }
-
-        private static readonly List<KeyValuePair<XlHAlign, XLAlignmentHorizontalValues>> Alignments =
-            new List<KeyValuePair<XlHAlign, XLAlignmentHorizontalValues>>
-            {
-                new KeyValuePair<XlHAlign, XLAlignmentHorizontalValues>(XlHAlign.xlHAlignGeneral, XLAlignmentHorizontalValues.General),
-                new KeyValuePair<XlHAlign, XLAlignmentHorizontalValues>(XlHAlign.xlHAlignLeft, XLAlignmentHorizontalValues.Left),
-                new KeyValuePair<XlHAlign, XLAlignmentHorizontalValues>(XlHAlign.xlHAlignCenter, XLAlignmentHorizontalValues.Center),
-                new KeyValuePair<XlHAlign, XLAlignmentHorizontalValues>(XlHAlign.xlHAlignRight, XLAlignmentHorizontalValues.Right),
-            };
 
         public object NumberFormat
         {
-            get => Style.NumberFormat.Format;
             set => Style.NumberFormat.Format = value.ToString();
         }
 
@@ -213,7 +190,6 @@ namespace Microsoft.Office.Interop.Excel
         internal Font(Func<IXLStyle> style) { this.style = style; }
         public object Bold
         {
-            get => style().Font.Bold;
             set => style().Font.Bold = Convert.ToBoolean(value);
         }
     }
