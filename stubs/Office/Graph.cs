@@ -1,7 +1,7 @@
 // Stand-in for Microsoft.Office.Interop.Graph (the MS Graph 8 object library, the server behind a
 // "MSGraph.Chart.8" object in Word): only the types and members the programs call. A chart keeps its
-// datasheet, chart type, width, plot order and series formatting as set; its series are read from the
-// datasheet as MS Graph reads them. Word lists a chart through Chart.Listing().
+// datasheet, chart type, width and series formatting as set; its series are read from the datasheet's
+// rows as MS Graph reads them. Word lists a chart through Chart.Listing().
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -11,7 +11,7 @@ using System.Text;
 
 namespace Microsoft.Office.Interop.Graph
 {
-    public enum XlRowCol { xlRows = 1, xlColumns = 2 }
+    public enum XlRowCol { xlRows = 1 }
 
     public enum XlChartType { xlLine = 4, xl3DColumn = -4100 }
 
@@ -25,10 +25,10 @@ namespace Microsoft.Office.Interop.Graph
 
     public partial class Application
     {
-        internal Application(Chart chart) { Chart = chart; DataSheet = new DataSheet(); }
-        internal readonly Chart Chart;
+        internal Application() { DataSheet = new DataSheet(); }
         public DataSheet DataSheet { get; }
-        public XlRowCol PlotBy { get; set; } = XlRowCol.xlRows;
+        /// <summary>The series are always read from the rows, the order the program sets.</summary>
+        public XlRowCol PlotBy { set { } }
 
         // Quit ends editing; the chart stays in its document, and Word shows it anew.
         public void Quit() { Word.Application.Changes++; }
@@ -39,7 +39,7 @@ namespace Microsoft.Office.Interop.Graph
         // A new chart starts with MS Graph's sample data.
         internal Chart()
         {
-            Application = new Application(this);
+            Application = new Application();
             var sample = new object[,]
             {
                 { null, "1. Qrtl.", "2. Qrtl.", "3. Qrtl.", "4. Qrtl." },
@@ -57,8 +57,7 @@ namespace Microsoft.Office.Interop.Graph
         public double Width { get; set; } = 360;
         private readonly Dictionary<int, Series> series = new Dictionary<int, Series>();
 
-        // Plotted by rows, row 1 holds the categories and each further row a series (its name in
-        // column 1); plotted by columns the other way round.
+        // Row 1 holds the categories and each further row a series (its name in column 1).
         public object SeriesCollection(object Index = null)
         {
             int i = Convert.ToInt32(Index);
@@ -68,17 +67,15 @@ namespace Microsoft.Office.Interop.Graph
             return s;
         }
 
-        internal bool ByRows => Application.PlotBy == XlRowCol.xlRows;
-        internal int SeriesCount => (ByRows ? Application.DataSheet.LastRow : Application.DataSheet.LastColumn) - 1;
-        internal object Cell(int seriesIndex, int point) =>
-            Application.DataSheet.Get(ByRows ? seriesIndex + 1 : point + 1, ByRows ? point + 1 : seriesIndex + 1);
+        internal int SeriesCount => Application.DataSheet.LastRow - 1;
+        internal object Cell(int seriesIndex, int point) => Application.DataSheet.Get(seriesIndex + 1, point + 1);
 
         // The chart as text: type, width, categories, then a line per series with its values and format.
         internal string Listing()
         {
             var sheet = Application.DataSheet;
-            int points = (ByRows ? sheet.LastColumn : sheet.LastRow) - 1;
-            var text = new StringBuilder($"Diagramm {ChartType}, Breite {Width}, Reihen in {(ByRows ? "Zeilen" : "Spalten")}\r");
+            int points = sheet.LastColumn - 1;
+            var text = new StringBuilder($"Diagramm {ChartType}, Breite {Width}\r");
             text.Append(string.Join("\t", new[] { "" }.Concat(Enumerable.Range(1, points).Select(p => Format(Cell(0, p))))) + "\r");
             for (int i = 1; i <= SeriesCount; i++)
             {
