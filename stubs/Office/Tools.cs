@@ -313,7 +313,7 @@ namespace Microsoft.Office.Tools.Word
         }
         public WordInterop.ContentControl InnerObject { get; }
         public WordInterop.Range Range => InnerObject.Range;
-        public string Text { get => Range.Text; set => Range.Text = value; }
+        public string Text { set => Range.Text = value; }
     }
 
     public class PlainTextContentControl : ContentControlBase
@@ -565,7 +565,6 @@ namespace Microsoft.Office.Tools
     {
         readonly WordInterop.Application app;
         readonly Panel panel = new Panel { Dock = DockStyle.Right, Width = 200, BorderStyle = BorderStyle.FixedSingle };
-        bool visible;
 
         internal CustomTaskPane(WordInterop.Application app, UserControl control, string title)
         {
@@ -575,14 +574,12 @@ namespace Microsoft.Office.Tools
             panel.Controls.Add(new Label { Text = title, Dock = DockStyle.Top, Height = 20, Font = new System.Drawing.Font(Label.DefaultFont, System.Drawing.FontStyle.Bold) });
         }
 
-        public int Width { get => panel.Width; set => panel.Width = value; }
+        public int Width { set => panel.Width = value; }
 
         public bool Visible
         {
-            get => visible;
             set
             {
-                visible = value;
                 var form = app.form;
                 if (value && form != null && !form.IsDisposed && panel.Parent != form)
                 {
