@@ -1,5 +1,5 @@
 // Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word): Word cannot be had here.
-// Core: Application, Documents, Document, Windows/Window, the story text model, Range, Selection,
+// Core: Application, Documents, Document, Window, the story text model, Range, Selection,
 // Paragraphs, Characters, Font, ParagraphFormat, Tables/Rows/Columns/Cells, Bookmarks, the .docx
 // reader/writer (Open XML SDK) and the plain Word window. After the core, each program's section adds the
 // members that program calls (the classes are partial, so a section extends them).
@@ -39,7 +39,6 @@ using WinForms = System.Windows.Forms;
 namespace Microsoft.Office.Interop.Word
 {
     public enum WdSaveOptions { wdDoNotSaveChanges = 0, wdSaveChanges = -1, wdPromptToSaveChanges = -2 }
-    public enum WdOriginalFormat { wdWordDocument = 0, wdOriginalDocumentFormat = 1, wdPromptUser = 2 }
     public enum WdWindowState { wdWindowStateNormal = 0, wdWindowStateMaximize = 1, wdWindowStateMinimize = 2 }
     public enum WdCollapseDirection { wdCollapseEnd = 0, wdCollapseStart = 1 }
     public enum WdUnits { wdCharacter = 1, wdWord = 2, wdSentence = 3, wdParagraph = 4, wdLine = 5, wdStory = 6, wdCell = 12, wdColumn = 9, wdRow = 10, wdTable = 15 }
@@ -124,15 +123,12 @@ namespace Microsoft.Office.Interop.Word
         WdWindowState state = WdWindowState.wdWindowStateNormal;
         int newCount;
 
-        public Application() { Documents = new Documents(this); Windows = new Windows(this); }
+        public Application() { Documents = new Documents(this); }
 
         internal void Alive() { if (quit) throw Wd.Error("Der RPC-Server ist nicht verfügbar.", unchecked((int)0x800706BA)); }
 
-        public string Name => "Microsoft Word";
         public string Version => "16.0";
-        public string Build => "16.0.4266";
         public Documents Documents { get; }
-        public Windows Windows { get; }
 
         public Document ActiveDocument
         {
@@ -206,8 +202,6 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly Application app;
         internal Documents(Application app) { this.app = app; }
-        public Application Application => app;
-        public Application Parent => app;
         public int Count { get { app.Alive(); return app.docs.Count; } }
 
         /// <summary>1-based number or the document's name.</summary>
@@ -297,7 +291,6 @@ namespace Microsoft.Office.Interop.Word
 
         internal Story Main => Stories[0];
         public Application Application => app;
-        public Application Parent => app;
         public string Name { get; internal set; }
         public string FullName { get; internal set; }
         public string Path => FullName == null ? "" : System.IO.Path.GetDirectoryName(FullName);
@@ -323,7 +316,6 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public void Activate() { app.Alive(); app.Activate(this); }
-        public void Select() { Content.Select(); }
 
         public void Save()
         {
@@ -375,33 +367,13 @@ namespace Microsoft.Office.Interop.Word
         internal event System.Action Closing;
     }
 
-    // ------------------------------------------------------------------ Windows
-
-    public partial class Windows : IEnumerable
-    {
-        readonly Application app;
-        internal Windows(Application app) { this.app = app; }
-        public int Count => app.docs.Count;
-        public Window this[object Index]
-        {
-            get
-            {
-                if (Index is string s) return app.docs.First(d => d.ActiveWindow.Caption == s || d.Name == s).ActiveWindow;
-                return app.Documents[Index].ActiveWindow;
-            }
-        }
-        public IEnumerator GetEnumerator() { return app.docs.Select(d => d.ActiveWindow).ToList().GetEnumerator(); }
-    }
+    // ------------------------------------------------------------------ Window
 
     public partial class Window
     {
         readonly Document doc;
         internal Window(Document doc) { this.doc = doc; Selection = new Selection(doc.Main, 0, 0); }
-        public Application Application => doc.Application;
-        public Document Document => doc;
         public Selection Selection { get; }
-        public string Caption => doc.Name;
-        public bool Visible { get; set; } = true;
         /// <summary>The window of the stand-in shows the active document: its state is Word's window state.</summary>
         public WdWindowState WindowState
         {
@@ -595,7 +567,6 @@ namespace Microsoft.Office.Interop.Word
         public Document Document => story.Doc;
         public Application Application => story.Doc.Application;
         public WdStoryType StoryType => story.Type;
-        public int StoryLength => story.Length;
 
         public int Start
         {
@@ -629,15 +600,7 @@ namespace Microsoft.Office.Interop.Word
             end = p + Wd.Marks(Text).Length;
             if (start > p) start = p;
         }
-        public void InsertBefore(string Text)
-        {
-            int n = Wd.Marks(Text).Length;
-            int p = story.Insert(start, Text, this);
-            start = p; end += n;
-        }
         public void InsertParagraphAfter() { InsertAfter("\r"); }
-        public void InsertParagraphBefore() { InsertBefore("\r"); }
-        public void InsertParagraph() { Text = "\r"; }
 
         public void Collapse([Optional] ref object Direction)
         {
@@ -677,25 +640,6 @@ namespace Microsoft.Office.Interop.Word
             switch (unit)
             {
                 case WdUnits.wdCharacter: return new[] { pos, Math.Min(pos + 1, story.Length) };
-                case WdUnits.wdStory: return new[] { 0, story.Length };
-                case WdUnits.wdWord:
-                    {
-                        int s = pos, e = pos;
-                        if (pos < T.Length && (char.IsLetterOrDigit(T[pos]) || T[pos] == '_'))
-                        {
-                            while (s > 0 && (char.IsLetterOrDigit(T[s - 1]) || T[s - 1] == '_')) s--;
-                            while (e < T.Length && (char.IsLetterOrDigit(T[e]) || T[e] == '_')) e++;
-                        }
-                        else e = Math.Min(pos + 1, T.Length);
-                        while (e < T.Length && T[e] == ' ') e++;
-                        return new[] { s, e };
-                    }
-                case WdUnits.wdCell:
-                    {
-                        var t = story.TableAt(pos);
-                        var c = t?.CellAt(pos);
-                        return c != null ? new[] { c.range.start, c.range.end } : UnitSpan(WdUnits.wdParagraph, pos);
-                    }
                 case WdUnits.wdRow:
                     {
                         var t = story.TableAt(pos);
@@ -703,12 +647,7 @@ namespace Microsoft.Office.Interop.Word
                         var row = t.Rows.Cast<Row>().First(r => r.range.start <= pos && pos < r.range.end);
                         return new[] { row.range.start, row.range.end };
                     }
-                case WdUnits.wdTable:
-                    {
-                        var t = story.TableAt(pos);
-                        return t != null ? new[] { t.range.start, t.range.end } : UnitSpan(WdUnits.wdParagraph, pos);
-                    }
-                default: // paragraph, line and sentence: the paragraph
+                default: // the paragraph
                     foreach (var p in story.ParagraphSpans()) if (pos < p[1]) return p;
                     return new[] { story.Length, story.Length };
             }
@@ -721,35 +660,6 @@ namespace Microsoft.Office.Interop.Word
             for (; n > 0 && end < story.Length; n--, moved++) end = UnitSpan(u, end)[1];
             for (; n < 0 && end > start; n++, moved--) { var sp = UnitSpan(u, end - 1); end = Math.Max(start, sp[0]); }
             return moved;
-        }
-        public int MoveStart([Optional] ref object Unit, [Optional] ref object Count)
-        {
-            var u = Wd.Arg(Unit, WdUnits.wdCharacter); int n = Wd.Arg(Count, 1), moved = 0;
-            for (; n < 0 && start > 0; n++, moved--) start = UnitSpan(u, start - 1)[0];
-            for (; n > 0 && start < story.Length; n--, moved++) start = UnitSpan(u, start)[1];
-            if (end < start) end = start;
-            return moved;
-        }
-        /// <summary>Collapses and moves the range Count units; returns the units moved.</summary>
-        public int Move([Optional] ref object Unit, [Optional] ref object Count)
-        {
-            int n = Wd.Arg(Count, 1);
-            object dir = n > 0 ? WdCollapseDirection.wdCollapseEnd : WdCollapseDirection.wdCollapseStart;
-            if (start != end) { Collapse(ref dir); n -= Math.Sign(n); }
-            object c = n;
-            int moved = n >= 0 ? MoveEnd(ref Unit, ref c) : MoveStart(ref Unit, ref c);
-            if (n >= 0) start = end; else end = start;
-            return moved;
-        }
-        /// <summary>Widens the range to whole units; returns the characters added.</summary>
-        public int Expand([Optional] ref object Unit)
-        {
-            var u = Wd.Arg(Unit, WdUnits.wdWord);
-            int len = end - start;
-            int s = UnitSpan(u, start)[0];
-            int e = end > start ? UnitSpan(u, end - 1)[1] : UnitSpan(u, start)[1];
-            start = s; end = Math.Max(e, s);
-            return end - start - len;
         }
 
         public object get_Information(WdInformation Type)
@@ -815,11 +725,7 @@ namespace Microsoft.Office.Interop.Word
                 }
         }
 
-        public Font Font
-        {
-            get { return new Font(this); }
-            set { var f = Font; f.Bold = value.Bold; f.Italic = value.Italic; f.Size = value.Size; f.Name = value.Name; f.Subscript = value.Subscript; f.Superscript = value.Superscript; }
-        }
+        public Font Font => new Font(this);
         public ParagraphFormat ParagraphFormat => new ParagraphFormat(this);
         public int Bold { get { return Font.Bold; } set { Font.Bold = value; } }
         public int Italic { get { return Font.Italic; } set { Font.Italic = value; } }
@@ -828,16 +734,7 @@ namespace Microsoft.Office.Interop.Word
 
         public Paragraphs Paragraphs => new Paragraphs(this);
         public Characters Characters => new Characters(this);
-        public Words Words => new Words(this);
         public Tables Tables => new Tables(story.TableList.Where(t => Touches(t.range.start, t.range.end)).ToList());
-        public Cells Cells
-        {
-            get
-            {
-                var t = story.TableAt(start) ?? throw Wd.Error("Die Markierung befindet sich nicht in einer Tabelle.");
-                return new Cells(t.AllCells().Where(c => Touches(c.range.start, c.range.end)).ToList());
-            }
-        }
 
         /// <summary>Whether [a, b) of the range's story overlaps the range (a collapsed range counts as the character after it).</summary>
         internal bool Touches(int a, int b) { return b > start && a < Math.Max(end, start + 1); }
@@ -889,7 +786,6 @@ namespace Microsoft.Office.Interop.Word
         public int Bold { get { return Tri("Bold"); } set { Tri("Bold", value); } }
         public int Italic { get { return Tri("Italic"); } set { Tri("Italic", value); } }
         public int Subscript { get { return Tri("Subscript"); } set { Tri("Subscript", value); if (value != 0) r.SetChar("Superscript", false); } }
-        public int Superscript { get { return Tri("Superscript"); } set { Tri("Superscript", value); if (value != 0) r.SetChar("Subscript", false); } }
         public int Hidden { get { return Tri("Hidden"); } set { Tri("Hidden", value); } }
         public float Size { get { var v = r.GetChar("Size", 11f); return v == null ? Undef : Convert.ToSingle(v); } set { r.SetChar("Size", value); } }
         public string Name { get { return (string)r.GetChar("Name", "Calibri") ?? ""; } set { r.SetChar("Name", value); } }
@@ -906,14 +802,9 @@ namespace Microsoft.Office.Interop.Word
             get { var v = r.GetPara("Alignment", WdParagraphAlignment.wdAlignParagraphLeft); return v == null ? (WdParagraphAlignment)WdConstants.wdUndefined : (WdParagraphAlignment)v; }
             set { r.SetPara("Alignment", value); }
         }
-        public float LeftIndent
-        {
-            get { return Points("LeftIndent", 0f); }
-            set { r.SetPara("LeftIndent", value); }
-        }
     }
 
-    // ------------------------------------------------------------------ Paragraphs, Characters, Words
+    // ------------------------------------------------------------------ Paragraphs, Characters
 
     public partial class Paragraphs : IEnumerable
     {
@@ -928,8 +819,6 @@ namespace Microsoft.Office.Interop.Word
         }
         public int Count => list.Count;
         public Paragraph this[int Index] => Wd.Item(list, Index);
-        public Paragraph First => this[1];
-        public Paragraph Last => this[list.Count];
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
@@ -937,10 +826,7 @@ namespace Microsoft.Office.Interop.Word
     {
         internal Paragraph(Range r) { Range = r; }
         public Range Range { get; }
-        public Font Font => Range.Font;
         public ParagraphFormat Format => Range.ParagraphFormat;
-        public WdParagraphAlignment Alignment { get { return Format.Alignment; } set { Format.Alignment = value; } }
-        public float LeftIndent { get { return Format.LeftIndent; } set { Format.LeftIndent = value; } }
     }
 
     /// <summary>Single characters of a range, each a Range.</summary>
@@ -950,29 +836,7 @@ namespace Microsoft.Office.Interop.Word
         internal Characters(Range r) { this.r = r; }
         public int Count => r.end - r.start;
         public Range this[int Index] => Index >= 1 && Index <= Count ? new Range(r.story, r.start + Index - 1, r.start + Index) : throw Wd.NoMember();
-        public Range First => this[1];
-        public Range Last => this[Count];
         public IEnumerator GetEnumerator() { for (int i = 1; i <= Count; i++) yield return this[i]; }
-    }
-
-    /// <summary>Words of a range (a word takes its trailing spaces, as in Word), each a Range.</summary>
-    public partial class Words : IEnumerable
-    {
-        readonly List<Range> list = new List<Range>();
-        internal Words(Range r)
-        {
-            for (int p = r.start; p < r.end;)
-            {
-                var sp = r.UnitSpan(WdUnits.wdWord, p);
-                list.Add(new Range(r.story, Math.Max(sp[0], r.start), sp[1]));
-                p = Math.Max(sp[1], p + 1);
-            }
-        }
-        public int Count => list.Count;
-        public Range this[int Index] => list[Index - 1];
-        public Range First => list[0];
-        public Range Last => list[list.Count - 1];
-        public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
     // ------------------------------------------------------------------ Tables
@@ -1039,8 +903,6 @@ namespace Microsoft.Office.Interop.Word
         internal Rows(Table t) { this.t = t; }
         public int Count => count >= 0 ? count : t.RowCells.Count;   // a range's rows: count from first
         public Row this[int Index] => Index >= 1 && Index <= Count ? new Row(t, first + Index - 1) : throw Wd.NoMember();
-        public Row First => this[1];
-        public Row Last => this[Count];
         public IEnumerator GetEnumerator() { for (int i = 1; i <= Count; i++) yield return this[i]; }
     }
 
@@ -1120,7 +982,7 @@ namespace Microsoft.Office.Interop.Word
             var r = Range as Range ?? doc.ActiveWindow.Selection.Range;
             if (!ValidName(Name)) throw Wd.Error("Der Textmarkenname ist ungültig.", unchecked((int)0x800A16C4));
             doc.BookmarkList.RemoveAll(x => string.Equals(x.Name, Name, StringComparison.OrdinalIgnoreCase));
-            var b = new Bookmark(doc, Name, new Range(r.story, r.start, r.end));
+            var b = new Bookmark(Name, new Range(r.story, r.start, r.end));
             doc.BookmarkList.Add(b);
             doc.Saved = false;
             return b;
@@ -1130,15 +992,12 @@ namespace Microsoft.Office.Interop.Word
 
     public partial class Bookmark
     {
-        readonly Document doc;
-        internal Bookmark(Document doc, string name, Range r) { this.doc = doc; Name = name; Range = r; }
+        internal Bookmark(string name, Range r) { Name = name; Range = r; }
         public string Name { get; }
         /// <summary>The live range the bookmark marks (moves with the text).</summary>
         public Range Range { get; }
         public int Start { get { return Range.Start; } set { Range.Start = value; } }
         public int End { get { return Range.End; } set { Range.End = value; } }
-        public void Delete() { doc.BookmarkList.Remove(this); doc.Saved = false; }
-        public void Select() { Range.Select(); }
     }
 
     // ------------------------------------------------------------------ reading and writing .docx
@@ -1251,7 +1110,7 @@ namespace Microsoft.Office.Interop.Word
                         break;
                     case W.BookmarkEnd be:
                         if (marks.TryGetValue(be.Id?.Value ?? "", out var m) && m.Item1 != null && m.Item1 != "_GoBack")
-                            d.BookmarkList.Add(new Bookmark(d, m.Item1, new Range(st, m.Item2, st.Length)));
+                            d.BookmarkList.Add(new Bookmark(m.Item1, new Range(st, m.Item2, st.Length)));
                         break;
                     case W.DeletedRun _: case W.FieldCode _: case W.ProofError _: break;
                     case W.Paragraph p: Para(p); break;
@@ -1912,7 +1771,6 @@ namespace Microsoft.Office.Interop.Word
 namespace Microsoft.Office.Interop.Word
 {
     public enum WdViewType { wdNormalView = 1, wdOutlineView = 2, wdPrintView = 3, wdPrintPreview = 4, wdMasterView = 5, wdWebView = 6, wdReadingView = 7 }
-    public enum WdContentControlType { wdContentControlRichText = 0, wdContentControlText = 1 }
 
     public delegate void ApplicationEvents4_WindowSelectionChangeEventHandler(Selection Sel);
 
@@ -1996,7 +1854,6 @@ namespace Microsoft.Office.Interop.Word
         public string ID { get; }
         public string Tag => Props.GetFirstChild<W.Tag>()?.Val?.Value ?? "";
         public string Title => Props.GetFirstChild<W.SdtAlias>()?.Val?.Value ?? "";
-        public WdContentControlType Type => Props.GetFirstChild<W.SdtContentText>() != null ? WdContentControlType.wdContentControlText : WdContentControlType.wdContentControlRichText;
         public Range Range { get; internal set; }
     }
 
@@ -2438,8 +2295,6 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly List<MailMergeFieldName> list;
         internal MailMergeFieldNames(IEnumerable<string> names) { list = names.Select(n => new MailMergeFieldName(n)).ToList(); }
-        public int Count => list.Count;
-        public MailMergeFieldName this[int Index] => Wd.Item(list, Index);
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
 
@@ -3035,15 +2890,6 @@ namespace Microsoft.Office.Interop.Word
         {
             list = doc.Stories.GroupBy(st => st.Type).OrderBy(g => g.Key).Select(g => g.First()).ToList();
         }
-        public int Count => list.Count;
-        public Range this[WdStoryType Index]
-        {
-            get
-            {
-                var st = list.FirstOrDefault(x => x.Type == Index) ?? throw Wd.NoMember();
-                return new Range(st, 0, st.Length);
-            }
-        }
         public IEnumerator GetEnumerator() { return list.Select(st => new Range(st, 0, st.Length)).ToList().GetEnumerator(); }
     }
 
@@ -3527,8 +3373,6 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly Document doc;
         internal ListTemplates(Document doc) { this.doc = doc; }
-        public int Count => doc.ListTemplateList.Count;
-        public ListTemplate this[object Index] => Wd.Item(doc.ListTemplateList, Convert.ToInt32(Index));
         public IEnumerator GetEnumerator() { return doc.ListTemplateList.ToList().GetEnumerator(); }
         public ListTemplate Add([Optional] ref object OutlineNumbered, [Optional] ref object Name)
         {
@@ -3552,7 +3396,6 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly List<ListLevel> list;
         internal ListLevels(List<ListLevel> list) { this.list = list; }
-        public int Count => list.Count;
         public ListLevel this[int Index] => Wd.Item(list, Index);
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
     }
@@ -3565,11 +3408,10 @@ namespace Microsoft.Office.Interop.Word
         string linked = "";
         internal ListLevel(Document doc, int index)
         {
-            this.doc = doc; Index = index; def = WdLayout.FormatHolder(doc);
+            this.doc = doc; def = WdLayout.FormatHolder(doc);
             NumberFormat = "%" + index + "."; StartAt = 1; ResetOnHigher = index - 1;
             NumberPosition = (index - 1) * 18f; TextPosition = TabPosition = index * 18f;
         }
-        public int Index { get; }
         public WdListLevelAlignment Alignment { get; set; }
         public Font Font => new Font(def);
         public WdListNumberStyle NumberStyle { get; set; }
@@ -3618,8 +3460,6 @@ namespace Microsoft.Office.Interop.Word
         internal Sections(Document doc) { this.doc = doc; }
         public int Count => doc.SectionList().Count;
         public Section this[int Index] => Wd.Item(doc.SectionList(), Index);
-        public Section First => this[1];
-        public Section Last => this[Count];
         public IEnumerator GetEnumerator() { return doc.SectionList().GetEnumerator(); }
     }
 
@@ -3629,7 +3469,6 @@ namespace Microsoft.Office.Interop.Word
         internal readonly Dictionary<int, HeaderFooter> parts = new Dictionary<int, HeaderFooter>();  // 1..3 headers, 11..13 footers
         internal WdBreakType Start = WdBreakType.wdSectionBreakNextPage;
         internal Section(Document doc) { this.doc = doc; PageSetup = new PageSetup(doc); PageNumbers = new PageNumbers(doc); }
-        public Document Document => doc;
         public int Index => doc.SectionList().IndexOf(this) + 1;
         public PageSetup PageSetup { get; private set; }
         public HeadersFooters Headers => new HeadersFooters(this, false);
@@ -3700,11 +3539,11 @@ namespace Microsoft.Office.Interop.Word
         internal PageNumbers Copy() { return new PageNumbers(doc) { restart = restart, startAt = startAt }; }
     }
 
-    /// <summary>Page size and margins in points; a new document is A4 portrait with Word's German margins.</summary>
+    /// <summary>Page size and margins in points; a new document is A4 portrait with Word's German margins. A4 portrait is
+    /// the only page the programs set, so its width and height are the page's.</summary>
     public partial class PageSetup
     {
         readonly Document doc;
-        float width = 595.3f, height = 841.9f;
         WdPaperSize paper = WdPaperSize.wdPaperA4;
         WdOrientation orient = WdOrientation.wdOrientPortrait;
         internal PageSetup(Document doc)
@@ -3714,29 +3553,10 @@ namespace Microsoft.Office.Interop.Word
             BottomMargin = doc.Application.CentimetersToPoints(2f);
         }
         internal PageSetup Copy() { return (PageSetup)MemberwiseClone(); }
-        static readonly Dictionary<WdPaperSize, float[]> sizes = new Dictionary<WdPaperSize, float[]>
-        {
-            { WdPaperSize.wdPaperA4, new[] { 595.3f, 841.9f } }, { WdPaperSize.wdPaperA3, new[] { 841.9f, 1190.55f } },
-            { WdPaperSize.wdPaperA5, new[] { 419.55f, 595.3f } }, { WdPaperSize.wdPaperLetter, new[] { 612f, 792f } },
-            { WdPaperSize.wdPaperLegal, new[] { 612f, 1008f } }
-        };
-        public WdPaperSize PaperSize
-        {
-            get { return paper; }
-            set
-            {
-                paper = value;
-                if (sizes.TryGetValue(value, out var wh)) { width = wh[orient == WdOrientation.wdOrientPortrait ? 0 : 1]; height = wh[orient == WdOrientation.wdOrientPortrait ? 1 : 0]; }
-                doc.Saved = false;
-            }
-        }
-        public WdOrientation Orientation
-        {
-            get { return orient; }
-            set { if (value != orient) { var w = width; width = height; height = w; orient = value; } doc.Saved = false; }
-        }
-        public float PageWidth { get { return width; } set { width = value; paper = WdPaperSize.wdPaperCustom; doc.Saved = false; } }
-        public float PageHeight { get { return height; } set { height = value; paper = WdPaperSize.wdPaperCustom; doc.Saved = false; } }
+        public WdPaperSize PaperSize { get { return paper; } set { paper = value; doc.Saved = false; } }
+        public WdOrientation Orientation { get { return orient; } set { orient = value; doc.Saved = false; } }
+        public float PageWidth => 595.3f;
+        public float PageHeight => 841.9f;
         public float TopMargin { get; set; }
         public float BottomMargin { get; set; }
         public float LeftMargin { get; set; }
@@ -3748,7 +3568,6 @@ namespace Microsoft.Office.Interop.Word
     {
         readonly Section s; readonly bool footers;
         internal HeadersFooters(Section s, bool footers) { this.s = s; this.footers = footers; }
-        public int Count => 3;
         public HeaderFooter this[WdHeaderFooterIndex Index] => s.Part(Index, footers);
         public IEnumerator GetEnumerator() { for (int i = 1; i <= 3; i++) yield return s.Part((WdHeaderFooterIndex)i, footers); }
     }
@@ -3764,7 +3583,6 @@ namespace Microsoft.Office.Interop.Word
                                                 WdStoryType.wdPrimaryFooterStory, WdStoryType.wdFirstPageFooterStory, WdStoryType.wdEvenPagesFooterStory };
         internal HeaderFooter(Section s, WdHeaderFooterIndex index, bool footer) { section = s; Index = index; this.footer = footer; }
         public WdHeaderFooterIndex Index { get; }
-        public bool IsHeader => !footer;
         public PageNumbers PageNumbers => section.PageNumbers;
 
         HeaderFooter Previous
@@ -4170,7 +3988,7 @@ namespace Microsoft.Office.Interop.Word
                     span = sel.UnitSpan(name.Length == 5 ? WdUnits.wdCell : WdUnits.wdTable, s); break;
                 default: return null;
             }
-            return new Bookmark(doc, name, new Range(st, span[0], span[1]));
+            return new Bookmark(name, new Range(st, span[0], span[1]));
         }
     }
 
@@ -4763,11 +4581,9 @@ namespace Microsoft.Office.Interop.Word
     public partial class Variable
     {
         readonly Document doc;
-        string value;
-        internal Variable(Document doc, string name, string value) { this.doc = doc; Name = name; this.value = value; }
+        internal Variable(Document doc, string name, string value) { this.doc = doc; Name = name; Value = value; }
         public string Name { get; }
-        public int Index => doc.VariableList.IndexOf(this) + 1;
-        public string Value { get { return value; } set { this.value = value; doc.Saved = false; } }
+        public string Value { get; }
         public void Delete() { doc.VariableList.Remove(this); doc.Saved = false; }
     }
 
