@@ -2496,7 +2496,7 @@ namespace Microsoft.Office.Interop.Word
 }
 
 // Stand-in for Microsoft Word's interop types (Microsoft.Office.Interop.Word), the members 013_Kap05CS calls:
-// Find and Replace (plain text with Word's ^ codes, and Word's wildcard patterns), the text retrieval mode,
+// Find and Replace (plain text and the Word wildcard patterns the programs use), the text retrieval mode,
 // story ranges, header/footer shapes with text frames, headers, footers and fields read from a .docx,
 // field codes and their update (INCLUDETEXT), Range.Calculate and MoveStartWhile, ScreenUpdating,
 // Options, AutomationSecurity and the WordBasic object with FileNameInfo$ (reached by reflection).
@@ -2526,8 +2526,9 @@ namespace Microsoft.Office.Interop.Word
         public void ClearFormatting() { }
     }
 
-    /// <summary>Find and replace over the text of the range's story, as Word does it: plain text (case-insensitive
-    /// unless MatchCase; ^p ^t ^# ^$ ^? ^^) or Word wildcards (? * @ [] [!] {n,m} {n;m} &lt; &gt; () \).</summary>
+    /// <summary>Find and replace over the text of the range's story as far as the programs use it: plain text
+    /// (case-insensitive unless MatchCase) or Word wildcards with character sets [0-9] and counts {n;m}; forward;
+    /// replace all (the replacement taken as it is) or find only.</summary>
     public partial class Find
     {
         readonly Range r;
@@ -2538,9 +2539,7 @@ namespace Microsoft.Office.Interop.Word
         public Replacement Replacement { get; } = new Replacement();
         public bool Found { get; private set; }
         public bool MatchCase { get; set; }
-        public bool MatchWholeWord { get; set; }
         public bool MatchWildcards { get; set; }
-        public bool Forward { get; set; } = true;
         public WdFindWrap Wrap { get; set; } = WdFindWrap.wdFindStop;
         public void ClearFormatting() { }
 
@@ -2552,9 +2551,7 @@ namespace Microsoft.Office.Interop.Word
         {
             if (Wd.Given(FindText)) Text = FindText.ToString();
             if (Wd.Given(MatchCase)) this.MatchCase = Wd.True(MatchCase);
-            if (Wd.Given(MatchWholeWord)) this.MatchWholeWord = Wd.True(MatchWholeWord);
             if (Wd.Given(MatchWildcards)) this.MatchWildcards = Wd.True(MatchWildcards);
-            if (Wd.Given(Forward)) this.Forward = Wd.True(Forward);
             if (Wd.Given(Wrap)) this.Wrap = Wd.Arg(Wrap, WdFindWrap.wdFindStop);
             if (Wd.Given(ReplaceWith)) Replacement.Text = ReplaceWith.ToString();
             var how = Wd.Arg(Replace, WdReplace.wdReplaceNone);
@@ -2574,39 +2571,24 @@ namespace Microsoft.Office.Interop.Word
                 return Found;
             }
 
-            Match hit = null;
-            int from = afterHit ? (this.Forward ? r.end : 0) : r.start;
-            int to = afterHit ? (this.Forward ? story.Length : r.start) : (r.start == r.end ? story.Length : r.end);
-            hit = Search(rx, text, from, to);
-            if (hit == null && this.Wrap == WdFindWrap.wdFindContinue && (afterHit || r.start == r.end))
-                hit = this.Forward ? Search(rx, text, 0, from) : Search(rx, text, to, story.Length);
+            // find only: in the range, or after the last hit to the end of the story
+            int from = afterHit ? r.end : r.start;
+            int to = afterHit || r.start == r.end ? story.Length : r.end;
+            var hit = rx.Matches(text.Substring(0, to)).Cast<Match>().FirstOrDefault(m => m.Index >= from && m.Length > 0);
             Found = hit != null;
             afterHit = Found;
             if (!Found) return false;
             r.start = hit.Index; r.end = hit.Index + hit.Length;
-            if (how == WdReplace.wdReplaceOne)
-            {
-                int n = Put(hit, hit.Index);
-                r.start = hit.Index; r.end = hit.Index + n;
-            }
             return true;
         }
 
-        Match Search(Regex rx, string text, int from, int to)
+        /// <summary>Replaces the hit at pos with the replacement (formatted as the hit's first character).</summary>
+        void Put(Match m, int pos)
         {
-            var all = rx.Matches(text.Substring(0, Math.Max(0, to))).Cast<Match>().Where(m => m.Index >= from && m.Length > 0);
-            return this.Forward ? all.FirstOrDefault() : all.LastOrDefault();
-        }
-
-        /// <summary>Replaces the hit at pos with the replacement (formatted as the hit's first character); returns its length.</summary>
-        int Put(Match m, int pos)
-        {
-            string with = Expand(Replacement.Text, m);
             var story = r.story;
             var fmt = story.F[pos].Clone();
             story.Remove(pos, pos + m.Length);
-            story.Insert(pos, with, null, fmt);
-            return Wd.Marks(with).Length;
+            story.Insert(pos, Replacement.Text, null, fmt);
         }
 
         /// <summary>With IncludeFieldCodes set, the codes of the fields of the range are searched and replaced too.</summary>
@@ -2616,103 +2598,40 @@ namespace Microsoft.Office.Interop.Word
             int n = 0;
             foreach (Field f in r.Fields)
             {
-                string code = rx.Replace(f.code, m => Expand(Replacement.Text, m));
+                string code = rx.Replace(f.code, m => Replacement.Text);
                 if (code != f.code) { f.code = code; n++; r.Document.Saved = false; }
             }
             return n;
         }
 
-        string Expand(string with, Match m)
-        {
-            var sb = new StringBuilder();
-            for (int i = 0; i < with.Length; i++)
-            {
-                char c = with[i];
-                char n = i + 1 < with.Length ? with[i + 1] : '\0';
-                if (c == '^' && n != '\0')
-                {
-                    i++;
-                    sb.Append(n == 'p' ? "\r" : n == 't' ? "\t" : n == '&' ? m.Value : n == '^' ? "^" : "^" + n);
-                }
-                else if (c == '\\' && MatchWildcards && char.IsDigit(n)) { sb.Append(m.Groups[n - '0'].Value); i++; }
-                else if (c == '\\' && MatchWildcards && n != '\0') { sb.Append(n); i++; }
-                else sb.Append(c);
-            }
-            return sb.ToString();
-        }
-
-        internal Regex Pattern()
+        Regex Pattern()
         {
             string p = MatchWildcards ? Wildcards(Text) : Plain(Text);
-            if (MatchWholeWord && !MatchWildcards) p = @"(?<!\w)" + p + @"(?!\w)";
             var opt = RegexOptions.CultureInvariant | RegexOptions.Singleline;
             if (!MatchCase && !MatchWildcards) opt |= RegexOptions.IgnoreCase;
             return new Regex(p, opt);
         }
 
-        static string Caret(char n)
-        {
-            switch (n)
-            {
-                case 'p': return "\r(?!\a)";   // not the end-of-cell marks
-                case 't': return "\t";
-                case '#': return "[0-9]";
-                case '$': return @"\p{L}";
-                case '?': return ".";
-                case 'l': return "\v";
-                case 'm': return "\f";
-                default: return Regex.Escape(n.ToString());
-            }
-        }
-
+        /// <summary>Plain text; a paragraph mark is not an end-of-cell mark.</summary>
         static string Plain(string s)
         {
             var sb = new StringBuilder();
-            for (int i = 0; i < s.Length; i++)
-            {
-                if (s[i] == '^' && i + 1 < s.Length) sb.Append(Caret(s[++i]));
-                else sb.Append(s[i] == '\r' ? "\r(?!\a)" : Regex.Escape(s[i].ToString()));
-            }
+            foreach (char c in s) sb.Append(c == '\r' ? "\r(?!\a)" : Regex.Escape(c.ToString()));
             return sb.ToString();
         }
 
+        /// <summary>Wildcards: a set [..] and a count {n;m} (Word's list separator, or a comma); any other character stands for itself.</summary>
         static string Wildcards(string s)
         {
             var sb = new StringBuilder();
             for (int i = 0; i < s.Length; i++)
             {
                 char c = s[i];
-                switch (c)
-                {
-                    case '\\': if (i + 1 < s.Length) sb.Append(Regex.Escape(s[++i].ToString())); break;
-                    case '^': if (i + 1 < s.Length) sb.Append(Caret(s[++i])); break;
-                    case '?': sb.Append('.'); break;
-                    case '*': sb.Append(".*?"); break;
-                    case '@': sb.Append('+'); break;
-                    case '<': sb.Append(@"\b(?=\w)"); break;
-                    case '>': sb.Append(@"\b(?<=\w)"); break;
-                    case '(': case ')': sb.Append(c); break;
-                    case '[':
-                        {
-                            int e = s.IndexOf(']', i + 1);
-                            if (e < 0) { sb.Append(@"\["); break; }
-                            string set = s.Substring(i + 1, e - i - 1);
-                            bool not = set.StartsWith("!");
-                            if (not) set = set.Substring(1);
-                            sb.Append('[').Append(not ? "^" : "").Append(set.Replace(@"\", @"\\").Replace("[", @"\[").Replace("^", @"\^")).Append(']');
-                            i = e;
-                            break;
-                        }
-                    case '{':
-                        {
-                            int e = s.IndexOf('}', i + 1);
-                            if (e < 0) { sb.Append(@"\{"); break; }
-                            sb.Append('{').Append(s.Substring(i + 1, e - i - 1).Replace(';', ',')).Append('}');
-                            i = e;
-                            break;
-                        }
-                    default: sb.Append(Regex.Escape(c.ToString())); break;
-                }
+                int e = c == '[' ? s.IndexOf(']', i + 1) : c == '{' ? s.IndexOf('}', i + 1) : -1;
+                if (e < 0) { sb.Append(Regex.Escape(c.ToString())); continue; }
+                string part = s.Substring(i, e - i + 1);
+                sb.Append(c == '{' ? part.Replace(';', ',') : part);
+                i = e;
             }
             return sb.ToString();
         }
@@ -3274,15 +3193,11 @@ namespace Microsoft.Office.Interop.Word
         public ParagraphFormat ParagraphFormat => new ParagraphFormat(def);
 
         public object get_BaseStyle() { return baseStyle; }
-        public void set_BaseStyle(ref object prop) { baseStyle = Find(prop, true); doc.Saved = false; }
+        public void set_BaseStyle(ref object prop) { baseStyle = Find(prop); doc.Saved = false; }
         public object get_NextParagraphStyle() { return next; }
-        public void set_NextParagraphStyle(ref object prop) { next = Find(prop, false); doc.Saved = false; }
+        public void set_NextParagraphStyle(ref object prop) { next = Find(prop); doc.Saved = false; }
 
-        Style Find(object prop, bool empty)
-        {
-            if (empty && "".Equals(prop)) return null;   // "" = based on no style
-            return doc.FindStyle(prop) ?? throw Wd.NoMember();
-        }
+        Style Find(object prop) { return doc.FindStyle(prop) ?? throw Wd.NoMember(); }
         public override string ToString() { return NameLocal; }
     }
 
@@ -3467,7 +3382,6 @@ namespace Microsoft.Office.Interop.Word
     {
         internal readonly Document doc;
         internal readonly Dictionary<int, HeaderFooter> parts = new Dictionary<int, HeaderFooter>();  // 1..3 headers, 11..13 footers
-        internal WdBreakType Start = WdBreakType.wdSectionBreakNextPage;
         internal Section(Document doc) { this.doc = doc; PageSetup = new PageSetup(doc); PageNumbers = new PageNumbers(doc); }
         public int Index => doc.SectionList().IndexOf(this) + 1;
         public PageSetup PageSetup { get; private set; }
@@ -3500,16 +3414,15 @@ namespace Microsoft.Office.Interop.Word
 
         /// <summary>The section break's copy: page setup and numbering as this one; this one's headers and footers go
         /// with it (it comes first), this one gets new ones that continue the previous.</summary>
-        internal Section Split(WdBreakType type)
+        internal Section Split()
         {
-            var s = new Section(doc) { Start = Start, PageSetup = PageSetup.Copy(), PageNumbers = PageNumbers.Copy() };
+            var s = new Section(doc) { PageSetup = PageSetup.Copy(), PageNumbers = PageNumbers.Copy() };
             foreach (var kv in parts) { kv.Value.section = s; s.parts[kv.Key] = kv.Value; }
             parts.Clear();
-            Start = type;
             return s;
         }
 
-        /// <summary>The number of the section's first page (a next-page section starts a page).</summary>
+        /// <summary>The number of the section's first page (each section starts a page).</summary>
         internal int FirstPage
         {
             get
@@ -3519,7 +3432,7 @@ namespace Microsoft.Office.Interop.Word
                 for (int k = 0; k < list.Count; k++)
                 {
                     var s = list[k];
-                    if (k == 0 || s.Start != WdBreakType.wdSectionBreakContinuous) page++;
+                    page++;
                     if (s.PageNumbers.RestartNumberingAtSection) page = s.PageNumbers.StartingNumber;
                     if (s == this) return page;
                     page += s.Range.Text.Count(c => c == '\f') - 1;   // page breaks inside (the last "\f" is the section break)
@@ -3626,19 +3539,16 @@ namespace Microsoft.Office.Interop.Word
 
     public partial class Range
     {
-        /// <summary>Section breaks go in right before the range; a page, column or line break replaces it.</summary>
+        /// <summary>A section break that starts a new page (the break the programs insert) goes in right before the range.</summary>
         public void InsertBreak([Optional] ref object Type)
         {
             var t = Wd.Arg(Type, WdBreakType.wdPageBreak);
-            if (t >= WdBreakType.wdSectionBreakNextPage && t <= WdBreakType.wdSectionBreakOddPage)
-            {
-                if (story != Document.Main) throw Wd.Error("Ein Abschnittswechsel ist hier nicht möglich.");
-                var doc = Document;
-                var at = doc.SectionList().First(s => s == doc.LastSection || s.Range.End > start);
-                int p = story.Insert(start, "\f");
-                story.F[p].P["Section"] = at.Split(t);
-            }
-            else Text = t == WdBreakType.wdLineBreak ? "\v" : t == WdBreakType.wdColumnBreak ? "\u000e" : "\f";
+            if (t != WdBreakType.wdSectionBreakNextPage) throw Wd.Error("Der Umbruch " + t + " ist in diesem Stand-in nicht nachgebildet.");
+            if (story != Document.Main) throw Wd.Error("Ein Abschnittswechsel ist hier nicht möglich.");
+            var doc = Document;
+            var at = doc.SectionList().First(s => s == doc.LastSection || s.Range.End > start);
+            int p = story.Insert(start, "\f");
+            story.F[p].P["Section"] = at.Split();
             Application.Changes++;
         }
 
@@ -3966,26 +3876,17 @@ namespace Microsoft.Office.Interop.Word
             return !string.IsNullOrEmpty(name) && name.Length <= 40 && (char.IsLetter(name[0]) || name[0] == '_') && name.All(c => char.IsLetterOrDigit(c) || c == '_');
         }
 
-        /// <summary>Word's predefined bookmarks, worked out from the selection of the document's window; null for other names.</summary>
+        /// <summary>The predefined bookmarks the programs read, \Para (the paragraph of the selection) and \EndOfDoc, worked
+        /// out from the selection of the document's window; null for other names.</summary>
         internal Bookmark Predefined(string name)
         {
             var sel = doc.ActiveWindow.Selection;
             var st = sel.story;
-            int s = sel.start, e = sel.end;
             int[] span;
             switch (name.ToLowerInvariant())
             {
-                case "\\sel": span = new[] { s, e }; break;
-                case "\\startofsel": span = new[] { s, s }; break;
-                case "\\endofsel": span = new[] { e, e }; break;
-                case "\\char": span = sel.UnitSpan(WdUnits.wdCharacter, s); break;
-                case "\\line": case "\\para": span = sel.UnitSpan(WdUnits.wdParagraph, s); break;
-                case "\\doc": span = new[] { 0, st.Length }; break;
-                case "\\startofdoc": span = new[] { 0, 0 }; break;
+                case "\\para": span = sel.UnitSpan(WdUnits.wdParagraph, sel.start); break;
                 case "\\endofdoc": span = new[] { st.Length, st.Length }; break;
-                case "\\cell": case "\\table":
-                    if (st.TableAt(s) == null) return null;
-                    span = sel.UnitSpan(name.Length == 5 ? WdUnits.wdCell : WdUnits.wdTable, s); break;
                 default: return null;
             }
             return new Bookmark(name, new Range(st, span[0], span[1]));
@@ -4019,19 +3920,8 @@ namespace Microsoft.Office.Interop.Word
         public float LeftPadding { get { return Get("LeftPadding", 5.4f); } set { Props["LeftPadding"] = value; range.story.Doc.Saved = false; } }
         public float RightPadding { get { return Get("RightPadding", 5.4f); } set { Props["RightPadding"] = value; range.story.Doc.Saved = false; } }
 
-        internal static string Sep(object separator)
-        {
-            if (!Wd.Given(separator)) return "\t";
-            if (separator is string s) return s == "" ? "\t" : s;
-            if (separator is char c) return c.ToString();
-            switch ((WdTableFieldSeparator)Convert.ToInt32(separator))
-            {
-                case WdTableFieldSeparator.wdSeparateByParagraphs: return "\r";
-                case WdTableFieldSeparator.wdSeparateByCommas: return ",";
-                case WdTableFieldSeparator.wdSeparateByDefaultListSeparator: return ";";
-                default: return "\t";
-            }
-        }
+        /// <summary>The separator as the programs give it, a text (default: tab).</summary>
+        internal static string Sep(object separator) { return separator as string ?? "\t"; }
 
         /// <summary>Replaces the table by its text: the cells of a row joined by Separator (default tab), each row a
         /// paragraph. Returns the range of that text.</summary>
@@ -4275,7 +4165,7 @@ namespace Microsoft.Office.Interop.Word
         public string Name { get; internal set; } = "";
         public int RecordCount => Name == "" ? -1 : records.Count;
 
-        /// <summary>A record number (1-based) or a WdMailMergeActiveRecord move.</summary>
+        /// <summary>The number (1-based) of the record the merge fields show.</summary>
         public WdMailMergeActiveRecord ActiveRecord
         {
             get { return Name == "" ? WdMailMergeActiveRecord.wdNoActiveRecord : (WdMailMergeActiveRecord)active; }
@@ -4283,13 +4173,6 @@ namespace Microsoft.Office.Interop.Word
             {
                 if (Name == "") throw Wd.Error("Diese Methode oder Eigenschaft ist nicht verfügbar, weil das Dokument kein Seriendruck-Hauptdokument mit Datenquelle ist.", unchecked((int)0x800A1775));
                 int n = (int)value;
-                switch (value)
-                {
-                    case WdMailMergeActiveRecord.wdFirstRecord: n = 1; break;
-                    case WdMailMergeActiveRecord.wdLastRecord: n = records.Count; break;
-                    case WdMailMergeActiveRecord.wdNextRecord: n = Math.Min(active + 1, records.Count); break;
-                    case WdMailMergeActiveRecord.wdPreviousRecord: n = Math.Max(active - 1, 1); break;
-                }
                 if (n < 1 || n > records.Count) throw Wd.Error("Der angeforderte Datensatz ist nicht vorhanden.", unchecked((int)0x800A1776));
                 active = n;
                 doc.MailMerge.Show();
@@ -4599,16 +4482,9 @@ namespace Microsoft.Office.Interop.Word
                 doc.VariableList.Add(new Variable(doc, v.Name?.Value, v.Val?.Value ?? ""));
             foreach (var p in package.CustomFilePropertiesPart?.Properties?.Elements<CP.CustomDocumentProperty>() ?? Enumerable.Empty<CP.CustomDocumentProperty>())
             {
-                var x = p.FirstChild;
-                MsoDocProperties type = x is VT.VTInt32 || x is VT.VTInteger ? MsoDocProperties.msoPropertyTypeNumber
-                    : x is VT.VTDouble || x is VT.VTFloat ? MsoDocProperties.msoPropertyTypeFloat
-                    : x is VT.VTBool ? MsoDocProperties.msoPropertyTypeBoolean
-                    : x is VT.VTFileTime ? MsoDocProperties.msoPropertyTypeDate : MsoDocProperties.msoPropertyTypeString;
-                object value = type == MsoDocProperties.msoPropertyTypeBoolean ? (object)(x.InnerText == "true" || x.InnerText == "1")
-                    : type == MsoDocProperties.msoPropertyTypeFloat ? double.Parse(x.InnerText, System.Globalization.CultureInfo.InvariantCulture)
-                    : type == MsoDocProperties.msoPropertyTypeDate ? DateTime.Parse(x.InnerText, System.Globalization.CultureInfo.InvariantCulture)
-                    : (object)x?.InnerText;
-                doc.CustomProps.Add(p.Name?.Value, false, type, value);
+                var x = p.FirstChild;   // the programs keep texts and whole numbers
+                var type = x is VT.VTInt32 ? MsoDocProperties.msoPropertyTypeNumber : MsoDocProperties.msoPropertyTypeString;
+                doc.CustomProps.Add(p.Name?.Value, false, type, x?.InnerText);
             }
         }
 
@@ -4638,14 +4514,8 @@ namespace Microsoft.Office.Interop.Word
             foreach (DocumentProperty p in doc.CustomProps)
             {
                 var e = new CP.CustomDocumentProperty { FormatId = FormatId, PropertyId = id++, Name = p.Name };
-                switch (p.Type)
-                {
-                    case MsoDocProperties.msoPropertyTypeNumber: e.Append(new VT.VTInt32(p.Value.ToString())); break;
-                    case MsoDocProperties.msoPropertyTypeFloat: e.Append(new VT.VTDouble(((double)p.Value).ToString(System.Globalization.CultureInfo.InvariantCulture))); break;
-                    case MsoDocProperties.msoPropertyTypeBoolean: e.Append(new VT.VTBool((bool)p.Value ? "true" : "false")); break;
-                    case MsoDocProperties.msoPropertyTypeDate: e.Append(new VT.VTFileTime(((DateTime)p.Value).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ"))); break;
-                    default: e.Append(new VT.VTLPWSTR(p.Value?.ToString() ?? "")); break;
-                }
+                if (p.Type == MsoDocProperties.msoPropertyTypeNumber) e.Append(new VT.VTInt32(p.Value.ToString()));
+                else e.Append(new VT.VTLPWSTR(p.Value?.ToString() ?? ""));
                 props.Append(e);
             }
             part.Properties = props;
