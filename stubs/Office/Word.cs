@@ -2418,20 +2418,17 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>-1 for OK, 0 for Cancel.</summary>
         public int Show([Optional] ref object TimeOut)
         {
-            string title; string[] asks; string[] given;
+            string title; string[] asks;
             var doc = app.ActiveDocument;
             switch (kind)
             {
-                case WdWordDialog.wdDialogMailMergeInsertAsk: title = "Bedingungsfeld einfügen: FRAGE"; asks = new[] { "Textmarke", "Eingabeaufforderung", "Standardtext für Textmarke" }; given = new[] { "Antwort", "", "" }; break;
-                case WdWordDialog.wdDialogMailMergeInsertFillIn: title = "Bedingungsfeld einfügen: EINGEBEN"; asks = new[] { "Eingabeaufforderung", "Standardtext" }; given = new[] { "", "" }; break;
-                case WdWordDialog.wdDialogMailMergeInsertSet: title = "Bedingungsfeld einfügen: TEXTMARKE BESTIMMEN"; asks = new[] { "Textmarke", "Wert" }; given = new[] { "Textmarke1", "" }; break;
-                default:
-                    title = "Datenbank einfügen"; asks = new[] { "Datenquelle", "Abfrage" };
-                    string src = doc.MailMerge.DataSource.Name;
-                    given = new[] { src, "SELECT * FROM " + Path.GetFileName(src) };
-                    break;
+                case WdWordDialog.wdDialogMailMergeInsertAsk: title = "Bedingungsfeld einfügen: FRAGE"; asks = new[] { "Textmarke", "Eingabeaufforderung", "Standardtext für Textmarke" }; break;
+                case WdWordDialog.wdDialogMailMergeInsertFillIn: title = "Bedingungsfeld einfügen: EINGEBEN"; asks = new[] { "Eingabeaufforderung", "Standardtext" }; break;
+                case WdWordDialog.wdDialogMailMergeInsertSet: title = "Bedingungsfeld einfügen: TEXTMARKE BESTIMMEN"; asks = new[] { "Textmarke", "Wert" }; break;
+                default: title = "Datenbank einfügen"; asks = new[] { "Datenquelle", "Abfrage" }; break;
             }
-            var boxes = asks.Select((a, i) => new WinForms.TextBox { Name = "ask" + i, Text = given[i], Width = 320 }).ToArray();
+            // the boxes start empty, as Word's do: the user types
+            var boxes = asks.Select((a, i) => new WinForms.TextBox { Name = "ask" + i, Width = 320 }).ToArray();
             using (var form = new WinForms.Form { Text = title, FormBorderStyle = WinForms.FormBorderStyle.FixedDialog, MinimizeBox = false, MaximizeBox = false, StartPosition = WinForms.FormStartPosition.CenterScreen, AutoSize = true, AutoSizeMode = WinForms.AutoSizeMode.GrowAndShrink })
             {
                 var grid = new WinForms.FlowLayoutPanel { FlowDirection = WinForms.FlowDirection.TopDown, AutoSize = true, Dock = WinForms.DockStyle.Fill };

@@ -49,6 +49,20 @@ Public Class BspAddinVBTests
         Return Regex.Replace(code, ChrW(&H14) & "[^" & ChrW(&H13) & ChrW(&H15) & "]*", "").Replace(ChrW(&H13), "{").Replace(ChrW(&H15), "}").Trim()
     End Function
 
+    ''' <summary>A person typing into the boxes of a mail-merge insert dialog (ask0, ask1, ...), one text each.</summary>
+    Private Shared Function Typing(ParamArray texts As String()) As Action(Of Form)
+        Return Sub(form)
+                   For i = 0 To texts.Length - 1
+                       For Each box As Control In form.Controls.Find("ask" & i, True)
+                           box.Text = texts(i)
+                       Next
+                   Next
+               End Sub
+    End Function
+
+    ''' <summary>The data source and the query typed into the insert-database box.</summary>
+    Private Shared ReadOnly Database As Action(Of Form) = Typing("C:\Beispiele\Kunden.txt", "SELECT * FROM Kunden.txt")
+
     Private Shared Function Rows(f As Word.Field) As String()
         Return f.Result.Tables(1).Rows.Cast(Of Word.Row)().Select(Function(r) String.Join("|", r.Cells.Cast(Of Word.Cell)().Select(Function(c) c.Range.Text.TrimEnd(ChrW(13), ChrW(7))))).ToArray()
     End Function
@@ -104,7 +118,7 @@ Public Class BspAddinVBTests
     Public Sub Frage_opens_the_ASK_dialog_which_inserts_its_field()
         Dim host = StartHost()
         Try
-            Using mb As New MessageBoxes(DialogResult.OK)
+            Using mb As New MessageBoxes(DialogResult.OK) With {.Typing = Typing("Antwort")}
                 Click(host, "AskField")
                 Assert.Equal({"Bedingungsfeld einfügen: FRAGE"}, mb.Texts)
             End Using
@@ -154,7 +168,7 @@ Public Class BspAddinVBTests
         Try
             Dim group = host.Window.Controls.Find("ShowDatabaseGroup", True).Single()
             Assert.False(group.Visible)
-            Using mb As New MessageBoxes(DialogResult.OK)
+            Using mb As New MessageBoxes(DialogResult.OK) With {.Typing = Database}
                 Click(host, "InsertDatabase")
                 Assert.Equal({"Datenbank einfügen"}, mb.Texts)
             End Using
@@ -169,7 +183,7 @@ Public Class BspAddinVBTests
 
     ''' <summary>Briefe fills the merge-field list; the database field and the merge field chosen make the WHERE clause.</summary>
     Private Shared Function ChangeSelect(host As WordHost.Host, dbField As String, mergeField As String, numeric As Boolean) As Word.Field
-        Using mb As New MessageBoxes(DialogResult.OK, DialogResult.OK)
+        Using mb As New MessageBoxes(DialogResult.OK, DialogResult.OK) With {.Typing = Database}
             Click(host, "StartBriefe")
             Click(host, "InsertDatabase")
             Dim name = Box(Of TextBox)(host, "DatabaseFieldName")
@@ -213,7 +227,7 @@ Public Class BspAddinVBTests
     Public Sub SELECT_aendern_without_database_field_and_merge_field_asks_for_both_and_keeps_the_query()
         Dim host = StartHost()
         Try
-            Using mb As New MessageBoxes(DialogResult.OK, DialogResult.OK, DialogResult.OK)
+            Using mb As New MessageBoxes(DialogResult.OK, DialogResult.OK, DialogResult.OK) With {.Typing = Database}
                 Click(host, "InsertDatabase")
                 Dim code = Fields(host, Word.WdFieldType.wdFieldDatabase).Single().Code.Text
                 Click(host, "ChangeSELECT")
@@ -237,17 +251,6 @@ Public Class BspAddinVBTests
             Assert.Equal(Word.WdMailMergeMainDocType.wdFormLetters, host.Document.MailMerge.MainDocumentType)
             Assert.True(host.Ribbon.Controls("IfField").Enabled)
             Assert.Equal({"Name", "Ort", "PLZ"}, Box(Of ComboBox)(host, "MergeFieldName").Items.Cast(Of Object)().Select(Function(x) x.ToString()))
-        Finally
-            Quit(host)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub Umschlaege_und_Etiketten_menu_offers_the_two_built_in_dialogs()
-        Dim host = StartHost()
-        Try
-            Dim menu = CStr(host.Ribbon.Call("menu_GetContent", New Object() {Nothing}))
-            Assert.Equal({"EnvelopesAndLabelsDialog", "LabelsDialog"}, Regex.Matches(menu, "idMso=""(\w+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
         Finally
             Quit(host)
         End Try

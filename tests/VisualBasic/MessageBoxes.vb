@@ -13,6 +13,8 @@ Public NotInheritable Class MessageBoxes
     Private ReadOnly timer As New Timer With {.Interval = 50}
     Private ReadOnly answers As Queue(Of DialogResult)
     Public ReadOnly Texts As New List(Of String)
+    ''' <summary>Runs on each dialog before it is closed: what a person types into it.</summary>
+    Public Property Typing As Action(Of Form)
 
     Public Sub New(ParamArray answers As DialogResult())
         Me.answers = New Queue(Of DialogResult)(answers)
@@ -24,6 +26,7 @@ Public NotInheritable Class MessageBoxes
         For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not form.Modal Then Continue For
             Texts.Add(TextOf(form))
+            If Typing IsNot Nothing Then Typing.Invoke(form)
             form.DialogResult = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
         Next
     End Sub
