@@ -41,10 +41,10 @@ namespace Microsoft.Office.Interop.Word
     public enum WdSaveOptions { wdDoNotSaveChanges = 0, wdSaveChanges = -1, wdPromptToSaveChanges = -2 }
     public enum WdWindowState { wdWindowStateNormal = 0, wdWindowStateMaximize = 1, wdWindowStateMinimize = 2 }
     public enum WdCollapseDirection { wdCollapseEnd = 0, wdCollapseStart = 1 }
-    public enum WdUnits { wdCharacter = 1, wdWord = 2, wdSentence = 3, wdParagraph = 4, wdLine = 5, wdStory = 6, wdCell = 12, wdColumn = 9, wdRow = 10, wdTable = 15 }
-    public enum WdInformation { wdWithInTable = 12, wdStartOfRangeRowNumber = 13, wdEndOfRangeRowNumber = 14, wdStartOfRangeColumnNumber = 16, wdEndOfRangeColumnNumber = 17 }
+    public enum WdUnits { wdCharacter = 1, wdParagraph = 4, wdRow = 10 }
+    public enum WdInformation { wdWithInTable = 12 }
     public enum WdConstants { wdUndefined = 9999999, wdToggle = 9999998, wdForward = 1073741823, wdBackward = -1073741823 }
-    public enum WdStoryType { wdMainTextStory = 1, wdFootnotesStory = 2, wdEndnotesStory = 3, wdCommentsStory = 4, wdTextFrameStory = 5, wdEvenPagesHeaderStory = 6, wdPrimaryHeaderStory = 7, wdEvenPagesFooterStory = 8, wdPrimaryFooterStory = 9, wdFirstPageHeaderStory = 10, wdFirstPageFooterStory = 11 }
+    public enum WdStoryType { wdMainTextStory = 1, wdTextFrameStory = 5, wdEvenPagesHeaderStory = 6, wdPrimaryHeaderStory = 7, wdEvenPagesFooterStory = 8, wdPrimaryFooterStory = 9, wdFirstPageHeaderStory = 10, wdFirstPageFooterStory = 11 }
     public enum WdParagraphAlignment { wdAlignParagraphLeft = 0, wdAlignParagraphCenter = 1, wdAlignParagraphRight = 2, wdAlignParagraphJustify = 3 }
 
     /// <summary>Other areas hook into reading, saving and the window here (see the top of this file).</summary>
@@ -662,23 +662,10 @@ namespace Microsoft.Office.Interop.Word
             return moved;
         }
 
+        /// <summary>Whether the range starts in a table (wdWithInTable, what the programs ask).</summary>
         public object get_Information(WdInformation Type)
         {
-            var t = story.TableAt(start);
-            switch (Type)
-            {
-                case WdInformation.wdWithInTable: return t != null;
-                case WdInformation.wdStartOfRangeRowNumber: case WdInformation.wdEndOfRangeRowNumber:
-                    {
-                        int pos = Type == WdInformation.wdStartOfRangeRowNumber ? start : Math.Max(start, end - 1);
-                        var c = story.TableAt(pos)?.CellAt(pos); return c != null ? c.RowIndex : -1;
-                    }
-                case WdInformation.wdStartOfRangeColumnNumber: case WdInformation.wdEndOfRangeColumnNumber:
-                    {
-                        int pos = Type == WdInformation.wdStartOfRangeColumnNumber ? start : Math.Max(start, end - 1);
-                        var c = story.TableAt(pos)?.CellAt(pos); return c != null ? c.ColumnIndex : -1;
-                    }
-            }
+            if (Type == WdInformation.wdWithInTable) return story.TableAt(start) != null;
             throw Wd.Error("Information " + Type + " is not kept by this stand-in.");
         }
 
@@ -1482,13 +1469,9 @@ namespace Microsoft.Office.Interop.Word
 // floating shape keeps an anchor in the paragraph it was added to. The Word window lists both.
 namespace Microsoft.Office.Interop.Word
 {
-    public enum WdOLEVerb { wdOLEVerbPrimary = 0, wdOLEVerbShow = -1, wdOLEVerbOpen = -2, wdOLEVerbHide = -3 }
+    public enum WdOLEVerb { wdOLEVerbPrimary = 0 }
 
-    public enum WdLineSpacing
-    {
-        wdLineSpaceSingle = 0, wdLineSpace1pt5 = 1, wdLineSpaceDouble = 2,
-        wdLineSpaceAtLeast = 3, wdLineSpaceExactly = 4, wdLineSpaceMultiple = 5
-    }
+    public enum WdLineSpacing { wdLineSpaceSingle = 0, wdLineSpaceAtLeast = 3 }
 
     public partial class ParagraphFormat
     {
@@ -1770,7 +1753,7 @@ namespace Microsoft.Office.Interop.Word
 // customization's actions pane, the window's view type and the WindowSelectionChange event.
 namespace Microsoft.Office.Interop.Word
 {
-    public enum WdViewType { wdNormalView = 1, wdOutlineView = 2, wdPrintView = 3, wdPrintPreview = 4, wdMasterView = 5, wdWebView = 6, wdReadingView = 7 }
+    public enum WdViewType { wdPrintView = 3 }
 
     public delegate void ApplicationEvents4_WindowSelectionChangeEventHandler(Selection Sel);
 
@@ -2499,8 +2482,8 @@ namespace Microsoft.Office.Interop.Word
 // Options, AutomationSecurity and the WordBasic object with FileNameInfo$ (reached by reflection).
 namespace Microsoft.Office.Interop.Word
 {
-    public enum WdFindWrap { wdFindStop = 0, wdFindContinue = 1, wdFindAsk = 2 }
-    public enum WdReplace { wdReplaceNone = 0, wdReplaceOne = 1, wdReplaceAll = 2 }
+    public enum WdFindWrap { wdFindStop = 0, wdFindContinue = 1 }
+    public enum WdReplace { wdReplaceNone = 0, wdReplaceAll = 2 }
 
     public partial class Range
     {
@@ -3012,31 +2995,23 @@ namespace Microsoft.Office.Interop.Word
 {
     public enum WdStyleType { wdStyleTypeParagraph = 1, wdStyleTypeCharacter = 2, wdStyleTypeTable = 3, wdStyleTypeList = 4 }
     public enum WdProtectionType { wdNoProtection = -1, wdAllowOnlyRevisions = 0, wdAllowOnlyComments = 1, wdAllowOnlyFormFields = 2, wdAllowOnlyReading = 3 }
-    public enum WdTaskPanes { wdTaskPaneFormatting = 0, wdTaskPaneRevealFormatting = 1, wdTaskPaneMailMerge = 2, wdTaskPaneDocumentProtection = 6, wdTaskPaneDocumentActions = 7, wdTaskPaneApplyStyles = 17 }
-    public enum WdListLevelAlignment { wdListLevelAlignLeft = 0, wdListLevelAlignCenter = 1, wdListLevelAlignRight = 2 }
-    public enum WdListNumberStyle
-    {
-        wdListNumberStyleArabic = 0, wdListNumberStyleUppercaseRoman = 1, wdListNumberStyleLowercaseRoman = 2,
-        wdListNumberStyleUppercaseLetter = 3, wdListNumberStyleLowercaseLetter = 4, wdListNumberStyleBullet = 23, wdListNumberStyleNone = 255
-    }
-    public enum WdTrailingCharacter { wdTrailingTab = 0, wdTrailingSpace = 1, wdTrailingNone = 2 }
-    public enum WdBreakType
-    {
-        wdSectionBreakNextPage = 2, wdSectionBreakContinuous = 3, wdSectionBreakEvenPage = 4, wdSectionBreakOddPage = 5,
-        wdLineBreak = 6, wdPageBreak = 7, wdColumnBreak = 8
-    }
+    public enum WdTaskPanes { wdTaskPaneFormatting = 0, wdTaskPaneDocumentActions = 7 }
+    public enum WdListLevelAlignment { wdListLevelAlignLeft = 0 }
+    public enum WdListNumberStyle { wdListNumberStyleArabic = 0, wdListNumberStyleNone = 255 }
+    public enum WdTrailingCharacter { wdTrailingTab = 0 }
+    public enum WdBreakType { wdSectionBreakNextPage = 2, wdPageBreak = 7 }
     public enum WdHeaderFooterIndex { wdHeaderFooterPrimary = 1, wdHeaderFooterFirstPage = 2, wdHeaderFooterEvenPages = 3 }
-    public enum WdPaperSize { wdPaperLetter = 2, wdPaperLegal = 4, wdPaperA3 = 6, wdPaperA4 = 7, wdPaperA5 = 9, wdPaperCustom = 41 }
-    public enum WdOrientation { wdOrientPortrait = 0, wdOrientLandscape = 1 }
+    public enum WdPaperSize { wdPaperA4 = 7 }
+    public enum WdOrientation { wdOrientPortrait = 0 }
     public enum WdFieldType
     {
         wdFieldEmpty = -1, wdFieldSet = 6, wdFieldIf = 7, wdFieldAsk = 38, wdFieldFillIn = 39, wdFieldNext = 41, wdFieldMergeRec = 44,
         wdFieldMergeSeq = 75, wdFieldDatabase = 78, wdFieldIndex = 8, wdFieldNumPages = 26, wdFieldPage = 33, wdFieldMergeField = 59,
         wdFieldFormTextInput = 70, wdFieldFormCheckBox = 71, wdFieldFormDropDown = 83
     }
-    public enum WdWrapType { wdWrapSquare = 0, wdWrapTight = 1, wdWrapThrough = 2, wdWrapNone = 3, wdWrapFront = 3, wdWrapTopBottom = 4, wdWrapBehind = 5, wdWrapInline = 7 }
-    public enum WdRelativeHorizontalPosition { wdRelativeHorizontalPositionMargin = 0, wdRelativeHorizontalPositionPage = 1, wdRelativeHorizontalPositionColumn = 2, wdRelativeHorizontalPositionCharacter = 3 }
-    public enum WdRelativeVerticalPosition { wdRelativeVerticalPositionMargin = 0, wdRelativeVerticalPositionPage = 1, wdRelativeVerticalPositionParagraph = 2, wdRelativeVerticalPositionLine = 3 }
+    public enum WdWrapType { wdWrapSquare = 0, wdWrapFront = 3 }
+    public enum WdRelativeHorizontalPosition { wdRelativeHorizontalPositionColumn = 2 }
+    public enum WdRelativeVerticalPosition { wdRelativeVerticalPositionParagraph = 2 }
 
     public partial class Application
     {
@@ -3786,17 +3761,16 @@ namespace Microsoft.Office.Interop.Word
 // copied; the changes made from one place of the calling program form one step.
 namespace Microsoft.Office.Interop.Word
 {
-    public enum WdSelectionType { wdNoSelection = 0, wdSelectionIP = 1, wdSelectionNormal = 2, wdSelectionFrame = 3, wdSelectionColumn = 4, wdSelectionRow = 5, wdSelectionBlock = 6, wdSelectionInlineShape = 7, wdSelectionShape = 8 }
-    public enum WdDefaultTableBehavior { wdWord8TableBehavior = 0, wdWord9TableBehavior = 1 }
-    public enum WdAutoFitBehavior { wdAutoFitFixed = 0, wdAutoFitContent = 1, wdAutoFitWindow = 2 }
-    public enum WdCellVerticalAlignment { wdCellAlignVerticalTop = 0, wdCellAlignVerticalCenter = 1, wdCellAlignVerticalBottom = 3 }
-    public enum WdRowAlignment { wdAlignRowLeft = 0, wdAlignRowCenter = 1, wdAlignRowRight = 2 }
-    public enum WdLineStyle { wdLineStyleNone = 0, wdLineStyleSingle = 1, wdLineStyleDot = 2, wdLineStyleDashSmallGap = 3, wdLineStyleDashLargeGap = 4, wdLineStyleDashDot = 5, wdLineStyleDouble = 7, wdLineStyleTriple = 8, wdLineStyleThickThinSmallGap = 10 }
-    public enum WdColor { wdColorAutomatic = -16777216, wdColorBlack = 0, wdColorWhite = 16777215, wdColorRed = 255, wdColorYellow = 65535, wdColorBlue = 16711680, wdColorGray05 = 15987699, wdColorGray10 = 15132390, wdColorGray15 = 14277081, wdColorGray25 = 12632256, wdColorGray50 = 8421504 }
-    public enum WdTableFieldSeparator { wdSeparateByParagraphs = 0, wdSeparateByTabs = 1, wdSeparateByCommas = 2, wdSeparateByDefaultListSeparator = 3 }
-    public enum WdAlertLevel { wdAlertsNone = 0, wdAlertsMessageBox = -2, wdAlertsAll = -1 }
-    public enum WdMailMergeMainDocType { wdNotAMergeDocument = -1, wdFormLetters = 0, wdMailingLabels = 1, wdEnvelopes = 2, wdCatalog = 3, wdEMail = 4, wdFax = 5, wdDirectory = 3 }
-    public enum WdMailMergeActiveRecord { wdNoActiveRecord = -1, wdNextRecord = -2, wdPreviousRecord = -3, wdFirstRecord = -4, wdLastRecord = -5 }
+    public enum WdSelectionType { wdSelectionIP = 1, wdSelectionNormal = 2, wdSelectionRow = 5 }
+    public enum WdDefaultTableBehavior { wdWord8TableBehavior = 0 }
+    public enum WdAutoFitBehavior { wdAutoFitFixed = 0, wdAutoFitWindow = 2 }
+    public enum WdCellVerticalAlignment { wdCellAlignVerticalTop = 0, wdCellAlignVerticalCenter = 1 }
+    public enum WdRowAlignment { wdAlignRowLeft = 0, wdAlignRowCenter = 1 }
+    public enum WdLineStyle { wdLineStyleNone = 0, wdLineStyleSingle = 1, wdLineStyleDot = 2, wdLineStyleDouble = 7 }
+    public enum WdColor { wdColorAutomatic = -16777216, wdColorGray25 = 12632256 }
+    public enum WdAlertLevel { wdAlertsAll = -1 }
+    public enum WdMailMergeMainDocType { wdNotAMergeDocument = -1, wdFormLetters = 0, wdMailingLabels = 1, wdEnvelopes = 2, wdCatalog = 3, wdEMail = 4, wdFax = 5 }
+    public enum WdMailMergeActiveRecord { wdNoActiveRecord = -1 }
 
     public partial class Application
     {
