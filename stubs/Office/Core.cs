@@ -204,10 +204,7 @@ namespace Microsoft.Office.Core
     public enum MsoDocProperties
     {
         msoPropertyTypeNumber = 1,
-        msoPropertyTypeBoolean = 2,
-        msoPropertyTypeDate = 3,
-        msoPropertyTypeString = 4,
-        msoPropertyTypeFloat = 5
+        msoPropertyTypeString = 4
     }
 
     /// <summary>A document's custom properties: 1-based by number or by name (case-insensitive, as Office).</summary>
@@ -248,7 +245,7 @@ namespace Microsoft.Office.Core
         }
         public string Name { get; }
         public MsoDocProperties Type { get; }
-        /// <summary>Kept as the property's type: Number an int, Float a double, Boolean, Date, String.</summary>
+        /// <summary>Kept as the property's type: Number an int, String.</summary>
         public object Value
         {
             get { return value; }
@@ -257,9 +254,6 @@ namespace Microsoft.Office.Core
                 switch (Type)
                 {
                     case MsoDocProperties.msoPropertyTypeNumber: this.value = Convert.ToInt32(value); break;
-                    case MsoDocProperties.msoPropertyTypeFloat: this.value = Convert.ToDouble(value); break;
-                    case MsoDocProperties.msoPropertyTypeBoolean: this.value = Convert.ToBoolean(value); break;
-                    case MsoDocProperties.msoPropertyTypeDate: this.value = Convert.ToDateTime(value); break;
                     default: this.value = Convert.ToString(value); break;
                 }
                 owner.Changed();

@@ -983,7 +983,7 @@ namespace Microsoft.Office.Interop.Word
         public string Name { get; }
         /// <summary>The live range the bookmark marks (moves with the text).</summary>
         public Range Range { get; }
-        public int Start { get { return Range.Start; } set { Range.Start = value; } }
+        public int Start => Range.Start;
         public int End { get { return Range.End; } set { Range.End = value; } }
     }
 
