@@ -1385,8 +1385,6 @@ namespace Microsoft.Office.Interop.Word
             var bar = new WinForms.FlowLayoutPanel { Name = "selectionBar", Dock = WinForms.DockStyle.Bottom, AutoSize = true };
             var select = new WinForms.Button { Name = "select", Text = "Markieren", AutoSize = true };
             var type = new WinForms.Button { Name = "type", Text = "Tippen", AutoSize = true };
-            // filled before the first drop-down too: Mono sizes the list before DropDown runs
-            paragraphs.DropDown += (s, e) => ListParagraphs();
             paragraphs.SelectionChangeCommitted += (s, e) => { from.Text = Shown(ParagraphSpan()).Count.ToString(); length.Text = "0"; };
             select.Click += (s, e) =>
             {
