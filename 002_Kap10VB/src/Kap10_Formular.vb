@@ -33,6 +33,12 @@ Public Class Kap10_Formular
                 Marshal.GetActiveObject("Word.Application"), _
                 Word.Application)
             End If
+            ' Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
+            Try
+                Dim strTestPing As String = wdApp.Caption
+            Catch
+                wdApp = Nothing
+            End Try
             If wdApp Is Nothing Then
                 Dim pcs As Process = Process.Start("winword.exe")
                 Dim watch As New Stopwatch
@@ -54,7 +60,7 @@ Public Class Kap10_Formular
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         Finally
-            ' Success depends only on wdApp being set, so a reference kept from an earlier click
+            ' Success depends only on wdApp being set, so a live reference kept from an earlier click
             ' also counts as success.
             If Not wdApp Is Nothing Then
                 ok = True
@@ -86,6 +92,12 @@ Public Class Kap10_Formular
                 wdApp = CType(Runtime.InteropServices.Marshal. _
                 GetActiveObject("Word.Application"), Word.Application)
             End If
+            ' Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
+            Try
+                Dim strTestPing As String = wdApp.Caption
+            Catch
+                wdApp = Nothing
+            End Try
             If wdApp Is Nothing Then
                 ' An instance created through automation starts hidden; the caller makes it
                 ' visible.

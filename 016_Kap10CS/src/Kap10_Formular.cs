@@ -98,8 +98,17 @@ namespace Kap10_CS
           pcs = prcWinWord[0];
           wdApp = (Word.Application)System.Runtime.InteropServices.Marshal.GetActiveObject("Word.Application");
         }
-        // If wdApp is still set from an earlier click, no new process is started and that
-        // reference is reused.
+        // Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
+        try
+        {
+          string strTestPing = wdApp.Caption;
+        }
+        catch
+        {
+          wdApp = null;
+        }
+        // If wdApp is still set from an earlier click and Word still runs, no new process is
+        // started and that reference is reused.
         if (wdApp == null)
         {
           prcOutlook = System.Diagnostics.Process.Start("winword.exe");
@@ -128,8 +137,8 @@ namespace Kap10_CS
       }
       finally
       {
-        // This runs even after an exception, so the method reports success whenever any reference
-        // is held, including one kept from an earlier call.
+        // This runs even after an exception, so the method reports success whenever a reference
+        // is held, including a live one kept from an earlier call.
         if (!(wdApp == null)) blnBeschaffbar = true;
       }
       return blnBeschaffbar;
@@ -147,6 +156,15 @@ namespace Kap10_CS
         {
           pcs = prcWinWord[0];
           wdApp = (Word.Application)System.Runtime.InteropServices.Marshal.GetActiveObject("Word.Application");
+        }
+        // Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
+        try
+        {
+          string strTestPing = wdApp.Caption;
+        }
+        catch
+        {
+          wdApp = null;
         }
         if (wdApp == null)
         {

@@ -47,6 +47,25 @@ namespace Enterprise.Tests
     }
 
     [Fact]
+    public void WordClosedByTheUserIsStartedAnew()
+    {
+      using (var mb = new MessageBoxes())
+      using (var form = new Kap10_Formular())
+      {
+        Click(form, "btnWordStart_2_Click");
+        Word.Application closed = WordOf(form);
+        WordWindows().Single().Close();
+        Click(form, "btnWordStart_1_Click");
+        Assert.Null(WordOf(form));
+        Click(form, "btnWordStart_2_Click");
+        Assert.NotSame(closed, WordOf(form));
+        Assert.Equal(1, WordOf(form).Documents.Count);
+        Assert.DoesNotContain(mb.Texts, t => t.Contains("RPC"));
+        Click(form, "btnWordBeenden_Click");
+      }
+    }
+
+    [Fact]
     public void WordFreigebenDropsTheReferenceAndWordStaysOpen()
     {
       using (var form = new Kap10_Formular())

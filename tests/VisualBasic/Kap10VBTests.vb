@@ -34,6 +34,22 @@ Public Class Kap10VBTests
     End Sub
 
     <Fact>
+    Public Sub Word_closed_by_the_user_is_started_anew()
+        Using mb As New MessageBoxes(), form As New Kap10_Formular
+            Click(form, "btnWordStart_2_Click")
+            Dim closed = WordOf(form)
+            WordWindows().Single().Close()
+            Click(form, "btnWordStart_1_Click")
+            Assert.Null(WordOf(form))
+            Click(form, "btnWordStart_2_Click")
+            Assert.NotSame(closed, WordOf(form))
+            Assert.Equal(1, WordOf(form).Documents.Count)
+            Assert.DoesNotContain(mb.Texts, Function(t) t.Contains("RPC"))
+            Click(form, "btnWordBeenden_Click")
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WordFreigeben_drops_the_reference_and_Word_stays_open()
         Using form As New Kap10_Formular
             Click(form, "btnWordStart_2_Click")
