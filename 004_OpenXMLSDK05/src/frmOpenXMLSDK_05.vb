@@ -139,13 +139,13 @@ Public Class frmOpenXMLSDK_05
 
         '1. DocDefaults (Dokumentstandardformatierung anlegen
         Dim ddDocDefaults As New DocDefaults(
-            New ParagraphPropertiesDefault(New ParagraphPropertiesBaseStyle(
-                   New SpacingBetweenLines() With {.After = ParaAbstandNach},
-                   New Justification() With {.Val = ParaAusrichtung})),
             New RunPropertiesDefault(New RunPropertiesBaseStyle(
                    New RunFonts() With {.Ascii = Schriftart},
                    New FontSize() With {.Val = Schriftgroesse},
-                   New Languages() With {.Val = Sprache}))
+                   New Languages() With {.Val = Sprache})),
+            New ParagraphPropertiesDefault(New ParagraphPropertiesBaseStyle(
+                   New SpacingBetweenLines() With {.After = ParaAbstandNach},
+                   New Justification() With {.Val = ParaAusrichtung}))
             )
 
         '2. DocDefaults im Format anfügen
@@ -197,13 +197,13 @@ Public Class frmOpenXMLSDK_05
             New BasedOn() With {.Val = "Standard"},
             New StyleParagraphProperties(
                 New SpacingBetweenLines() With {.Before = ParaAbstandVor},
-                New OutlineLevel() With {.Val = GliederungsEbene},
-                New Justification() With {.Val = ParaAusrichtung}
+                New Justification() With {.Val = ParaAusrichtung},
+                New OutlineLevel() With {.Val = GliederungsEbene}
                 ),
             New StyleRunProperties(
                 New RunFonts() With {.Ascii = Schriftart},
-                New FontSize() With {.Val = Schriftgroesse},
-                New Bold() With {.Val = True})
+                New Bold() With {.Val = True},
+                New FontSize() With {.Val = Schriftgroesse})
             ) With {.StyleId = "berschrift1", .Type = StyleType}
 
         '2. FV im Format anfügen
@@ -299,7 +299,8 @@ Public Class frmOpenXMLSDK_05
                         Absatz.InsertAt(selParagProp, 0)
                     Else
                         selStyleId = New ParagraphStyleId With {.Val = sFormatvorlagenName}
-                        selParagProp.Append(selStyleId)
+                        ' The style id must be the first of the paragraph properties.
+                        selParagProp.PrependChild(selStyleId)
                     End If
 
                 End If
@@ -364,7 +365,8 @@ Public Class frmOpenXMLSDK_05
                         Absatz.InsertAt(selParagProp, 0)
                     Else
                         selStyleId = New ParagraphStyleId With {.Val = sFormatvorlagenName}
-                        selParagProp.Append(selStyleId)
+                        ' The style id must be the first of the paragraph properties.
+                        selParagProp.PrependChild(selStyleId)
                     End If
 
                 End If

@@ -25,6 +25,13 @@ Public Class OpenXMLSDK05Tests
         End Using
     End Function
 
+    ''' <summary>What the Open XML schema finds wrong in the document (elements out of order, ...).</summary>
+    Private Function SchemaErrors(file As String) As String()
+        Using doc = Open(file)
+            Return New DocumentFormat.OpenXml.Validation.OpenXmlValidator().Validate(doc).Select(Function(e) e.Description).ToArray()
+        End Using
+    End Function
+
     <Fact>
     Public Sub DocDefaults_job_gives_the_document_a_styles_part_with_defaults()
         OpenXmlTestFolder.Click(form, "btnDocDefaults")
@@ -36,6 +43,7 @@ Public Class OpenXMLSDK05Tests
             Assert.Equal(JustificationValues.Both, para.Justification.Val.Value)
             Assert.Equal("60", para.SpacingBetweenLines.After.Value)
         End Using
+        Assert.Empty(SchemaErrors("Beispiel26_01_1.docx"))
     End Sub
 
     <Fact>
@@ -48,6 +56,7 @@ Public Class OpenXMLSDK05Tests
             Assert.Equal({"Absatz-Standardschriftart", "Standard", "berschrift1", "berschrift2", "MeinTitel"}, styles.Select(Function(s) s.StyleId.Value))
             Assert.Equal("berschrift1", styles.Single(Function(s) s.StyleId = "berschrift2").BasedOn.Val.Value)
         End Using
+        Assert.Empty(SchemaErrors("Beispiel26_01_1_Resultat.docx"))
     End Sub
 
     <Fact>
@@ -56,6 +65,7 @@ Public Class OpenXMLSDK05Tests
         Dim lang = Paragraphs("Beispiel26_02_Resultat_1 - Kopie.docx")(1).Split("|"c)(1)
         Assert.Equal({"berschrift1|Einleitung", "|" & lang, "berschrift1|Kapitel 1", "|Bild 1: Aufbau", "|" & lang,
                       "berschrift1|Zusammenfassung", "|x", "|" & lang}, Paragraphs("Beispiel26_02_Resultat_1 - Kopie.docx"))
+        Assert.Empty(SchemaErrors("Beispiel26_02_Resultat_1 - Kopie.docx"))
     End Sub
 
     <Fact>
@@ -65,5 +75,6 @@ Public Class OpenXMLSDK05Tests
         Assert.Equal({"berschrift1|Einleitung", "berschrift1|Ergebnis", "|Ein Absatz ohne Tags.", "Standard|Anhang"},
                      absaetze.Where(Function(a) a.Length < 40))
         Assert.Equal(5, absaetze.Length)
+        Assert.Empty(SchemaErrors("Beispiel26_03_1.docx"))
     End Sub
 End Class
