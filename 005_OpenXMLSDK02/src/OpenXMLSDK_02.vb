@@ -24,56 +24,67 @@ Public Class OpenXMLSDK_02
         txtMeldungen.Text = meldung
 
         'Quell- und Zieldokument öffnen
-        Using pkgSource As WordprocessingDocument = WordprocessingDocument.Open(sPfadQuelle, False)
+        Try
+            Using pkgSource As WordprocessingDocument = WordprocessingDocument.Open(sPfadQuelle, False)
 
-            'Quelle prüfen, ob es überhaupt als Quelle für den Kopiervorgang verwendet werden kann.
-            If pkgSource.DocumentType <> WordprocessingDocumentType.MacroEnabledDocument And pkgSource.DocumentType <> WordprocessingDocumentType.MacroEnabledTemplate Then
-                txtMeldungen.Text = "Das Quelle-Dokument enthält keine Makros. Es ist keine *.docm oder *.dotm Datei."
-                Exit Sub  ' Sub verlassen, da Quelle keine Makros enthält, weil kein korrekter Dokumenttyp angegeben ist.
-            End If
-
-            'Vorbereitung: Hole RibbonPart, Vba und RibbonBackStage der Quelle
-            Dim ribbonExtensibilityPartQuelle As RibbonExtensibilityPart = pkgSource.RibbonExtensibilityPart
-            Dim ribbonAndBackstageCustomizationsPartQuelle As RibbonAndBackstageCustomizationsPart = pkgSource.RibbonAndBackstageCustomizationsPart
-            Dim MainDocumentPartQuelle As MainDocumentPart = pkgSource.MainDocumentPart
-            Dim VbaProjectPartQuelle As VbaProjectPart = MainDocumentPartQuelle.VbaProjectPart
-
-            'Vorbereitung: Zieldokument erstmal die Erlaubnis geben, Makros zu speichern.
-            'Dieser Zustand wird aber nur gespeichert, wenn eine Makrokopie wirklich stattfindet!
-            Using pkgTarget As WordprocessingDocument = WordprocessingDocument.Open(sPfadZiel, True)
-
-                ' DokTyp keeps the type from before FuerMakrosBefaehigen runs, so
-                ' DateiEndungAnpassen can still tell a document from a template. For example,
-                ' Document leads to "docm".
-                DokTyp = pkgTarget.DocumentType
-                weitermachenMitMakro = FuerMakrosBefaehigen(pkgTarget, DokTyp)
-
-                'falls noch kein Ribbon für 2007 in der Quelle gab... vergiss es... aber nicht bei 2010, vielleicht nur da
-                If Not (ribbonExtensibilityPartQuelle Is Nothing) Then
-                    ' Cancel in a helper returns False and leaves this Sub at once. Later parts
-                    ' are not copied, no rename happens, and the success text at the end is not
-                    ' shown. The order ribbon 2007, ribbon 2010, VBA decides which parts have
-                    ' already been fed into the target at that point.
-                    If Ribbon2007Ersetzen(pkgTarget, ribbonExtensibilityPartQuelle) = False Then Exit Sub 'abbrechen, falls der Benutzer das so will
+                'Quelle prüfen, ob es überhaupt als Quelle für den Kopiervorgang verwendet werden kann.
+                If pkgSource.DocumentType <> WordprocessingDocumentType.MacroEnabledDocument And pkgSource.DocumentType <> WordprocessingDocumentType.MacroEnabledTemplate Then
+                    txtMeldungen.Text = "Das Quelle-Dokument enthält keine Makros. Es ist keine *.docm oder *.dotm Datei."
+                    Exit Sub  ' Sub verlassen, da Quelle keine Makros enthält, weil kein korrekter Dokumenttyp angegeben ist.
                 End If
 
-                If Not (ribbonAndBackstageCustomizationsPartQuelle Is Nothing) Then
-                    If Ribbon2010Ersetzen(pkgTarget, ribbonAndBackstageCustomizationsPartQuelle) = False Then Exit Sub 'abbrechen, falls der Benutzer das so will
-                End If
+                'Vorbereitung: Hole RibbonPart, Vba und RibbonBackStage der Quelle
+                Dim ribbonExtensibilityPartQuelle As RibbonExtensibilityPart = pkgSource.RibbonExtensibilityPart
+                Dim ribbonAndBackstageCustomizationsPartQuelle As RibbonAndBackstageCustomizationsPart = pkgSource.RibbonAndBackstageCustomizationsPart
+                Dim MainDocumentPartQuelle As MainDocumentPart = pkgSource.MainDocumentPart
+                Dim VbaProjectPartQuelle As VbaProjectPart = MainDocumentPartQuelle.VbaProjectPart
 
-                If Not (VbaProjectPartQuelle Is Nothing) Then
-                    If VbaProjectErsetzen(pkgTarget, VbaProjectPartQuelle) = False Then Exit Sub 'abbrechen, falls der Benutzer das so will
-                End If
+                'Vorbereitung: Zieldokument erstmal die Erlaubnis geben, Makros zu speichern.
+                'Dieser Zustand wird aber nur gespeichert, wenn eine Makrokopie wirklich stattfindet!
+                ' The target is changed in memory and written back only at the end, so a cancel leaves
+                ' the file as it was.
+                Dim zielDaten As New MemoryStream()
+                Dim zielBytes As Byte() = File.ReadAllBytes(sPfadZiel)
+                zielDaten.Write(zielBytes, 0, zielBytes.Length)
+                Using pkgTarget As WordprocessingDocument = WordprocessingDocument.Open(zielDaten, True)
 
-            End Using 'Zieldokument abschließen
+                    ' DokTyp keeps the type from before FuerMakrosBefaehigen runs, so
+                    ' DateiEndungAnpassen can still tell a document from a template. For example,
+                    ' Document leads to "docm".
+                    DokTyp = pkgTarget.DocumentType
+                    weitermachenMitMakro = FuerMakrosBefaehigen(pkgTarget, DokTyp)
 
-        End Using 'Quelldokument abschließen
+                    'falls noch kein Ribbon für 2007 in der Quelle gab... vergiss es... aber nicht bei 2010, vielleicht nur da
+                    If Not (ribbonExtensibilityPartQuelle Is Nothing) Then
+                        ' Cancel in a helper returns False and leaves this Sub at once. Later parts
+                        ' are not copied, the target is not written back, no rename happens, and the
+                        ' success text at the end is not shown.
+                        If Ribbon2007Ersetzen(pkgTarget, ribbonExtensibilityPartQuelle) = False Then Exit Sub 'abbrechen, falls der Benutzer das so will
+                    End If
 
-        'Dateiendung nur anpassen, wenn der Dokumenttyp geändert und die Datei bearbeitet wurde.
-        If weitermachenMitMakro = False And dateiWurdeBearbeitet = True Then
+                    If Not (ribbonAndBackstageCustomizationsPartQuelle Is Nothing) Then
+                        If Ribbon2010Ersetzen(pkgTarget, ribbonAndBackstageCustomizationsPartQuelle) = False Then Exit Sub 'abbrechen, falls der Benutzer das so will
+                    End If
+
+                    If Not (VbaProjectPartQuelle Is Nothing) Then
+                        If VbaProjectErsetzen(pkgTarget, VbaProjectPartQuelle) = False Then Exit Sub 'abbrechen, falls der Benutzer das so will
+                    End If
+
+                End Using 'Zieldokument abschließen
+                File.WriteAllBytes(sPfadZiel, zielDaten.ToArray())
+
+            End Using 'Quelldokument abschließen
+        Catch ex As Exception
+            ' An empty or wrong path, or a file that is no Word document, cannot be opened.
+            txtMeldungen.Text = "Die Bearbeitung des Dokuments ist fehlgeschlagen: " + ex.Message
+            Exit Sub
+        End Try
+
+        'Dateiendung nur anpassen, wenn der Dokumenttyp geändert wurde.
+        If weitermachenMitMakro = False Then
             ' This runs only after both Using blocks have closed the packages, because the target
-            ' file cannot be moved while it is still open. A No answer on any prompt clears
-            ' dateiWurdeBearbeitet, which keeps the old extension.
+            ' file cannot be moved while it is still open. A No answer on a prompt keeps that part
+            ' only: the target was saved macro-enabled all the same, so it gets the new extension.
             DateiEndungAnpassen(DokTyp, sPfadZiel)
         End If
 
@@ -106,8 +117,7 @@ Public Class OpenXMLSDK_02
                     ribbonExtensibilityPartZiel.FeedData(partQuelle.GetStream())
                     meldung = meldung + "Das 2007 Menüband wurde ersetzt. "
                 Case System.Windows.Forms.DialogResult.No
-                    ' No keeps the existing target part and clears dateiWurdeBearbeitet, which
-                    ' also stops the later extension change.
+                    ' No keeps the existing target part and clears dateiWurdeBearbeitet.
                     dateiWurdeBearbeitet = False
                     meldung = meldung + "Das 2007 Menüband wurde auf Wunsch des Benutzers nicht ersetzt. "
                 Case System.Windows.Forms.DialogResult.Cancel
@@ -317,7 +327,7 @@ Public Class OpenXMLSDK_02
             .InitialDirectory = startPfad
             .Filter = "Word Dokumente (*.docx;*.docm;*.dotx;*.dotm)|*.docx;*.docm;*.dotx;*.dotm|" +
                       "Excel Arbeitsmappen (*.xlsx;*.xlsm;*.xltx;*.xltm)|*.xlsx;*.xlsm;*.xltx;*.xltm|" +
-                      "PowerPoint Präsentationen (*.pptx;*.pptm*;.potx*;.potm)|*.pptx*;.pptm*;.potx*;.potm"
+                      "PowerPoint Präsentationen (*.pptx;*.pptm;*.potx;*.potm)|*.pptx;*.pptm;*.potx;*.potm"
 
             ' Any result other than Cancel counts as a choice. An empty string signals that
             ' nothing was chosen, which the callers test by length.

@@ -125,11 +125,28 @@ Public Class OpenXMLSDK02Tests
     End Sub
 
     <Fact>
-    Public Sub Cancel_stops_the_copy_and_keeps_what_was_replaced_before()
-        Dim source = Parts("Quelle.docm"), old = Parts("ZielMitTeilen.docm")
+    Public Sub Cancel_stops_the_copy_and_leaves_the_target_as_it_was()
+        Dim before = IO.File.ReadAllBytes(Path.Combine(work, "ZielMitTeilen.docm"))
         Assert.Equal(2, Copy("Quelle.docm", "ZielMitTeilen.docm", DialogResult.Yes, DialogResult.Cancel).Count)
-        Assert.Equal({old(0), source(1), old(2), old(3), old(4)}, Parts("ZielMitTeilen.docm"))
+        Assert.Equal(before, IO.File.ReadAllBytes(Path.Combine(work, "ZielMitTeilen.docm")))
         Assert.Equal("Der Vorgang wurde abgebrochen, weil das 2010 Menüband nicht ersetzt werden sollte. ", Meldungen)
+    End Sub
+
+    <Fact>
+    Public Sub No_on_a_plain_target_keeps_its_ribbon_and_still_makes_it_a_docm()
+        Using doc = WordprocessingDocument.Open(Path.Combine(work, "Ziel.docx"), True), other = WordprocessingDocument.Open(Path.Combine(work, "ZielMitTeilen.docm"), False)
+            doc.AddRibbonExtensibilityPart().FeedData(other.RibbonExtensibilityPart.GetStream())
+        End Using
+        Dim source = Parts("Quelle.docm"), old = Parts("Ziel.docx")
+        Assert.Single(Copy("Quelle.docm", "Ziel.docx", DialogResult.No))
+        Assert.False(IO.File.Exists(Path.Combine(work, "Ziel.docx")))
+        Assert.Equal({source(0), old(1), source(2), source(3), source(4)}, Parts("Ziel.docm"))
+    End Sub
+
+    <Fact>
+    Public Sub Copy_with_empty_paths_reports_the_error()
+        Ctl(Of Button)("btnTeileKopieren").PerformClick()
+        Assert.StartsWith("Die Bearbeitung des Dokuments ist fehlgeschlagen: ", Meldungen)
     End Sub
 
     <Fact>
