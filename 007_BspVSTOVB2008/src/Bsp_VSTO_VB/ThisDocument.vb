@@ -304,6 +304,8 @@ Partial Public NotInheritable Class ThisDocument
 
 #Region "Dokumenten Events"
     Private Sub ThisDocument_Startup(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Startup
+        ' Whether the global Normal template had unsaved changes before the startup touched it.
+        Dim normalGespeichert As Boolean = Me.ThisApplication.NormalTemplate.Saved
         'Kundendaten aus XML laden
         Try
             kundenDaten = New KundenListe
@@ -335,7 +337,7 @@ Partial Public NotInheritable Class ThisDocument
         'Zwischenspeicher für die Textmarken belegen, falls das Dokument neu angelegt wird
         InitializeDataCache()
 
-        Me.ThisApplication.NormalTemplate.Saved = True
+        If normalGespeichert Then Me.ThisApplication.NormalTemplate.Saved = True
 
     End Sub
 
@@ -461,6 +463,8 @@ Partial Public NotInheritable Class ThisDocument
                 AufgabenbereichNeuEingebunden = AufgabenbereichInitialisieren()
 
             End If
+            ' If initialisation failed before tp was set, it has shown its message: no pane.
+            If tp Is Nothing Then Return
 
             ' A freshly set up pane is not toggled, so that the first click does not hide it
             ' again.
@@ -595,8 +599,9 @@ Partial Public NotInheritable Class ThisDocument
     Private Sub bkmDeselect(ByVal sender As Object, ByVal e As Microsoft.Office.Tools.Word.SelectionEventArgs) Handles bkmAdresse.Deselected, bkmAnrede.Deselected, bkmBetreff.Deselected, bkmEmpfänger.Deselected, bkmLand.Deselected, bkmOrt.Deselected, bkmPLZ.Deselected, bkmRegion.Deselected
 
 
-        ' The bookmark left last time is shortened by one character at its end.
-        Me.deselectedBkm.End = Me.deselectedBkm.End - 1
+        ' The bookmark left last time is shortened by one character at its end (none when the
+        ' selection leaves a bookmark before any was entered).
+        If Me.deselectedBkm IsNot Nothing Then Me.deselectedBkm.End = Me.deselectedBkm.End - 1
 
         ' If the select event ran first, the newly selected bookmark becomes the one to shorten
         ' next time and both flags are reset; otherwise the deselect is only recorded as having

@@ -262,6 +262,8 @@ namespace Bsp_VSTO_VB2008
 
         private void ThisDocument_Startup(object sender, System.EventArgs e)
         {
+            // Speicherzustand der globalen Vorlage vor dem Start merken
+            bool normalGespeichert = this.ThisApplication.NormalTemplate.Saved;
             try
             {
                 // KundenDaten aus den XML-Datei laden
@@ -289,7 +291,8 @@ namespace Bsp_VSTO_VB2008
             
             this.InitializeDataCache();
 
-            this.ThisApplication.NormalTemplate.Saved = true;
+            if (normalGespeichert)
+                this.ThisApplication.NormalTemplate.Saved = true;
         }
 
         private void ThisDocument_Shutdown(object sender, System.EventArgs e)
@@ -335,6 +338,10 @@ namespace Bsp_VSTO_VB2008
                 // die Vorlage vorbereiten (Steuerelemente einfügen, Vorlage speichern)
                 if (ap == null || tp == null)
                     VorlageGespeichert = this.AufgabenbereichInitialisieren();
+
+                // Einrichten fehlgeschlagen (Meldung gezeigt): kein Aufgabenbereich
+                if (tp == null)
+                    return;
 
                 // Aufgabenbereich anzeigen (ohne zu speichern)
                 tp.Visible = true;

@@ -32,6 +32,8 @@ Partial Public NotInheritable Class ThisDocument
     Public CachedBetreff As String
 
     Private Sub ThisDocument_Startup(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Startup
+        ' Whether the global Normal template had unsaved changes before the startup touched it.
+        Dim normalGespeichert As Boolean = Me.ThisApplication.NormalTemplate.Saved
         'Kundendaten aus XML laden
         Try
             'Datenklasse instanzieren
@@ -65,7 +67,8 @@ Partial Public NotInheritable Class ThisDocument
         InitializeDataCache()
 
         'Setzt alle neuen geöffneten Normal.dot Dokumente zunächst auf gespeichert
-        Me.ThisApplication.NormalTemplate.Saved = True
+        ' (only if Normal was saved before: the user's own pending changes keep Word's prompt)
+        If normalGespeichert Then Me.ThisApplication.NormalTemplate.Saved = True
 
     End Sub
 
@@ -111,8 +114,8 @@ Partial Public NotInheritable Class ThisDocument
                 blnCloseApp = AufgabenbereichInitialisieren()
             End If
 
-            ' If initialisation failed before tp was set, this throws and the catch below shows
-            ' the message.
+            ' If initialisation failed before tp was set, it has shown its message: no pane.
+            If tp Is Nothing Then Return
             tp.Visible = True
 
             'Benötigt das sonst geschlossene OfficeAddIn schreibt alles in eine dreckige Datei namens Book1 in Excel 2010
