@@ -200,6 +200,8 @@ selectedID As String, selectedIndex As Integer)
             farbStr = ""
 
             endST = endST.Substring(0, posEndST)
+            ' A query rewritten before already has a WHERE clause: the new one replaces it.
+            If endST.Contains(" WHERE [") Then endST = endST.Remove(endST.IndexOf(" WHERE ["))
             ' Text values need single quotes in the WHERE clause. Numeric values are compared
             ' without them.
             If Not isNumerisch Then
@@ -223,6 +225,8 @@ selectedID As String, selectedIndex As Integer)
 
             ' Feld aktualisieren
             Dim fldNew As Word.Field = DatabaseField_Holen(rng)
+            ' The new field is the one a further click rewrites; the old one is deleted.
+            fldDB = fldNew
             ' Runs the rewritten query so the table shows the filtered rows.
             fldNew.Update()
         End If

@@ -101,7 +101,8 @@ Public Class IfFieldBauen
         Dim Rueckgabe As String = ""
         Try
             'Zusammensetzen
-            Rueckgabe = "{ If " & Chr(34) & "{ Mergefield " & Me.cboFeldname1.Text & " }" & Chr(34) & " " & VergleichSymbolHolen(Me.cboVergleich.Text) & " " & Chr(34) & Me.txtVergleichenMit.Text & Chr(34) _
+            ' "Ist leer" and "Ist nicht leer" compare with an empty text, whatever the box holds.
+            Rueckgabe = "{ If " & Chr(34) & "{ Mergefield " & Me.cboFeldname1.Text & " }" & Chr(34) & " " & VergleichSymbolHolen(Me.cboVergleich.Text) & " " & Chr(34) & If(Me.cboVergleich.Text.StartsWith("Ist "), "", Me.txtVergleichenMit.Text) & Chr(34) _
                                 & " " & Chr(34) & Me.txtDann.Text & Chr(34) & " " & Chr(34) & Me.txtSonst.Text & Chr(34) & " }"
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -134,10 +135,10 @@ Public Class IfFieldBauen
                 fRückgabe = ">="
 
             Case "Ist leer"
-                fRückgabe = "=''"
+                fRückgabe = "="
 
             Case "Ist nicht leer"
-                fRückgabe = "<>''"
+                fRückgabe = "<>"
 
             Case Else
                 'keine Aktion

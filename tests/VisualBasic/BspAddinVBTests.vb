@@ -152,6 +152,24 @@ Public Class BspAddinVBTests
     End Sub
 
     <Fact>
+    Public Sub Ist_leer_compares_the_merge_field_with_an_empty_text()
+        Dim host = StartHost()
+        Try
+            Click(host, "IfField")
+            Pane(Of ComboBox)(host, "cboFeldname1").SelectedItem = "Ort"
+            Pane(Of ComboBox)(host, "cboVergleich").SelectedItem = "Ist leer"
+            Pane(Of TextBox)(host, "txtDann").Text = "ja"
+            Pane(Of TextBox)(host, "txtSonst").Text = "nein"
+            Pane(Of Button)(host, "btnOK").PerformClick()
+            Dim f = Fields(host, Word.WdFieldType.wdFieldIf).Single()
+            Assert.Equal("If ""{ Mergefield Ort }"" = """" ""ja"" ""nein""", Shown(f.Code.Text))
+            Assert.Equal("nein", f.Result.Text)
+        Finally
+            Quit(host)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Key_binding_macro_opens_the_IF_pane()
         Dim host = StartHost()
         Try
@@ -186,18 +204,23 @@ Public Class BspAddinVBTests
         Using mb As New MessageBoxes(DialogResult.OK, DialogResult.OK) With {.Typing = Database}
             Click(host, "StartBriefe")
             Click(host, "InsertDatabase")
-            Dim name = Box(Of TextBox)(host, "DatabaseFieldName")
-            name.Text = dbField
-            GetType(Control).GetMethod("OnLeave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(name, {EventArgs.Empty})
-            Dim drop = Box(Of ComboBox)(host, "MergeFieldName")
-            drop.SelectedIndex = drop.Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToList().IndexOf(mergeField)
-            GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(drop, {EventArgs.Empty})
-            If numeric Then Click(host, "checkNumerisch")
-            Click(host, "ChangeSELECT")
+            Rewrite(host, dbField, mergeField, numeric)
             Assert.Equal(2, mb.Texts.Count)
         End Using
         Return Fields(host, Word.WdFieldType.wdFieldDatabase).Single()
     End Function
+
+    ''' <summary>A database field typed, a merge field picked, "SELECT ändern" clicked.</summary>
+    Private Shared Sub Rewrite(host As WordHost.Host, dbField As String, mergeField As String, numeric As Boolean)
+        Dim name = Box(Of TextBox)(host, "DatabaseFieldName")
+        name.Text = dbField
+        GetType(Control).GetMethod("OnLeave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(name, {EventArgs.Empty})
+        Dim drop = Box(Of ComboBox)(host, "MergeFieldName")
+        drop.SelectedIndex = drop.Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToList().IndexOf(mergeField)
+        GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(drop, {EventArgs.Empty})
+        If numeric Then Click(host, "checkNumerisch")
+        Click(host, "ChangeSELECT")
+    End Sub
 
     <Fact>
     Public Sub SELECT_aendern_filters_the_table_by_the_merge_field_of_the_record()
@@ -206,6 +229,13 @@ Public Class BspAddinVBTests
             Dim f = ChangeSelect(host, "Ort", "Ort", False)
             Assert.Contains("\s ""SELECT * FROM Kunden.txt WHERE [Ort]='{ Mergefield Ort }'"" \h", Shown(f.Code.Text))
             Assert.Equal({"Name|Ort|PLZ", "Anna Berger|Berlin|10115", "Paul Krüger|Berlin|10247"}, Rows(f))
+            ' a second click rewrites the new query: its WHERE clause is replaced
+            Using New MessageBoxes(DialogResult.OK)
+                Rewrite(host, "Name", "Name", False)
+            End Using
+            f = Fields(host, Word.WdFieldType.wdFieldDatabase).Single()
+            Assert.Contains("\s ""SELECT * FROM Kunden.txt WHERE [Name]='{ Mergefield Name }'"" \h", Shown(f.Code.Text))
+            Assert.Equal({"Name|Ort|PLZ", "Anna Berger|Berlin|10115"}, Rows(f))
         Finally
             Quit(host)
         End Try
