@@ -386,12 +386,13 @@ Public Class frmOpenXMLSDK_04
         Dim sPackageOutput As String = "ExtenernerInhalt.docx"
         Dim sPackageDok As String = "Beispiel25_03_Resultat.docx"
         ' This relationship id links the AltChunk to its import part, so it must not already be in
-        ' use in the main part. A second run on the same saved result already has "ac1".
+        ' use in the main part: "ac1" on the first run, the next number on the same saved result.
         Dim sRelId = "ac1"
 
         Using pkg As WordprocessingDocument = WordprocessingDocument.Open(m_sPaketPfad & sPackageDok, True)
 
             Dim partMainDok = pkg.MainDocumentPart
+            sRelId = "ac" & (partMainDok.AlternativeFormatImportParts.Count() + 1)
             Dim dok = partMainDok.Document
 
             LeerenLetztenAbsatzEntfernen(dok)

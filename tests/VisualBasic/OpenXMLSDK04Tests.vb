@@ -76,6 +76,11 @@ Public Class OpenXMLSDK04Tests
                 Assert.Equal(IO.File.ReadAllBytes(Path.Combine(test, "ExtenernerInhalt.docx")), copy.ToArray())
             End Using
         End Using
+        ' a second click on the saved result embeds the file once more, under the next id
+        OpenXmlTestFolder.Click(form, "btnExternesDokument")
+        Using doc = Open("Beispiel25_03_Resultat.docx")
+            Assert.Equal({"ac1", "ac2"}, doc.MainDocumentPart.Document.Body.Elements(Of AltChunk)().Select(Function(c) c.Id.Value).OrderBy(Function(id) id))
+        End Using
     End Sub
 
     Private Function CompatibilityModes() As String()
