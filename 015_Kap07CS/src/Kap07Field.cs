@@ -100,9 +100,11 @@ namespace Kap07_CS
 			object PreserveFormatting = false;
 			// The field type supplies the field name, so the command holds only the switches.
 			Microsoft.Office.Interop.Word.Field oFeld = oDocRange.Fields.Add(oDocRange, ref aFeldTyp, ref sFeldKommando, ref PreserveFormatting);
-			// A line break follows the first field's result, then the range collapses. The second
-			// field is therefore inserted after the first instead of replacing it.
+			// A line break follows the first field (one character past the end of its result, behind
+			// the field's end mark), then the range collapses. The second field is therefore inserted
+			// after the first, not inside its result.
 			oDocRange = oFeld.Result;
+			oDocRange.SetRange(oDocRange.End + 1, oDocRange.End + 1);
 			oDocRange.InsertAfter("\n");
 			object collapseEnd = WdCollapseDirection.wdCollapseEnd;
 			oDocRange.Collapse(ref collapseEnd);
@@ -119,7 +121,7 @@ namespace Kap07_CS
 		#region Event Handlers
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();
+			this.Close();
 		}
 		#endregion
 	}

@@ -1994,16 +1994,19 @@ namespace Microsoft.Office.Interop.Word
         static readonly WdFieldType[] inText =
         {
             WdFieldType.wdFieldMergeRec, WdFieldType.wdFieldMergeSeq, WdFieldType.wdFieldNext, WdFieldType.wdFieldAsk,
-            WdFieldType.wdFieldFillIn, WdFieldType.wdFieldSet, WdFieldType.wdFieldIf, WdFieldType.wdFieldDatabase
+            WdFieldType.wdFieldFillIn, WdFieldType.wdFieldSet, WdFieldType.wdFieldIf, WdFieldType.wdFieldDatabase,
+            WdFieldType.wdFieldIndex
         };
 
-        /// <summary>An empty field (no text) or one of the types above: begin mark, code " NAME text ", end mark in
-        /// place of Range, which stays at the begin mark; the result is worked out at once. Null for other fields.</summary>
+        /// <summary>An empty field (no text) or one of the types above (given, or without a type named by the text's first
+        /// word): begin mark, code " NAME text ", end mark in place of Range, which stays at the begin mark; the result is
+        /// worked out at once. Null for other fields.</summary>
         internal Field AddInText(Range Range, object Type, object Text)
         {
             var type = Wd.Arg(Type, WdFieldType.wdFieldEmpty);
             string text = Wd.Given(Text) ? Text.ToString() : "";
-            if (!inText.Contains(type) && !(type == WdFieldType.wdFieldEmpty && text == "")) return null;
+            var named = type == WdFieldType.wdFieldEmpty ? Field.TypeOf(text) : type;
+            if (!inText.Contains(named) && !(type == WdFieldType.wdFieldEmpty && text == "")) return null;
             string code = " " + (Field.TextName(type) + " " + text).Trim() + " ";
             if (code.Trim() == "") code = "  ";
             var st = Range.story;
@@ -2189,6 +2192,7 @@ namespace Microsoft.Office.Interop.Word
                 case WdFieldType.wdFieldDatabase:
                     table = Query(Switch(code, 'd'), Switch(code, 's'), Regex.IsMatch(code, "\\\\h\\b", RegexOptions.IgnoreCase));
                     return "";
+                case WdFieldType.wdFieldIndex: return OtherResult();
                 default: return "";   // NEXT, ASK and SET show nothing; an empty field neither
             }
         }

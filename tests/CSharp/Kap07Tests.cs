@@ -228,6 +228,7 @@ namespace Enterprise.Tests
       Assert.Equal(2, fields.Count);
       Assert.All(fields.Cast<Word.Field>(), f => Assert.Equal(Word.WdFieldType.wdFieldIndex, f.Type));
       Assert.All(fields.Cast<Word.Field>(), f => Assert.Equal("INDEX \\e \"\t\" \\c \"2\" \\z \"1031\"", f.Code.Text.Trim(), ignoreCase: true));
+      Assert.True(fields[2].Code.Start > fields[1].Result.End);  // after the first field, not in its result
       Assert.False(doc.ActiveWindow.View.ShowFieldCodes);
       Quit(main);
     }
