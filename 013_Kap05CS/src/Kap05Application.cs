@@ -95,11 +95,11 @@ namespace Kap05_CS
         }
 
         /// <summary>
-        /// versteckt das Dialogfeld
+        /// schließt das Dialogfeld
         /// </summary>
         private void Schliessen_Click(object sender, System.EventArgs e)
         {
-            this.Hide();
+            this.Close();
         }
 
 

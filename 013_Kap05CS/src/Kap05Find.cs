@@ -121,11 +121,11 @@ namespace Kap05_CS
         }
 
         /// <summary>
-        /// versteckt das Dialogfeld
+        /// schließt das Dialogfeld
         /// </summary>
         private void btnFindSchliessen_Click(object sender, System.EventArgs e)
         {
-            this.Hide();
+            this.Close();
         }
 
 

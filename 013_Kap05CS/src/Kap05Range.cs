@@ -25,11 +25,11 @@ namespace Kap05_CS
         }
 
         /// <summary>
-        /// Verbergt das Formular Kap05Range
+        /// Schließt das Formular Kap05Range
         /// </summary>
         private void btnRangeSchliessen_Click(object sender, System.EventArgs e)
         {
-            this.Hide();
+            this.Close();
         }
 
         /// <summary>

@@ -134,9 +134,8 @@ namespace Kap06_CS
 
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
 		{
-			// Hide does not dispose the form, so the same instance and its Word reference can be
-			// shown again.
-			this.Hide();
+			// Close disposes the form; the main form makes a new one for each click.
+			this.Close();
 		}
 	}
 }
@@ -236,7 +235,7 @@ namespace Kap06_CS
 
 		private void Schliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();	// Form nicht mehr anzeigen
+			this.Close();	// Form nicht mehr anzeigen
 		}
 
 		private void Listing6_22_Click(object sender, System.EventArgs e)
@@ -502,7 +501,7 @@ namespace Kap06_CS
 
 		private void Schliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();	// Form nicht mehr anzeigen
+			this.Close();	// Form nicht mehr anzeigen
 		}
 
 	}
@@ -719,7 +718,7 @@ namespace Kap06_CS
 
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();
+			this.Close();
 		}
 	}
 }

@@ -206,10 +206,12 @@ namespace Kap07_CS
 			frm.Controls.Add(btnOK);		  
 
 			// ShowDialog blocks until the button hides the form or the user closes it. The text
-			// box is read afterwards.
+			// box is read afterwards, then the dialog is disposed.
 			frm.ShowDialog();
+			string name = txtName.Text;
+			frm.Dispose();
 
-			return txtName.Text;
+			return name;
 		}
 
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
@@ -229,7 +231,7 @@ namespace Kap07_CS
 
 		private void Schliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();
+			this.Close();
 		}
 	}
 }

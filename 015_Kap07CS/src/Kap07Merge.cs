@@ -143,7 +143,7 @@ namespace Kap07_CS
 
 		private void btnSchliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();
+			this.Close();
 		}
 
 

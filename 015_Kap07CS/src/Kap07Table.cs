@@ -126,7 +126,7 @@ namespace Kap07_CS
 
 		private void Schliessen_Click(object sender, System.EventArgs e)
 		{
-			this.Hide();
+			this.Close();
 		}
 
 		private void TabellenTextfluss_Click(object sender, System.EventArgs e)
