@@ -130,6 +130,8 @@ namespace Kap12
         }
         private void ExcelTabellenObjektErstellen_CS()
         {
+            // Outside the try, so that the catch can end an Excel that is still running.
+            Excel.Application oExcel = null;
             try
             {
                 // Missing.Value is passed for optional COM arguments that should keep their
@@ -142,7 +144,6 @@ namespace Kap12
                 // Prozessverwaltung entfernt wird, benutzen wir
                 // die Excel-Klasse (Excel, Workbook, Worksheet)
 
-                Excel.Application oExcel;
                 Excel.Workbook oBook;
                 Excel.Worksheet oSheet;
                 // A new instance is created so that Quit and ReleaseComObject below end only this
@@ -263,6 +264,8 @@ namespace Kap12
              {
                  MessageBox.Show("Fehlermeldung: " +
                      ex.Message + " in " + ex.Source);
+                 // Excel, das vor dem Fehler nicht mehr beendet wurde, nicht versteckt weiterlaufen lassen
+                 if (oExcel != null) oExcel.Quit();
              }
         }
         private void Listing12_9_Click(object sender, System.EventArgs e)

@@ -201,8 +201,8 @@ Public Class OpenXMLSDK_03
                 Dim texte As IEnumerable(Of DW.Text) = para.Descendants(Of DW.Text)()
                 ' Absatzweise lesen
                 For Each texte_ As DW.Text In texte
-                    'Text ausgeben
-                    textAbsatz.Append(texte_.Text)
+                    'Text ausgeben (als HTML-Text: Zeichen wie < und & werden gezeigt, nicht ausgewertet)
+                    textAbsatz.Append(Net.WebUtility.HtmlEncode(texte_.Text))
                 Next
                 ' Absatz abschließen 
                 textAbsatz.Append("</" + htmlTag + ">" + Environment.NewLine)

@@ -179,28 +179,31 @@ namespace GuidGeneratorWPF {
         public bool StartWithWindows {
             get {
                 // Startup is controlled by one value under the current user's Run key.
-                var runKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Run", false);
-                if (runKey != null) {
-                    var value = runKey.GetValue("Guid Generator");
-                    if (value != null) {
-                        var location = Assembly.GetExecutingAssembly().Location;
-                        // If the exe has moved, the stored path is rewritten to match, ignoring
-                        // case, whenever this getter is read.
-                        if (string.Compare(value.ToString(), location, true) != 0)
-                            Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Run", true).SetValue("Guid Generator", location);
-                        return true;
+                using (var runKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Run", false)) {
+                    if (runKey != null) {
+                        var value = runKey.GetValue("Guid Generator");
+                        if (value != null) {
+                            var location = Assembly.GetExecutingAssembly().Location;
+                            // If the exe has moved, the stored path is rewritten to match, ignoring
+                            // case, whenever this getter is read.
+                            if (string.Compare(value.ToString(), location, true) != 0)
+                                using (var writeKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Run", true))
+                                    writeKey.SetValue("Guid Generator", location);
+                            return true;
+                        }
                     }
                 }
                 return false;
             }
             set {
-                var runKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Run", true);
-                if (value) {
-                    runKey.SetValue("Guid Generator", Assembly.GetExecutingAssembly().Location);
-                }
-                else {
-                    // Passing false means no error is raised when the value is already absent.
-                    runKey.DeleteValue("Guid Generator", false);
+                using (var runKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Run", true)) {
+                    if (value) {
+                        runKey.SetValue("Guid Generator", Assembly.GetExecutingAssembly().Location);
+                    }
+                    else {
+                        // Passing false means no error is raised when the value is already absent.
+                        runKey.DeleteValue("Guid Generator", false);
+                    }
                 }
             }
         }

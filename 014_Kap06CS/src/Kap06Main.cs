@@ -196,10 +196,11 @@ namespace Kap06_CS
 				//Open form from main app
 				frmApp.Show();
 			}
-			catch (System.Runtime.InteropServices.COMException)
+			catch (Exception x) when (x is System.Runtime.InteropServices.COMException || wdApp == null)
 			{
 				// if the user has closed Word, we can't call .Show 
 				//of the previous child form anymore because wdApp is dead.
+				// (The same when Word could not be started at all: wdApp is null.)
 				DialogResult dlgResult =MessageBox.Show
 					("Word läuft nicht mehr. Möchten Sie es erneut starten?",
 					"", 
@@ -225,8 +226,8 @@ namespace Kap06_CS
 		{
 			//Here we create an instance of Word
 			bool bolDispose = StartWord();
-			// On failure wdApp is null, so every later button click will fail in DisplaySubForm
-			// with a non-COM exception.
+			// On failure wdApp is null, so every later button click offers to start Word again in
+			// DisplaySubForm.
 			if (bolDispose == false)
 			{
 				MessageBox.Show("Word wurde nicht aufgestartet.");
@@ -289,9 +290,8 @@ namespace Kap06_CS
 			}
 			finally
 			{
-                // This runs in finally, so the message appears even when creating Word failed,
-                // right after the error text.
-                MessageBox.Show("Die Beispiel-Anwendung ist geladen.");
+                // Only when Word was created: after a failure the error text stands alone.
+                if (bolDispose) MessageBox.Show("Die Beispiel-Anwendung ist geladen.");
  			}
 			// True only when the Word instance was created; callers must not touch wdApp when this
 			// is false.
