@@ -33,12 +33,7 @@ Public Class Kap10_Formular
                 Marshal.GetActiveObject("Word.Application"), _
                 Word.Application)
             End If
-            ' Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
-            Try
-                Dim strTestPing As String = wdApp.Caption
-            Catch
-                wdApp = Nothing
-            End Try
+            ToterVerweisVerwerfen()
             If wdApp Is Nothing Then
                 Dim pcs As Process = Process.Start("winword.exe")
                 Dim watch As New Stopwatch
@@ -69,6 +64,17 @@ Public Class Kap10_Formular
         Return ok
     End Function
 
+    ''' <summary>
+    ''' Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
+    ''' </summary>
+    Private Sub ToterVerweisVerwerfen()
+        Try
+            Dim strTestPing As String = wdApp.Caption
+        Catch
+            wdApp = Nothing
+        End Try
+    End Sub
+
     Private Sub btnWordStart_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWordStarten_2.Click
         If GetWordInstance_2() Then
             Try
@@ -92,12 +98,7 @@ Public Class Kap10_Formular
                 wdApp = CType(Runtime.InteropServices.Marshal. _
                 GetActiveObject("Word.Application"), Word.Application)
             End If
-            ' Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
-            Try
-                Dim strTestPing As String = wdApp.Caption
-            Catch
-                wdApp = Nothing
-            End Try
+            ToterVerweisVerwerfen()
             If wdApp Is Nothing Then
                 ' An instance created through automation starts hidden; the caller makes it
                 ' visible.

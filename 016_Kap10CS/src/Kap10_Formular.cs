@@ -98,15 +98,7 @@ namespace Kap10_CS
           pcs = prcWinWord[0];
           wdApp = (Word.Application)System.Runtime.InteropServices.Marshal.GetActiveObject("Word.Application");
         }
-        // Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
-        try
-        {
-          string strTestPing = wdApp.Caption;
-        }
-        catch
-        {
-          wdApp = null;
-        }
+        ToterVerweisVerwerfen();
         // If wdApp is still set from an earlier click and Word still runs, no new process is
         // started and that reference is reused.
         if (wdApp == null)
@@ -144,6 +136,21 @@ namespace Kap10_CS
       return blnBeschaffbar;
     }
 
+    /// <summary>
+    /// Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
+    /// </summary>
+    private void ToterVerweisVerwerfen()
+    {
+      try
+      {
+        string strTestPing = wdApp.Caption;
+      }
+      catch
+      {
+        wdApp = null;
+      }
+    }
+
     private bool GetWordInstance_2()
     {
       bool blnBeschaffbar = false;
@@ -157,15 +164,7 @@ namespace Kap10_CS
           pcs = prcWinWord[0];
           wdApp = (Word.Application)System.Runtime.InteropServices.Marshal.GetActiveObject("Word.Application");
         }
-        // Reading Caption is a probe: if the user has closed Word, the old reference is dead, throws and is dropped.
-        try
-        {
-          string strTestPing = wdApp.Caption;
-        }
-        catch
-        {
-          wdApp = null;
-        }
+        ToterVerweisVerwerfen();
         if (wdApp == null)
         {
           // Reached only when no WinWord process was found. This creates a new instance, which
