@@ -103,13 +103,10 @@ namespace Kap12
         {
             Word.Application app = null;
             // A running WinWord process means an instance is registered, so GetActiveObject
-            // attaches to it instead of starting a second Word; the first process is not otherwise
-            // used.
+            // attaches to it instead of starting a second Word.
             Process[] processes = Process.GetProcessesByName("WinWord");
             if (processes.Length > 0)
             {
-                Process p;
-                p = processes[0];
                 app = (Word.Application)Marshal.GetActiveObject("Word.Application");
             }
             else
@@ -243,12 +240,12 @@ namespace Kap12
                  WordRange.Collapse(ref oCollapseEnd);
                  // The saved workbook path is passed as the file name, so the file must exist,
                  // which is why Excel has to close and save first.
-                 object cLinkToFile = sPfad;
-                 object cDisplayAsIcon = false;
+                 object cFileName = sPfad;
+                 object cLinkToFile = false;
                  object cRange = WordRange;
                  Word.InlineShape oOleObject =
                      WordRange.InlineShapes.AddOLEObject(
-                     ref oMissing, ref cLinkToFile, ref cDisplayAsIcon,
+                     ref oMissing, ref cFileName, ref cLinkToFile,
                      ref oMissing, ref oMissing, ref oMissing, ref oMissing, ref cRange);
                  object cVerb = Word.WdOLEVerb.wdOLEVerbPrimary;
                  WordRange = null;
@@ -305,13 +302,13 @@ namespace Kap12
                     object classType = "MSGraph.Chart.8";
                     object filename = System.Reflection.Missing.Value;
                     object linkToFile = false;
-                    object dataToCopy = range;
+                    object chartRange = range;
 
                     Word.OLEFormat olf =
                         doc.InlineShapes.AddOLEObject(
                         ref classType, ref filename, ref linkToFile,
                         ref missing, ref missing, ref missing, ref missing,
-                        ref dataToCopy).OLEFormat;
+                        ref chartRange).OLEFormat;
 
                     object verb = missing;
 
@@ -425,8 +422,7 @@ namespace Kap12
             // Word returns a cell's Range.Text with two trailing characters (the end-of-cell
             // marker pair), so the last two are cut off; a string shorter than two characters
             // would throw.
-            s = s.Substring(0, s.Length - 2);
-            return s;
+            return s.Substring(0, s.Length - 2);
         }//TrimZelle()
         private void Listing12_11_Click(object sender, System.EventArgs e)
         {
@@ -455,24 +451,21 @@ namespace Kap12
 
                 object oAnchor = oWordCursor;
 
-                Office.MsoPresetTextEffect oPrestTextEffect =
+                Office.MsoPresetTextEffect oPresetTextEffect =
                     (Office.MsoPresetTextEffect)i;
 
-                oWordDoc.Shapes.AddTextEffect(oPrestTextEffect,
+                oWordDoc.Shapes.AddTextEffect(oPresetTextEffect,
                     "Effect" + i.ToString(),
                     "Arial", 20, oFalse, oFalse, 0.0F, 0.0F,
                     ref oAnchor);
                 oWordCursor.InsertAfter("\n");
             }
 
-            string s = "\n";
             // Pads the document to at least 40 paragraphs so the second loop can index
             // Paragraphs[1..40]; with 31 paragraphs after the first loop this inserts 9 line
             // breaks, and Math.Max keeps the count at zero when there are already more.
             int nFehlende = Math.Max(0, 40 - oWordDoc.Paragraphs.Count);
-            char [] c = s.ToCharArray();
-            char oneChar = c[0];
-            string nLeerzeile = new string(oneChar, nFehlende);
+            string nLeerzeile = new string('\n', nFehlende);
 
             oWordCursor.InsertAfter(nLeerzeile);
             // Anchors all 40 shapes to the first 40 paragraphs, offset 200 points to the left of
@@ -481,10 +474,10 @@ namespace Kap12
             {
                 oWordCursor = oWordDoc.Paragraphs[i].Range;
                 object oAnchor = oWordCursor;
-                Office.MsoPresetTextEffect oPrestTextEffect =
+                Office.MsoPresetTextEffect oPresetTextEffect =
                     Office.MsoPresetTextEffect.msoTextEffect7;
                 Word.Shape oShape = oWordDoc.Shapes.AddTextEffect(
-                    oPrestTextEffect, "Shape Effect" + i.ToString(),
+                    oPresetTextEffect, "Shape Effect" + i.ToString(),
                     "Arial", 20, oFalse, oFalse, 200, 0.0F, ref oAnchor);
 
                 // The cast assumes 1..40 are valid MsoPresetTextEffectShape values; each shape
