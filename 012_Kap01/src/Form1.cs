@@ -145,7 +145,7 @@ namespace Kap01
 					return ;
 				}
 
-				object oDirection = (object) Word.WdCollapseDirection.wdCollapseEnd ;
+				object oDirection = Word.WdCollapseDirection.wdCollapseEnd ;
 				Word.Selection wdCurrentSelection = wd.Selection ;
 
 				if ( ((bool)wdCurrentSelection.Range.get_Information( Word.WdInformation.wdWithInTable )) == true )
