@@ -19,7 +19,7 @@ namespace Kap10_CS
 
     private Button btnWordStart_1;
     private Button btnWordStart_2;
-    private Button btnWordBeenden;
+    private Button btnWordFreigeben;
     private Button btnSchließen;
     private Button button1;
 
@@ -74,7 +74,7 @@ namespace Kap10_CS
         {
           wdApp.Visible = true;
           // The fourth argument is Visible, passed as true so the new document is shown.
-          Word.Document wdDoc = wdApp.Documents.Add(ref missing, ref missing, ref missing, ref objTrue);
+          wdApp.Documents.Add(ref missing, ref missing, ref missing, ref objTrue);
         }
         catch (Exception ex)
         {
@@ -87,7 +87,6 @@ namespace Kap10_CS
     {
       bool blnBeschaffbar = false;
       System.Diagnostics.Process[] prcWinWord;
-      System.Diagnostics.Process prcOutlook;
       System.Windows.Forms.Timer timStartZeit;
 
       try
@@ -103,7 +102,7 @@ namespace Kap10_CS
         // started and that reference is reused.
         if (wdApp == null)
         {
-          prcOutlook = System.Diagnostics.Process.Start("winword.exe");
+          System.Diagnostics.Process.Start("winword.exe");
           timStartZeit = new System.Windows.Forms.Timer();
           timStartZeit.Start();
           int intStartTicks = Environment.TickCount;
@@ -245,7 +244,7 @@ namespace Kap10_CS
     {
       this.btnWordStart_1 = new System.Windows.Forms.Button();
       this.btnWordStart_2 = new System.Windows.Forms.Button();
-      this.btnWordBeenden = new System.Windows.Forms.Button();
+      this.btnWordFreigeben = new System.Windows.Forms.Button();
       this.btnSchließen = new System.Windows.Forms.Button();
       this.button1 = new System.Windows.Forms.Button();
       this.SuspendLayout();
@@ -270,15 +269,15 @@ namespace Kap10_CS
       this.btnWordStart_2.UseVisualStyleBackColor = true;
       this.btnWordStart_2.Click += new System.EventHandler(this.btnWordStart_2_Click);
       // 
-      // btnWordBeenden
+      // btnWordFreigeben
       // 
-      this.btnWordBeenden.Location = new System.Drawing.Point(12, 101);
-      this.btnWordBeenden.Name = "btnWordBeenden";
-      this.btnWordBeenden.Size = new System.Drawing.Size(124, 23);
-      this.btnWordBeenden.TabIndex = 2;
-      this.btnWordBeenden.Text = "Word freigeben";
-      this.btnWordBeenden.UseVisualStyleBackColor = true;
-      this.btnWordBeenden.Click += new System.EventHandler(this.btnWordFreigeben_Click);
+      this.btnWordFreigeben.Location = new System.Drawing.Point(12, 101);
+      this.btnWordFreigeben.Name = "btnWordFreigeben";
+      this.btnWordFreigeben.Size = new System.Drawing.Size(124, 23);
+      this.btnWordFreigeben.TabIndex = 2;
+      this.btnWordFreigeben.Text = "Word freigeben";
+      this.btnWordFreigeben.UseVisualStyleBackColor = true;
+      this.btnWordFreigeben.Click += new System.EventHandler(this.btnWordFreigeben_Click);
       // 
       // btnSchließen
       // 
@@ -307,7 +306,7 @@ namespace Kap10_CS
       this.ClientSize = new System.Drawing.Size(292, 182);
       this.Controls.Add(this.button1);
       this.Controls.Add(this.btnSchließen);
-      this.Controls.Add(this.btnWordBeenden);
+      this.Controls.Add(this.btnWordFreigeben);
       this.Controls.Add(this.btnWordStart_2);
       this.Controls.Add(this.btnWordStart_1);
       this.Name = "Kap10_Formular";
