@@ -35,7 +35,7 @@ Public Class Kap10_Formular
             End If
             ToterVerweisVerwerfen()
             If wdApp Is Nothing Then
-                Dim pcs As Process = Process.Start("winword.exe")
+                Process.Start("winword.exe")
                 Dim watch As New Stopwatch
 
                 watch.Start()
@@ -82,7 +82,7 @@ Public Class Kap10_Formular
 
 
                 'neues leeres Dokument
-                Dim doc As Word.Document = wdApp.Documents.Add(Visible:=True)
+                wdApp.Documents.Add(Visible:=True)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
             End Try
@@ -149,7 +149,7 @@ Public Class Kap10_Formular
     End Sub
 
     'Fenster schließen
-    Private Sub btnSchließen_Click(ByVal sender As System.Object, ByVal es As System.EventArgs) Handles btnSchließen.Click
+    Private Sub btnSchließen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSchließen.Click
         Me.Close()
     End Sub
 
