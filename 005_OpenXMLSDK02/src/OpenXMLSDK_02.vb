@@ -96,7 +96,6 @@ Public Class OpenXMLSDK_02
                                         ByVal partQuelle As RibbonExtensibilityPart) As Boolean
 
         Dim ergDialog As System.Windows.Forms.DialogResult = Nothing
-        Dim ausgabe As String = ""
         Dim weitermachenMitKopieren As Boolean = True
 
         Dim ribbonExtensibilityPartZiel As RibbonExtensibilityPart = pkg.RibbonExtensibilityPart
@@ -142,7 +141,6 @@ Public Class OpenXMLSDK_02
                                         ByVal partQuelle As RibbonAndBackstageCustomizationsPart) As Boolean
 
         Dim ergDialog As System.Windows.Forms.DialogResult = Nothing
-        Dim ausgabe As String = ""
         Dim weitermachenMitKopieren As Boolean = True
 
         Dim ribbonAndBackstageCustomizationsPartZiel As RibbonAndBackstageCustomizationsPart = pkg.RibbonAndBackstageCustomizationsPart
@@ -186,7 +184,6 @@ Public Class OpenXMLSDK_02
                                         ByVal partQuelle As VbaProjectPart) As Boolean
 
         Dim ergDialog As System.Windows.Forms.DialogResult = Nothing
-        Dim ausgabe As String = ""
         Dim weitermachenMitKopieren As Boolean = True
 
         Dim mainDocumentPartZiel As MainDocumentPart = pkg.MainDocumentPart
