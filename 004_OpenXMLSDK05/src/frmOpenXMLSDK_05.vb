@@ -308,7 +308,7 @@ Public Class frmOpenXMLSDK_05
             Next
 
             '8. Im kompletten Dokumententext die Tags entfernen
-            DokumenttextKopf.InnerXml = DokumenttextKopf.InnerXml.ToString().Replace(sTextMitFV_Anfang, String.Empty)
+            DokumenttextKopf.InnerXml = DokumenttextKopf.InnerXml.Replace(sTextMitFV_Anfang, String.Empty)
             ' This must run after the loop. Setting InnerXml rebuilds the body from text, so
             ' Paragraph objects taken earlier no longer belong to the document. The tags are
             ' matched in escaped form here because InnerXml holds "&lt;", while InnerText in the
