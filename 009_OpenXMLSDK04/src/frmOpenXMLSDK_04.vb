@@ -360,7 +360,7 @@ Public Class frmOpenXMLSDK_04
 
                         ' InnerXml holds only the children of docPartBody, without the wrapper, so
                         ' it can be placed straight into the result body.
-                        Dim strInhaltBaustein = bausteinDokInhalt.Descendants(Of DocPartBody).FirstOrDefault().InnerXml.ToString()
+                        Dim strInhaltBaustein = bausteinDokInhalt.Descendants(Of DocPartBody).FirstOrDefault().InnerXml
 
                         ' Appending the building block's XML to the end of the body makes the SDK
                         ' parse the whole body again. Element references taken from the body
@@ -497,15 +497,12 @@ Public Class frmOpenXMLSDK_04
     Private Function CompatibilityModeSettingErstellen_XML(s_Version As String) As Settings
 
         Dim sUri As String = "http://schemas.microsoft.com/office/word"
-        Dim newSettings As Settings
 
         ' The version is inserted without escaping, so it must not contain an apostrophe.
         Dim sXML = "<w:settings xmlns:w='" & m_sWordNamensraum & "'><w:compat xmlns:w='" & m_sWordNamensraum & "'><w:compatSetting xmlns:w='" & m_sWordNamensraum &
                    "' w:val='" & s_Version & "' w:uri='" & sUri & "' w:name='compatibilityMode'/></w:compat></w:settings>"
 
-        newSettings = New Settings(sXML)
-
-        Return newSettings
+        Return New Settings(sXML)
 
     End Function
 
@@ -628,25 +625,25 @@ Public Class frmOpenXMLSDK_04
     End Sub
 
     ''' <summary>
-    ''' Type t must be the full type name of an element in the SDK assembly. The value must fit the
+    ''' typName must be the full type name of an element in the SDK assembly. The value must fit the
     ''' property's declared type, for example StringValue or Int16Value. The new element goes at the
     ''' end of the settings, not at its schema position.
     ''' </summary>
-    Private Function CreateNewElementWithVal(einstellungen As Settings, t As String, propName As String, propval As Object) As Object
+    Private Function CreateNewElementWithVal(einstellungen As Settings, typName As String, propName As String, propval As Object) As Object
 
 
         Dim asm = Reflection.Assembly.GetAssembly(einstellungen.[GetType]())
-        Dim elementTyp = asm.[GetType](t)
-        Dim obj = Activator.CreateInstance(elementTyp)
+        Dim elementTyp = asm.[GetType](typName)
+        Dim neuesElement = Activator.CreateInstance(elementTyp)
         Dim prop = elementTyp.GetProperty(propName)
 
-        prop.SetValue(obj, propval, Nothing)
+        prop.SetValue(neuesElement, propval, Nothing)
 
         ' Typed as an element, so that Append(ParamArray) adds it: bound late, an element (itself a list of its
-        ' children) went to Append(IEnumerable) and added nothing.
-        einstellungen.Append(CType(obj, OpenXmlElement))
+        ' children) would go to Append(IEnumerable) and add nothing.
+        einstellungen.Append(CType(neuesElement, OpenXmlElement))
 
-        Return obj
+        Return neuesElement
 
     End Function
 
