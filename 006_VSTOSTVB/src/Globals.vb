@@ -12,7 +12,7 @@ Friend NotInheritable Class Globals
     Friend Shared Property ThisDocument() As ThisDocument
         Get
             ' Returns Nothing until ThisDocument.Initialize has assigned it.
-            Return CType(_ThisDocument, ThisDocument)
+            Return _ThisDocument
         End Get
         Set
             ' Only one assignment is allowed. A second set throws NotSupportedException, even with
