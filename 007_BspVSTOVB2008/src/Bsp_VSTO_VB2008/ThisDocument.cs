@@ -325,7 +325,6 @@ namespace Bsp_VSTO_VB2008
         // Aufgabenbereich für Vorlage und Dokument einrichten
         private void AufgabenBereichEin()
         {
-            bool VorlageGespeichert = false;
             bool ursprGespeichert = true;
             Word.Template ThisNormalTemplate = (Word.Template)this.ThisApplication.NormalTemplate;
 
@@ -337,7 +336,7 @@ namespace Bsp_VSTO_VB2008
                 // Falls der Aufgabenbereich in der anzeigten Vorlage nicht vorhanden,
                 // die Vorlage vorbereiten (Steuerelemente einfügen, Vorlage speichern)
                 if (ap == null || tp == null)
-                    VorlageGespeichert = this.AufgabenbereichInitialisieren();
+                    this.AufgabenbereichInitialisieren();
 
                 // Einrichten fehlgeschlagen (Meldung gezeigt): kein Aufgabenbereich
                 if (tp == null)

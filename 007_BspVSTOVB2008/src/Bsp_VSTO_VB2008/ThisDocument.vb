@@ -96,22 +96,20 @@ Partial Public NotInheritable Class ThisDocument
         'Dann neuer Abschnitt als Property in Excel-Worksheet mit Actions (vom Namespace Microsoft.Office.tools.excel.
         'In das Property kann das AufgabeControl verwiesen werden. (vgl. auch OffXMLActionPane)
 
-        Dim templateChanged As Boolean = True
+        Dim ursprGespeichert As Boolean = True
         Dim myTemplate As Word.Template
 
         myTemplate = Me.ThisApplication.NormalTemplate
-
-        Dim blnCloseApp As Boolean = False
 
         Try
 
             ' Records whether the Normal template was unchanged before the pane setup. The Finally
             ' block uses this to mark it unchanged again. A Normal template that already had
             ' changes is left as it was.
-            templateChanged = myTemplate.Saved
+            ursprGespeichert = myTemplate.Saved
             'Erfolgt nur bei der ersten Anwendung des Taskpanels
             If ap Is Nothing Or tp Is Nothing Then
-                blnCloseApp = AufgabenbereichInitialisieren()
+                AufgabenbereichInitialisieren()
             End If
 
             ' If initialisation failed before tp was set, it has shown its message: no pane.
@@ -130,7 +128,7 @@ Partial Public NotInheritable Class ThisDocument
         Finally
             ' Runs even after an exception, so pane setup never leaves the Normal template flagged
             ' as changed when it was clean before.
-            If templateChanged = True Then
+            If ursprGespeichert = True Then
                 myTemplate.Saved = True
             End If
 
