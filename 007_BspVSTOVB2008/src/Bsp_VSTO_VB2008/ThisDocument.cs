@@ -302,22 +302,22 @@ namespace Bsp_VSTO_VB2008
         private void ThisDocument_BeforeSave(object sender,SaveEventArgs e)
         {
             object cache = this.CachedEmpfänger;
-            this.CacheSteuerlementenDaten(ref cache, this.ptCC_Empfänger.InnerObject);
+            this.CacheSteuerelementenDaten(ref cache, this.ptCC_Empfänger.InnerObject);
             this.CachedEmpfänger = (string)cache;
             cache = this.CachedAdresse;
-            this.CacheSteuerlementenDaten(ref cache, this.ptCC_Adresse.InnerObject);
+            this.CacheSteuerelementenDaten(ref cache, this.ptCC_Adresse.InnerObject);
             this.CachedAdresse = (string)cache;
             cache = this.CachedPLZ;
-            this.CacheSteuerlementenDaten(ref cache, this.ptCC_PLZ.InnerObject);
+            this.CacheSteuerelementenDaten(ref cache, this.ptCC_PLZ.InnerObject);
             this.CachedPLZ = (string)cache;
             cache = this.CachedOrt;
-            this.CacheSteuerlementenDaten(ref cache, this.ptCC_Ort.InnerObject);
+            this.CacheSteuerelementenDaten(ref cache, this.ptCC_Ort.InnerObject);
             this.CachedOrt = (string)cache;
             cache = this.CachedLand;
-            this.CacheSteuerlementenDaten(ref cache, this.ptCC_Land.InnerObject);
+            this.CacheSteuerelementenDaten(ref cache, this.ptCC_Land.InnerObject);
             this.CachedLand = (string)cache;
             cache = this.CachedBetreff;
-            this.CacheSteuerlementenDaten(ref cache, this.rtCC_Betreff.InnerObject);
+            this.CacheSteuerelementenDaten(ref cache, this.rtCC_Betreff.InnerObject);
             this.CachedBetreff = (string)cache;
         }
         #endregion
@@ -453,7 +453,7 @@ namespace Bsp_VSTO_VB2008
 
         // Daten zu einzelnen Inhaltssteuerelementen wegsichern
 
-        private string CacheSteuerlementenDaten(ref object CacheVariable, Word.ContentControl cc)
+        private string CacheSteuerelementenDaten(ref object CacheVariable, Word.ContentControl cc)
         {
             bool ok = false;
 

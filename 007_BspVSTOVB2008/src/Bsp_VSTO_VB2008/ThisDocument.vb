@@ -80,12 +80,12 @@ Partial Public NotInheritable Class ThisDocument
     Private Sub ThisDocument_BeforeSave(ByVal sender As Object, ByVal e As SaveEventArgs) Handles MyBase.BeforeSave
         ' Copies the current text of each content control into its cached field just before
         ' saving, so the saved document keeps the last entries. Region and Anrede are not cached.
-        CacheSteuerlementenDaten(CachedEmpfänger, ptCC_Empfänger.InnerObject)
-        CacheSteuerlementenDaten(CachedAdresse, ptCC_Adresse.InnerObject)
-        CacheSteuerlementenDaten(CachedPLZ, ptCC_PLZ.InnerObject)
-        CacheSteuerlementenDaten(CachedOrt, ptCC_Ort.InnerObject)
-        CacheSteuerlementenDaten(CachedLand, ptCC_Land.InnerObject)
-        CacheSteuerlementenDaten(CachedBetreff, rtCC_Betreff.InnerObject)
+        CacheSteuerelementenDaten(CachedEmpfänger, ptCC_Empfänger.InnerObject)
+        CacheSteuerelementenDaten(CachedAdresse, ptCC_Adresse.InnerObject)
+        CacheSteuerelementenDaten(CachedPLZ, ptCC_PLZ.InnerObject)
+        CacheSteuerelementenDaten(CachedOrt, ptCC_Ort.InnerObject)
+        CacheSteuerelementenDaten(CachedLand, ptCC_Land.InnerObject)
+        CacheSteuerelementenDaten(CachedBetreff, rtCC_Betreff.InnerObject)
 
 
     End Sub
@@ -142,7 +142,7 @@ Partial Public NotInheritable Class ThisDocument
 
     'Initialisiert alle Aufgabenbereich Steuerelemente im Dokument
     Friend Function AufgabenbereichInitialisieren() As Boolean
-        Dim boolSuccessfull As Boolean = False
+        Dim boolSuccessful As Boolean = False
 
         Try
             ' apControls must be added to the pane before the binding step, because that step
@@ -155,13 +155,13 @@ Partial Public NotInheritable Class ThisDocument
             'DatenBinden
             AufgabenbereichDatenEinbinden(apControls)
 
-            boolSuccessfull = True
+            boolSuccessful = True
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
 
         ' False if any step above threw. The message has already been shown.
-        Return boolSuccessfull
+        Return boolSuccessful
 
     End Function
 
@@ -219,16 +219,16 @@ Partial Public NotInheritable Class ThisDocument
     End Sub
 
     'Schreibt den Inhalt des Fließtextes in die (in wrdvariablenliste befindlichen) Dokumentenvariablen; dabei sind die Dokumentenvariablen ein Text (leer) 
-    Private Function CacheSteuerlementenDaten(ByRef CacheVariable As Object, ByVal cc As Word.ContentControl) As String
+    Private Function CacheSteuerelementenDaten(ByRef CacheVariable As Object, ByVal cc As Word.ContentControl) As String
         ' Returns True only when the text was read. The callers in BeforeSave ignore the result.
         ' CacheVariable is ByRef, so the caller's field itself is overwritten in every branch.
-        Dim boolSuccessfull As Boolean = False 'stellt fest, ob alles funktioniert hat am Ende der Function die Boolschon-Eigenschaft (wahr oder Falsch)
+        Dim boolSuccessful As Boolean = False 'stellt fest, ob alles funktioniert hat am Ende der Function die Boolschon-Eigenschaft (wahr oder Falsch)
 
         If cc IsNot Nothing Then
             Try
                 'Schreibt den Inhalt in die Datenvariable
                 CacheVariable = cc.Range.Text
-                boolSuccessfull = True
+                boolSuccessful = True
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
                 ' The error text replaces the field's value and is saved in place of the content.
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class ThisDocument
             CacheVariable = "Inhaltssteuerelement nicht vorhanden."
         End If
 
-        Return boolSuccessfull
+        Return boolSuccessful
 
     End Function
 
