@@ -272,7 +272,7 @@ namespace Bsp_VSTO_VB2008
                 kundenDaten.ReadXml((((Word.Template)this.AttachedTemplate).Path + "\\KundenDaten.xml"));
 
                 // aktuelles Dokument speichern
-                this.ThisTemplate = (Word.Template)(object)this.AttachedTemplate;
+                this.ThisTemplate = (Word.Template)this.AttachedTemplate;
                 ThisTemplate.Saved = true;
                 this.Saved = true;
 
@@ -326,7 +326,7 @@ namespace Bsp_VSTO_VB2008
         private void AufgabenBereichEin()
         {
             bool ursprGespeichert = true;
-            Word.Template ThisNormalTemplate = (Word.Template)this.ThisApplication.NormalTemplate;
+            Word.Template ThisNormalTemplate = this.ThisApplication.NormalTemplate;
 
             try
             {
@@ -404,33 +404,33 @@ namespace Bsp_VSTO_VB2008
         private void AufgabenbereichDatenEinbinden(System.Windows.Forms.Control apInnerControl)
         {
             DataTable dt;
-            DataView dv2;
+            DataView dv;
             System.Windows.Forms.ComboBox cBo;
 
             // eine Ansicht erzeugen für den Kunden und dann die Tabelle Kunden auswählen
             dt = this.kundenDaten.Kunde;
-            dv2 = new DataView(dt);
+            dv = new DataView(dt);
             
 
             try
             {
                 // Sortierung einstellen
-                dv2.Sort = "Kontaktperson";
+                dv.Sort = "Kontaktperson";
 
                 // Datenbindungen herstellen
                 // Combobox zuerst wegen mehreren Bindung mit .DisplayMember
                 cBo = (System.Windows.Forms.ComboBox)apInnerControl.Controls["KontaktpersonComboBox"];
-                cBo.DataSource = dv2;
+                cBo.DataSource = dv;
                 cBo.DisplayMember = "Kontaktperson";
 
                 // restliche Bindungen
-                apInnerControl.Controls["KontaktpersonTextbox"].DataBindings.Add("Text", dv2, "Kontaktperson");
-                apInnerControl.Controls["FirmaTextbox"].DataBindings.Add("Text", dv2, "Firma");
-                apInnerControl.Controls["StraßeTextbox"].DataBindings.Add("Text", dv2, "Straße");
-                apInnerControl.Controls["PLZTextbox"].DataBindings.Add("Text", dv2, "PLZ");
-                apInnerControl.Controls["OrtTextbox"].DataBindings.Add("Text", dv2, "Ort");
-                apInnerControl.Controls["RegionTextbox"].DataBindings.Add("Text", dv2, "Region");
-                apInnerControl.Controls["LandTextbox"].DataBindings.Add("Text", dv2, "Land");
+                apInnerControl.Controls["KontaktpersonTextbox"].DataBindings.Add("Text", dv, "Kontaktperson");
+                apInnerControl.Controls["FirmaTextbox"].DataBindings.Add("Text", dv, "Firma");
+                apInnerControl.Controls["StraßeTextbox"].DataBindings.Add("Text", dv, "Straße");
+                apInnerControl.Controls["PLZTextbox"].DataBindings.Add("Text", dv, "PLZ");
+                apInnerControl.Controls["OrtTextbox"].DataBindings.Add("Text", dv, "Ort");
+                apInnerControl.Controls["RegionTextbox"].DataBindings.Add("Text", dv, "Region");
+                apInnerControl.Controls["LandTextbox"].DataBindings.Add("Text", dv, "Land");
             }
             catch (Exception ex)
             {
