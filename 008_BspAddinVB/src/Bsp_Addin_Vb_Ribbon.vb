@@ -40,7 +40,7 @@ Public Class Bsp_Addin_Vb_Ribbon
 
     ' Bilder für die Gruppe Schaltflächen bereitstellen
     Public Function ribbon_getImages(ByVal imageID As String) As stdole.IPictureDisp
-        Return PictureConverter.ImageToPIctureDisp _
+        Return PictureConverter.ImageToPictureDisp _
         (My.Resources.ResourceManager.GetObject(imageID))
     End Function
 
@@ -64,18 +64,18 @@ Public Class Bsp_Addin_Vb_Ribbon
     End Sub
 
     Public Function menu_GetContent(ByVal control As Microsoft.Office.Core.IRibbonControl) As String
-        Dim xmlHeader As String = ""
+        Dim xmlMenu As String = ""
         Dim qq As String = """"
 
         ' Generates a string containing custom XML for the menu defined in the
-        ' monNewMenu_GetContentnected group. The instruction tags and ids are for Word 2007.
-        xmlHeader = "<menu xmlns=" + qq + _
+        ' group Seriendruck starten. The instruction tags and ids are for Word 2007.
+        xmlMenu = "<menu xmlns=" + qq + _
          "http://schemas.microsoft.com/office/2006/01/customui" + qq + ">" + _
             "<button idMso=" + qq + "EnvelopesAndLabelsDialog" + qq + " />" + _
             "<button idMso=" + qq + "LabelsDialog" + qq + "/>" + _
         "</menu>"
 
-        Return xmlHeader
+        Return xmlMenu
     End Function
 
     Public Sub AddinMailMergeStartMenus_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
@@ -177,7 +177,7 @@ selectedID As String, selectedIndex As Integer)
     Public Sub ChangeSELECT_Click(ByVal control As Microsoft.Office.Core.IRibbonControl)
         If Not DBVoraussetzungen() Then Return
         Dim fldSelect As String = fldDB.Code.Text
-        Dim anfST, endST, farbStr, select_WHERE As String
+        Dim anfST, endST, feldCode, select_WHERE As String
         Dim posEndST As Integer
 
         Dim StSelect As String
@@ -194,10 +194,10 @@ selectedID As String, selectedIndex As Integer)
             posEndST = StSelect.IndexOf(""""c)
             endST = StSelect
 
-            farbStr = fldNameSD
-            anfST = "{ " & "Mergefield " & farbStr & " }"
+            feldCode = fldNameSD
+            anfST = "{ " & "Mergefield " & feldCode & " }"
             select_WHERE = ""
-            farbStr = ""
+            feldCode = ""
 
             endST = endST.Substring(0, posEndST)
             ' A query rewritten before already has a WHERE clause: the new one replaces it.
@@ -214,14 +214,14 @@ selectedID As String, selectedIndex As Integer)
             Else
                 endST = endST + select_WHERE
             End If
-            farbStr = "{ " & fldSelect.Substring(0, posWHERE + 4) & endST & fldSelect.Substring(posWHERE + 4 + posEndST) & " }"
+            feldCode = "{ " & fldSelect.Substring(0, posWHERE + 4) & endST & fldSelect.Substring(posWHERE + 4 + posEndST) & " }"
 
-            MessageBox.Show(farbStr)
+            MessageBox.Show(feldCode)
             ' The result range is taken before the field is deleted, so the new field goes in the
             ' same place.
             Dim rng As Word.Range = fldDB.Result
             fldDB.Delete()
-            FieldTools.FeldCodeEinfuegen(farbStr, rng)
+            FieldTools.FeldCodeEinfuegen(feldCode, rng)
 
             ' Feld aktualisieren
             Dim fldNew As Word.Field = DatabaseField_Holen(rng)

@@ -15,12 +15,12 @@ Class PictureConverter
     ''' <summary>
     ''' Converts a .NET image to the COM picture type that ribbon image callbacks return.
     ''' </summary>
-    Public Shared Function ImageToPIctureDisp(ByVal image As Image) As stdole.IPictureDisp
+    Public Shared Function ImageToPictureDisp(ByVal image As Image) As stdole.IPictureDisp
         Return CType(System.Windows.Forms.AxHost.GetIPictureDispFromPicture(image), stdole.IPictureDisp)
     End Function
 
     Public Shared Function IconToPictureDisp(ByVal icon As Icon) As stdole.IPictureDisp
-        Return ImageToPIctureDisp(icon.ToBitmap())
+        Return ImageToPictureDisp(icon.ToBitmap())
     End Function
 
     Public Shared Function PictureDispToImage(ByVal picture As IPictureDisp) As Image
