@@ -19,7 +19,7 @@ namespace GuidGeneratorWPF {
             GuidFormats guidFormat = (GuidFormats)value;
             GuidFormats expected;
             // The parameter is parsed from its string form, so XAML can pass a member name such as
-            // "Digits".
+            // "None".
             if (!Enum.TryParse<GuidFormats>(parameter.ToString(), out expected))
                 throw new InvalidOperationException("parameter must parse to a GuidFormats");
 
