@@ -44,7 +44,6 @@ namespace Guids {
         throw new ArgumentOutOfRangeException("count", "count must be greater than 0");
       }
 
-      string format = GetGuidFormat(guidFormat);
       StringBuilder sb = new StringBuilder();
 
       for (int i = 1; i <= count; i++) {
