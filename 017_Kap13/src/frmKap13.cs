@@ -103,7 +103,7 @@ namespace Kap13
 			this.Controls.Add(this.Schliessen);
 			this.Name = "frmKap13";
 			this.Text = "Kapitel 13 Code Beispiele";
-			this.Load += new System.EventHandler(this.frmKap12_Load);
+			this.Load += new System.EventHandler(this.frmKap13_Load);
 			this.ResumeLayout(false);
 
 		}
@@ -118,7 +118,7 @@ namespace Kap13
 			Application.Run(new frmKap13());
 		}
 
-		private void frmKap12_Load(object sender, EventArgs e)
+		private void frmKap13_Load(object sender, EventArgs e)
 		{
 			// Word is shown and brought to the front only if it started successfully.
 			if (StartWord())
@@ -208,9 +208,8 @@ namespace Kap13
 			object oDocProp = doc.CustomDocumentProperties;
 			System.Type t = doc.CustomDocumentProperties.GetType();
 			object[] args = new object[0];
-			object oRetVal = t.InvokeMember("Count", System.Reflection.BindingFlags.GetProperty, null, oDocProp, args);
 			// Count is returned boxed by the late-bound call and is unboxed straight to int.
-			return (int) oRetVal;
+			return (int) t.InvokeMember("Count", System.Reflection.BindingFlags.GetProperty, null, oDocProp, args);
 		}
 
 		string CustomDocumentPropertyName(Word.Document doc, int index)
@@ -221,8 +220,7 @@ namespace Kap13
 			object oItem = t.InvokeMember("Item", System.Reflection.BindingFlags.GetProperty, null, oDocProp, indexArgs);
 			System.Type t1 = oItem.GetType();
 			object[] emptyArgs = new Object[0];
-			object strName = t1.InvokeMember("Name", System.Reflection.BindingFlags.GetProperty, null, oItem, emptyArgs);
-			return (string) strName;
+			return (string) t1.InvokeMember("Name", System.Reflection.BindingFlags.GetProperty, null, oItem, emptyArgs);
 		}
 
 		object CustomDocumentPropertyValue(Word.Document doc, int index)
@@ -233,8 +231,7 @@ namespace Kap13
 			object oItem = t.InvokeMember("Item", System.Reflection.BindingFlags.GetProperty, null, oDocProp, indexArgs);
 			System.Type t1 = oItem.GetType();
 			object[] emptyArgs = new Object[0];
-			object strValue = t1.InvokeMember("Value", System.Reflection.BindingFlags.GetProperty, null, oItem, emptyArgs);
-			return strValue;
+			return t1.InvokeMember("Value", System.Reflection.BindingFlags.GetProperty, null, oItem, emptyArgs);
 		}
 
 		void CustomDocumentPropertyDelete(Word.Document doc, string index)
