@@ -207,7 +207,6 @@ namespace Kap05_CS
             rng.Find.Replacement.ClearFormatting();
 
             // Variablenübergabe
-            object missing = System.Reflection.Missing.Value;
             object bTrue = true;
             object bFalse = false;
             object sBegriff = suchBegriff;
@@ -355,7 +354,6 @@ namespace Kap05_CS
             rng.Find.Replacement.ClearFormatting();
 
             // Variablenübergabe
-            object missing = System.Reflection.Missing.Value;
             object bTrue = true;
             object bFalse = false;
             object sBegriff = suchBegriff;

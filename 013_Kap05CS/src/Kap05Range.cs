@@ -298,10 +298,9 @@ namespace Kap05_CS
                 rng.Collapse(ref oCollapseEnd);
 
                 // Eingabe wird in den oben erstellten Textbereich übergeben
-                string s = txtFormel.Text;
                 // After the assignment the range covers exactly the inserted formula, so Calculate
                 // and the later Delete affect only it.
-                rng.Text = s;
+                rng.Text = txtFormel.Text;
                 System.Windows.Forms.MessageBox.Show("Das Ergebnis ist: " + 
                                                      rng.Calculate());
 
