@@ -225,10 +225,10 @@ namespace Kap06_CS
 		private void Kap06Main_Load(object sender, System.EventArgs e)
 		{
 			//Here we create an instance of Word
-			bool bolDispose = StartWord();
+			bool bolStarted = StartWord();
 			// On failure wdApp is null, so every later button click offers to start Word again in
 			// DisplaySubForm.
-			if (bolDispose == false)
+			if (bolStarted == false)
 			{
 				MessageBox.Show("Word wurde nicht aufgestartet.");
 			}
@@ -253,8 +253,8 @@ namespace Kap06_CS
 			wdApp = null;
 
 			//Here we create an instance of Word
-			bool bolDispose = StartWord();
-			if (bolDispose == false)
+			bool bolStarted = StartWord();
+			if (bolStarted == false)
 			{
 				MessageBox.Show("Word konnte nicht aufgestartet werden.");
 			}
@@ -275,27 +275,27 @@ namespace Kap06_CS
 		/// <returns></returns>
 		private bool StartWord()
 		{
-			bool bolDispose = false;
+			bool bolStarted = false;
 			try
 			{
 				//Here we create an instance of Word
 				wdApp = new Word.ApplicationClass();
 				//Our Word instance has been created
-				bolDispose = true;
+				bolStarted = true;
 			}
 			catch (Exception err)
 			{
 				MessageBox.Show(err.Message);
-				bolDispose = false;
+				bolStarted = false;
 			}
 			finally
 			{
                 // Only when Word was created: after a failure the error text stands alone.
-                if (bolDispose) MessageBox.Show("Die Beispiel-Anwendung ist geladen.");
+                if (bolStarted) MessageBox.Show("Die Beispiel-Anwendung ist geladen.");
  			}
 			// True only when the Word instance was created; callers must not touch wdApp when this
 			// is false.
-			return bolDispose;
+			return bolStarted;
 		}
 	}
 }
