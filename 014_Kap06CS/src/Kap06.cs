@@ -263,21 +263,21 @@ namespace Kap06_CS
 			Object objMissing		= System.Reflection.Missing.Value;
 			
 			// Quell-Dokument mit den eigenen FV
-			Word.Document NewDoc = wdApp.ActiveDocument;
+			Word.Document DokQuelle = wdApp.ActiveDocument;
 			
 			// neues DokumentFenster aufmachen, passiert immer beim Hinzufügen
-			Word.Document NewDoc2 = wdApp.Documents.Add(ref objMissing,ref objMissing,ref objMissing,ref objMissing);
-			// InsertAfter extends rng2 over the inserted text, so every name is appended after the
+			Word.Document NewDoc = wdApp.Documents.Add(ref objMissing,ref objMissing,ref objMissing,ref objMissing);
+			// InsertAfter extends rng over the inserted text, so every name is appended after the
 			// previous one. If there are no custom styles, the new document stays empty.
-			Word.Range rng2 = NewDoc2.Content;
+			Word.Range rng = NewDoc.Content;
 			                          
 			// alle den eigenen Vorlagen in einem Word2-Dokument auflisten
-			foreach (Word.Style sty in NewDoc.Styles) 
+			foreach (Word.Style sty in DokQuelle.Styles) 
 			{
 				// BuiltIn is false only for user-defined styles.
 				if (!sty.BuiltIn) 
 			{
-					rng2.InsertAfter(sty.NameLocal + "\n");
+					rng.InsertAfter(sty.NameLocal + "\n");
 				}
 			}
 		}
@@ -408,9 +408,9 @@ namespace Kap06_CS
 		private void AufzählungslisteErstellen_CS()
 		{
 			Word.Document DokQuelle	     = wdApp.ActiveDocument;				// Quelle Vorlagen
-			string strNearListTemplateName  = "Pfeil-Aufzählung";					// neue/bestehende Vorlage
+			string strListTemplateName      = "Pfeil-Aufzählung";					// neue/bestehende Vorlage
 
-			Word.ListTemplate ltNr          = ListTemplateIndex(strNearListTemplateName,DokQuelle);	
+			Word.ListTemplate ltNr          = ListTemplateIndex(strListTemplateName,DokQuelle);	
 			ltNr.OutlineNumbered     = false;
 			// ListLevels is a COM collection, so level 1 is index 1, not 0.
 			Word.ListLevel listLevel        = ltNr.ListLevels[1];					// Vorlage Levels 1 adress.
