@@ -187,20 +187,20 @@ namespace Kap07_CS
 			
 			// Tabelle in ein Array einlesen
 			string sDaten = rng.Text;
-			char[] strSeperator_0 = aZeilenTrenner.ToCharArray();
-			sDaten.TrimEnd(strSeperator_0);
-			string[] aZeilen = sDaten.Split(strSeperator_0);
-			char[] strSeperator_1 = aFeldTrennZeichen.ToCharArray();
-			string[] temps = aZeilen[0].Split(strSeperator_1);
+			char[] cZeilenTrenner = aZeilenTrenner.ToCharArray();
+			sDaten.TrimEnd(cZeilenTrenner);
+			string[] aZeilen = sDaten.Split(cZeilenTrenner);
+			char[] cFeldTrenner = aFeldTrennZeichen.ToCharArray();
+			string[] aFelder = aZeilen[0].Split(cFeldTrenner);
 			// Rows are one fewer than the entries in aZeilen, e.g. 4 entries give 3 rows. Columns
 			// come from the field count of the first row, so a longer row overruns the array.
-			string[,] daten = new string[aZeilen.GetUpperBound(0),temps.GetUpperBound(0)+1];
+			string[,] daten = new string[aZeilen.GetUpperBound(0),aFelder.GetUpperBound(0)+1];
 			for(int i=aZeilen.GetLowerBound(0) ; i < aZeilen.GetUpperBound(0) ;i++)
 			{
-				temps = aZeilen[i].Split(strSeperator_1);
-				for(int j=temps.GetLowerBound(0) ; j <= temps.GetUpperBound(0) ;j++)
+				aFelder = aZeilen[i].Split(cFeldTrenner);
+				for(int j=aFelder.GetLowerBound(0) ; j <= aFelder.GetUpperBound(0) ;j++)
 				{
-					string sAktuell = temps[j];
+					string sAktuell = aFelder[j];
 					// This undoes the swap made before conversion, in the same order. A "|" or
 					// three spaces that were already in the cell text are converted as well.
 					sAktuell = sAktuell.Replace(sAltesTrennzeichen, aFeldTrennZeichen);
