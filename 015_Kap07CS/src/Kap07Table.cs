@@ -240,7 +240,7 @@ namespace Kap07_CS
 			int i, j;
 			string aFeldTrennZeichen = "\t";
 			// Die folgende Datenstruktur nicht aendern
-			string[,] daten = new string[3,3];
+			string[,] daten = new string[aTabelleZeilen,aTabelleSpalten];
 			Object missingType = Type.Missing;
 			
 			// Daten aufbauen
@@ -254,19 +254,19 @@ namespace Kap07_CS
 			Table tblOne = doc.Tables.Add(rng, 1, aTabelleSpalten, ref tableBehavior, ref autoFitBehavior);
 			// Method 1 starts with one row and appends rows as it goes. The Index check stops
 			// appending at row aTabelleZeilen: rows 1 and 2 each get a successor, row 3 does not.
-			Row firstRow = tblOne.Rows[1];
+			Row currentRow = tblOne.Rows[1];
 			for(i=daten.GetLowerBound(0) ; i <= daten.GetUpperBound(0) ; i++)
 			{
 				for(j=daten.GetLowerBound(1) ; j <= daten.GetUpperBound(1) ; j++)
 				{
 					// Cells are 1-based, hence j+1.
-					firstRow.Cells[j+1].Range.Text = daten[i, j];
+					currentRow.Cells[j+1].Range.Text = daten[i, j];
 				}
 
-				if (firstRow.Index != aTabelleZeilen)
+				if (currentRow.Index != aTabelleZeilen)
 				{
-					firstRow = null;
-					firstRow = tblOne.Rows.Add(ref missingType);
+					currentRow = null;
+					currentRow = tblOne.Rows.Add(ref missingType);
 				}
 
 				rng = null;
