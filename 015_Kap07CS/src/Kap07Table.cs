@@ -356,10 +356,9 @@ namespace Kap07_CS
 		{
 			Table myTable;
 			Range rngHeadingRow;
-			Object colTemp;
-			Object unitLine;
+			Object moveUnit;
+			Object moveCount;
 			Rows myRows;
-			Row myRow;
 			Cell myCell;
 
 			// vergewissere dich, dass sich die eingefuegte Markierung in der Tabelle befindet
@@ -375,18 +374,17 @@ namespace Kap07_CS
 
 				// Ueberschriftenzeilen bestimmen
 				rngHeadingRow = myTable.Rows[1].Range;
-				colTemp = WdUnits.wdRow;
-				unitLine = 1;
+				moveUnit = WdUnits.wdRow;
+				moveCount = 1;
 				// Extends the range by one row, so rows 1 and 2 become heading rows.
-				rngHeadingRow.MoveEnd(ref colTemp, ref unitLine);
+				rngHeadingRow.MoveEnd(ref moveUnit, ref moveCount);
 				myRows = rngHeadingRow.Rows;
 				// -1 is Word's true; these rows repeat at the top of each page.
 				myRows.HeadingFormat = -1;
 
 				// die vertikale Ausrichtung bestimmen
-				foreach (Row tempLoopVar_myRow in myRows)
+				foreach (Row myRow in myRows)
 				{
-					myRow = tempLoopVar_myRow;
 					myRow.Cells.VerticalAlignment = WdCellVerticalAlignment.wdCellAlignVerticalCenter;
 				}
 
