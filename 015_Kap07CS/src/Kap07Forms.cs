@@ -147,7 +147,7 @@ namespace Kap07_CS
 			objDirInfo = new DirectoryInfo(strCurrentDir); 
 			object sFilePath = objDirInfo.Parent.Parent.Parent.Parent.FullName; 
 			sFilePath += "\\Bsp07_01_Form.docm"; 
-			Document doc = wdApp.Documents.Open(
+			wdApp.Documents.Open(
 				ref sFilePath, ref objMissing, ref objMissing, ref objMissing,
 				ref objMissing, ref objMissing, ref objMissing, ref objMissing,
 				ref objMissing, ref objMissing, ref objMissing, ref objMissing,
@@ -173,7 +173,7 @@ namespace Kap07_CS
 			objDirInfo = new DirectoryInfo(strCurrentDir); 
 			object sFilePath = objDirInfo.Parent.Parent.Parent.Parent.FullName; 
 			sFilePath += "\\Bsp07_01_Form.docm"; 
-			Document doc = wdApp.Documents.Open(
+			wdApp.Documents.Open(
 				ref sFilePath, ref objMissing, ref objMissing, ref objMissing,
 				ref objMissing, ref objMissing, ref objMissing, ref objMissing,
 				ref objMissing, ref objMissing, ref objMissing, ref objMissing,
